@@ -1,0 +1,32 @@
+using Autodesk.AutoCAD.ApplicationServices;
+using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.AutoCAD.EditorInput;
+using Autodesk.AutoCAD.Geometry;
+using Autodesk.AutoCAD.Runtime;
+using System;
+
+namespace AeccCustomDraw.Common
+{
+    public class CADCommon
+    {
+        /// <summary>
+        /// EntryPoint is the decorated C++ export name, so it must match exactly or the first call
+        /// throws EntryPointNotFoundException.
+        /// </summary>
+        [System.Runtime.InteropServices.DllImport("accore.dll",
+  ExactSpelling = true, CharSet = System.Runtime.InteropServices.CharSet.Unicode,
+  EntryPoint = "?acdbAngToS@@YAHNHHPEA_W_K@Z",
+  CallingConvention = System.Runtime.InteropServices.CallingConvention.Cdecl)]
+        public static extern PromptStatus AcdbAngToS(double v, int unit, int prec, string str);
+        /// <summary>
+        /// style must point to a native AcGiTextStyle, filled from the text style named styleName.
+        /// </summary>
+        [System.Runtime.InteropServices.DllImport("acdb24.dll",
+            EntryPoint = "?fromAcDbTextStyle@@YA?AW4ErrorStatus@Acad@@AEAVAcGiTextStyle@@PEB_W@Z",
+            CharSet = System.Runtime.InteropServices.CharSet.Unicode,
+            CallingConvention = System.Runtime.InteropServices.CallingConvention.Cdecl)]
+        public static extern Autodesk.AutoCAD.Runtime.ErrorStatus FromAcDbTextStyle(IntPtr style, string styleName);
+        private const string StyleNameStandard = "Standard";
+
+    }
+}

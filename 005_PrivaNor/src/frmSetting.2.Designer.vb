@@ -1,0 +1,66 @@
+Partial Class frmSetting
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents TabControl1 As System.Windows.Forms.TabControl
+    Friend WithEvents TabPage1 As System.Windows.Forms.TabPage
+    Friend WithEvents TabPage2 As System.Windows.Forms.TabPage
+    Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
+    Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents btn_Export As System.Windows.Forms.Button
+    Friend WithEvents btn_CreateChikei As System.Windows.Forms.Button
+    Friend WithEvents bnt_CreateTinSurface As System.Windows.Forms.Button
+    Friend WithEvents Panel1 As System.Windows.Forms.Panel
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents dgvDesignArea As System.Windows.Forms.DataGridView
+    Friend WithEvents btn_DesignArea As System.Windows.Forms.Button
+    Friend WithEvents btn_GridSurface As System.Windows.Forms.Button
+    Friend WithEvents btn_2DTrans As System.Windows.Forms.Button
+    Friend WithEvents btn_Make3D As System.Windows.Forms.Button
+    Friend WithEvents btnImportDataFolder As System.Windows.Forms.Button
+    Friend WithEvents txtImportFolder As System.Windows.Forms.TextBox
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents 保存ToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents 一時保管ToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents 書出ToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents txtDesignSurface As System.Windows.Forms.TextBox
+    Friend WithEvents txtPointXloudSurface As System.Windows.Forms.TextBox
+    Friend WithEvents btn_ConfirmationSurface As System.Windows.Forms.Button
+    Friend WithEvents TabPage3 As System.Windows.Forms.TabPage
+    Friend WithEvents dgvGridVolSurface As System.Windows.Forms.DataGridView
+    Friend WithEvents btn_ConfirmationDesignArea As System.Windows.Forms.Button
+    Friend WithEvents btn_OutputGouhi As System.Windows.Forms.Button
+    Friend WithEvents 保存ToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents 保存ToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents 終了ToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents 読込ToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Panel3 As System.Windows.Forms.Panel
+    Friend WithEvents TabPage4 As System.Windows.Forms.TabPage
+    Friend WithEvents dgvKanrikijunchi As System.Windows.Forms.DataGridView
+    Friend WithEvents btnExportDataFolder As System.Windows.Forms.Button
+    Friend WithEvents txtExportFolder As System.Windows.Forms.TextBox
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents btnSetLegendTableIni As System.Windows.Forms.Button
+    Friend WithEvents Panel6 As System.Windows.Forms.Panel
+    Friend WithEvents Panel5 As System.Windows.Forms.Panel
+    Friend WithEvents btnLegendTableIni As System.Windows.Forms.Button
+    Friend WithEvents txtLegendTableIni As System.Windows.Forms.TextBox
+    Friend WithEvents Column6 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Column7 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Column8 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Column10 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Column11 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Column12 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Column13 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents ToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FLno As System.Windows.Forms.DataGridViewCheckBoxColumn
+    Friend WithEvents Column2 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents TabPage5 As System.Windows.Forms.TabPage
+    Friend WithEvents Panel7 As System.Windows.Forms.Panel
+    Friend WithEvents btnKanriKijunFile As System.Windows.Forms.Button
+    Friend WithEvents txtKanriKijunFile As System.Windows.Forms.TextBox
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents btnXLSXTemplate As System.Windows.Forms.Button
+
+End Class
