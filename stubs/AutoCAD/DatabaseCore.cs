@@ -1,0 +1,231 @@
+// Stand-in for the core of Autodesk.AutoCAD.DatabaseServices (AcDbMgd): object ids and handles, objects,
+// transactions and the database that keeps every object by handle.
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Linq;
+using Autodesk.AutoCAD.GraphicsInterface;
+using Autodesk.AutoCAD.Runtime;
+using Newtonsoft.Json;
+
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public enum OpenMode { ForRead = 0, ForWrite = 1, ForNotify = 2 }
+
+    public struct Handle
+    {
+        public Handle(long value) { Value = value; }
+        public long Value { get; }
+        public override string ToString() => Value.ToString("X");
+        public static Handle Parse(string hex) => new Handle(Convert.ToInt64(hex, 16));
+        public static bool operator ==(Handle a, Handle b) => a.Value == b.Value;
+        public static bool operator !=(Handle a, Handle b) => a.Value != b.Value;
+        public override bool Equals(object o) => o is Handle h && h.Value == Value;
+        public override int GetHashCode() => Value.GetHashCode();
+    }
+
+    public struct ObjectId : IComparable<ObjectId>
+    {
+        internal ObjectId(Database db, long handle) { Database = db; handle_ = handle; }
+        readonly long handle_;
+        public static ObjectId Null => default(ObjectId);
+        public Database Database { get; }
+        public Handle Handle => new Handle(handle_);
+        public bool IsNull => handle_ == 0;
+        public bool IsValid => Database != null && Database.Contains(handle_);
+        public bool IsErased => IsValid && Database.Find(handle_).IsErased;
+        public bool IsEffectivelyErased => IsErased;
+        public bool IsResident => IsValid;
+        public IntPtr OldIdPtr => new IntPtr(handle_);
+        public long OldId => handle_;
+        public RXClass ObjectClass => IsValid ? RXClass.GetClass(Database.Find(handle_).GetType()) : null;
+        public DBObject GetObject(OpenMode mode) => GetObject(mode, false);
+        public DBObject GetObject(OpenMode mode, bool openErased) => GetObject(mode, openErased, false);
+        public DBObject GetObject(OpenMode mode, bool openErased, bool forceOpenOnLockedLayer)
+        {
+            if (IsNull) throw new Runtime.Exception(ErrorStatus.NullObjectId);
+            var o = Database?.Find(handle_) ?? throw new Runtime.Exception(ErrorStatus.InvalidInput);
+            if (o.IsErased && !openErased) throw new Runtime.Exception(ErrorStatus.WasErased);
+            return o;
+        }
+        [Obsolete("Use a transaction")]
+        public DBObject Open(OpenMode mode) => GetObject(mode);
+        public int CompareTo(ObjectId other) => handle_.CompareTo(other.handle_);
+        public static bool operator ==(ObjectId a, ObjectId b) => a.handle_ == b.handle_ && (a.handle_ == 0 || a.Database == b.Database);
+        public static bool operator !=(ObjectId a, ObjectId b) => !(a == b);
+        public static bool operator <(ObjectId a, ObjectId b) => a.handle_ < b.handle_;
+        public static bool operator >(ObjectId a, ObjectId b) => a.handle_ > b.handle_;
+        public override bool Equals(object o) => o is ObjectId id && id == this;
+        public override int GetHashCode() => handle_.GetHashCode();
+        public override string ToString() => "(" + handle_ + ")";
+    }
+
+    public class ObjectIdCollection : IList, IEnumerable<ObjectId>
+    {
+        readonly List<ObjectId> items = new List<ObjectId>();
+        public ObjectIdCollection() { }
+        public ObjectIdCollection(ObjectId[] ids) { items.AddRange(ids); }
+        public ObjectId this[int i] { get => items[i]; set => items[i] = value; }
+        object IList.this[int i] { get => items[i]; set => items[i] = (ObjectId)value; }
+        public int Count => items.Count;
+        public int Add(ObjectId id) { items.Add(id); return items.Count - 1; }
+        int IList.Add(object o) => Add((ObjectId)o);
+        public void Insert(int i, ObjectId id) => items.Insert(i, id);
+        void IList.Insert(int i, object o) => Insert(i, (ObjectId)o);
+        public bool Contains(ObjectId id) => items.Contains(id);
+        bool IList.Contains(object o) => o is ObjectId id && Contains(id);
+        public int IndexOf(ObjectId id) => items.IndexOf(id);
+        int IList.IndexOf(object o) => o is ObjectId id ? IndexOf(id) : -1;
+        public void Remove(ObjectId id) => items.Remove(id);
+        void IList.Remove(object o) { if (o is ObjectId id) Remove(id); }
+        public void RemoveAt(int i) => items.RemoveAt(i);
+        public void Clear() => items.Clear();
+        public void CopyTo(ObjectId[] array, int index) => items.CopyTo(array, index);
+        void ICollection.CopyTo(Array array, int index) => ((ICollection)items).CopyTo(array, index);
+        public bool IsReadOnly => false;
+        public bool IsFixedSize => false;
+        public bool IsSynchronized => false;
+        public object SyncRoot => this;
+        public IEnumerator<ObjectId> GetEnumerator() => items.GetEnumerator();
+        IEnumerator IEnumerable.GetEnumerator() => items.GetEnumerator();
+    }
+
+    public class DBObjectCollection : List<DBObject>, IDisposable
+    {
+        public void Dispose() { }
+    }
+
+    /// <summary>Every object the database keeps. Members marked [JsonProperty] are written to the drawing file.</summary>
+    [JsonObject(MemberSerialization.OptIn)]
+    public abstract class DBObject : Drawable
+    {
+        internal long handle;
+        public Database Database { get; internal set; }
+        public ObjectId ObjectId => Database == null ? ObjectId.Null : new ObjectId(Database, handle);
+        public override ObjectId Id => ObjectId;
+        public Handle Handle => new Handle(handle);
+        [JsonProperty("owner", Order = -8)]
+        public ObjectId OwnerId { get; set; }
+        public bool IsErased { get; private set; }
+        public bool IsNewObject => Database == null;
+        public override bool IsPersistent => Database != null;
+        public bool IsWriteEnabled => true;
+        public bool IsReadEnabled => true;
+        public bool IsModified { get; internal set; }
+        public void Erase() => Erase(true);
+        public virtual void Erase(bool erasing)
+        {
+            IsErased = erasing;
+            if (Database != null) Database.OnErased(this, erasing);
+        }
+        public void UpgradeOpen() { }
+        public void DowngradeOpen() { }
+        public void UpgradeFromNotify() { }
+        public void DowngradeToNotify(bool b) { }
+        public void Close() { }
+        public void Cancel() { }
+        [JsonProperty("xdata", Order = 90, NullValueHandling = NullValueHandling.Ignore)]
+        public ResultBuffer XData { get; set; }
+        public ResultBuffer GetXDataForApplication(string appName)
+        {
+            if (XData == null) return null;
+            var list = XData.AsArray();
+            int start = Array.FindIndex(list, t => t.TypeCode == (int)DxfCode.ExtendedDataRegAppName && (string)t.Value == appName);
+            if (start < 0) return null;
+            int end = Array.FindIndex(list, start + 1, t => t.TypeCode == (int)DxfCode.ExtendedDataRegAppName);
+            return new ResultBuffer(list.Skip(start).Take((end < 0 ? list.Length : end) - start).ToArray());
+        }
+        [JsonProperty("extdict", Order = 91, NullValueHandling = NullValueHandling.Ignore)]
+        public ObjectId ExtensionDictionary { get; internal set; }
+        public void CreateExtensionDictionary()
+        {
+            if (!ExtensionDictionary.IsNull || Database == null) return;
+            var d = new DBDictionary();
+            ExtensionDictionary = Database.AddObject(d, ObjectId);
+        }
+        /// <summary>Called after the object was read from the drawing file.</summary>
+        protected internal virtual void OnLoaded() { }
+        public virtual DBObject Clone() => (DBObject)MemberwiseClone();
+        public event EventHandler Modified;
+        internal void RaiseModified() => Modified?.Invoke(this, EventArgs.Empty);
+        public override string ToString() => GetType().Name + " " + Handle;
+        /// <summary>Short text of what the object holds, for the host's LIST.</summary>
+        public virtual string Describe() => "";
+    }
+
+    public class TransactionManager : RXObject
+    {
+        readonly Database db;
+        internal readonly List<Transaction> open = new List<Transaction>();
+        internal TransactionManager(Database db) { this.db = db; }
+        public Transaction StartTransaction() { var t = new Transaction(db, this); open.Add(t); return t; }
+        public OpenCloseTransaction StartOpenCloseTransaction() { var t = new OpenCloseTransaction(db, this); open.Add(t); return t; }
+        public Transaction TopTransaction => open.LastOrDefault();
+        public int NumberOfActiveTransactions => open.Count;
+        public DBObject GetObject(ObjectId id, OpenMode mode) => id.GetObject(mode);
+        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased) => id.GetObject(mode, openErased);
+        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased, bool forceOpenOnLockedLayer) => id.GetObject(mode, openErased);
+        public void AddNewlyCreatedDBObject(DBObject obj, bool add) => TopTransaction?.AddNewlyCreatedDBObject(obj, add);
+        public void QueueForGraphicsFlush() { }
+        public void FlushGraphics() { }
+        public void EnableGraphicsFlush(bool b) { }
+    }
+
+    /// <summary>Objects are the database's own (no copies); Abort, or Dispose without Commit, erases the
+    /// objects this transaction added.</summary>
+    public class Transaction : RXObject, IDisposable
+    {
+        readonly Database db; readonly TransactionManager tm;
+        readonly List<DBObject> added = new List<DBObject>();
+        bool ended;
+        internal Transaction(Database db, TransactionManager tm) { this.db = db; this.tm = tm; }
+        public TransactionManager TransactionManager => tm;
+        public DBObject GetObject(ObjectId id, OpenMode mode) => id.GetObject(mode);
+        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased) => id.GetObject(mode, openErased);
+        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased, bool forceOpenOnLockedLayer) => id.GetObject(mode, openErased);
+        public void AddNewlyCreatedDBObject(DBObject obj, bool add) { if (add) added.Add(obj); }
+        public void Commit() { ended = true; tm.open.Remove(this); }
+        public void Abort()
+        {
+            if (ended) return;
+            ended = true; tm.open.Remove(this);
+            foreach (var o in added) if (!o.IsErased) o.Erase();
+        }
+        public new void Dispose() { Abort(); base.Dispose(); }
+        void IDisposable.Dispose() => Dispose();
+    }
+
+    public class OpenCloseTransaction : Transaction
+    {
+        internal OpenCloseTransaction(Database db, TransactionManager tm) : base(db, tm) { }
+    }
+
+    public enum DwgVersion { Current = 33, AC1032 = 33, AC1027 = 31, AC1024 = 29, AC1021 = 27, AC1015 = 23, Newest = 33 }
+    public enum FileOpenMode { OpenForReadAndReadShare = 1, OpenForReadAndWriteNoShare = 2, OpenForReadAndAllShare = 3, OpenTryForReadShare = 4 }
+    public enum UnitsValue { Undefined = 0, Inches = 1, Feet = 2, Miles = 3, Millimeters = 4, Centimeters = 5, Meters = 6, Kilometers = 7 }
+
+    public class ObjectEventArgs : EventArgs
+    {
+        public ObjectEventArgs(DBObject o) { DBObject = o; }
+        public DBObject DBObject { get; }
+    }
+    public class ObjectErasedEventArgs : ObjectEventArgs
+    {
+        public ObjectErasedEventArgs(DBObject o, bool erased) : base(o) { Erased = erased; }
+        public bool Erased { get; }
+    }
+    public delegate void ObjectEventHandler(object sender, ObjectEventArgs e);
+    public delegate void ObjectErasedEventHandler(object sender, ObjectErasedEventArgs e);
+
+    public static class HostApplicationServices
+    {
+        public static Database WorkingDatabase { get; set; }
+        public static HostApplicationServicesCurrent Current { get; } = new HostApplicationServicesCurrent();
+    }
+    public class HostApplicationServicesCurrent
+    {
+        public string FindFile(string fileName, Database db, FindFileHint hint) =>
+            System.IO.File.Exists(fileName) ? fileName : throw new Runtime.Exception(ErrorStatus.KeyNotFound, fileName);
+    }
+    public enum FindFileHint { Default = 0, FontFile = 1, CompiledShapeFile = 2, TrueTypeFontFile = 3, EmbeddedImageFile = 4, XRefDrawing = 5, PatternFile = 6, ArxApplication = 7, FontMapFile = 8, UnderlayFile = 9 }
+}
