@@ -16,7 +16,7 @@ namespace Autodesk.Civil.ApplicationServices
         public static CivilDocument ActiveDocument => CivilDocument.GetCivilDocument(Application.DocumentManager.MdiActiveDocument.Database);
     }
 
-    public class CivilDocument
+    public partial class CivilDocument
     {
         static readonly System.Runtime.CompilerServices.ConditionalWeakTable<Database, CivilDocument> docs = new System.Runtime.CompilerServices.ConditionalWeakTable<Database, CivilDocument>();
         CivilDocument(Database db) { Database = db; Styles = new StylesRoot(db); }
