@@ -225,6 +225,7 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
             SystemVariableChanged?.Invoke(null, new SystemVariableChangedEventArgs(name));
         }
         public static void ShowAlertDialog(string message) => HostHooks.Write("[Alert] " + message + Environment.NewLine);
+        public static void UpdateScreen() { }
         public static event EventHandler Idle;
         public static event SystemVariableChangedEventHandler SystemVariableChanged;
         /// <summary>The host raises Idle between commands.</summary>

@@ -64,6 +64,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public int Aunits { get; set; } = 0;
         public Point3d Extmin => Extents().MinPoint;
         public Point3d Extmax => Extents().MaxPoint;
+        public Point3d Pextmin => SpaceExtents(0x1E).MinPoint;
+        public Point3d Pextmax => SpaceExtents(0x1E).MaxPoint;
         public bool TileMode { get; set; } = true;
         public DatabaseSummaryInfo SummaryInfo { get; set; } = new DatabaseSummaryInfo();
 
@@ -111,6 +113,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
             var ext = new Extents3d(); bool any = false;
             var ms = (BlockTableRecord)Find(0x1F);
             foreach (ObjectId id in ms)
+            {
+                if (!(id.GetObject(OpenMode.ForRead) is Entity e)) continue;
+                try { var b = e.GeometricExtents; if (!any) ext = b; else ext.AddExtents(b); any = true; } catch (Runtime.Exception) { }
+            }
+            return ext;
+        }
+        /// <summary>Extents of every entity in the block record with the given handle (0x1E: paper space).</summary>
+        Extents3d SpaceExtents(long btrHandle)
+        {
+            var ext = new Extents3d(); bool any = false;
+            foreach (ObjectId id in (BlockTableRecord)Find(btrHandle))
             {
                 if (!(id.GetObject(OpenMode.ForRead) is Entity e)) continue;
                 try { var b = e.GeometricExtents; if (!any) ext = b; else ext.AddExtents(b); any = true; } catch (Runtime.Exception) { }

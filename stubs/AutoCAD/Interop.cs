@@ -37,6 +37,7 @@ namespace Autodesk.AutoCAD.Interop
         object Database { get; }
         AcadApplication Application { get; }
         void Regen(int which);
+        AcadSummaryInfo SummaryInfo { get; }
     }
 
     /// <summary>The stand-in's ActiveX objects.</summary>
@@ -99,6 +100,7 @@ namespace Autodesk.AutoCAD.Interop
             public object Database => Document.Database;
             public AcadApplication Application => AcadStandIn.Application;
             public void Regen(int which) => Document.Editor.Regen();
+            public AcadSummaryInfo SummaryInfo => new SummaryInfoStandIn(Document.Database);
         }
     }
 }

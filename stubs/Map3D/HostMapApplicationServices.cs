@@ -6,7 +6,7 @@ namespace Autodesk.Gis.Map
         public static MapApplication Application { get; } = new MapApplication();
     }
 
-    public class MapApplication
+    public partial class MapApplication
     {
     }
 }

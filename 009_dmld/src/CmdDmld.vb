@@ -1,0 +1,15 @@
+Imports Autodesk.AutoCAD.Runtime
+
+''' <summary>
+''' DM読み込みの開始コマンド。フォームはモードレスで表示し、作図時はフォーム側で文書をロックする。
+''' </summary>
+Public Class CmdDmld
+
+    <CommandMethod("DMLD")>
+    Public Sub Dmld()
+        Dim frm As New frmDmTree
+        frm.fDmOpt = New COptionDm
+        Autodesk.AutoCAD.ApplicationServices.Application.ShowModelessDialog(frm)
+    End Sub
+
+End Class
