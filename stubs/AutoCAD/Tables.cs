@@ -107,7 +107,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         [JsonProperty] public double XScale { get; set; } = 1.0;
         [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public double ObliquingAngle { get; set; }
         public double PriorSize { get; set; } = 2.5;
-        public bool IsVertical { get; set; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public bool IsVertical { get; set; }
         public bool IsShapeFile { get; set; }
         public GraphicsInterface.FontDescriptor Font { get; set; }
         public bool Annotative { get; set; }
