@@ -17,16 +17,9 @@ using Newtonsoft.Json;
 
 namespace Autodesk.Civil
 {
-    public enum AlignmentEntityType
-    {
-        Line = 257, Arc = 258, Spiral = 259,
-        SpiralCurveSpiral = 260, SpiralLineSpiral = 261, SpiralLine = 262, LineSpiral = 263, SpiralCurve = 264, CurveSpiral = 265,
-        SpiralSpiralCurveSpiralSpiral = 266, MultipleSegments = 267, SpiralSpiral = 268, SpiralSpiralCurve = 269, CurveSpiralSpiral = 270,
-        CurveLineCurve = 271, CurveReverseCurve = 272, CurveCurveReverseCurve = 273, SpiralCurveSpiralCurveSpiral = 274, SpiralCurveSpiralSpiralCurveSpiral = 275,
-    }
-    public enum AlignmentSubEntityType { Line = 1, Arc = 2, Spiral = 3 }
     public enum SpiralDirectionType { DirectionLeft = 1, DirectionRight = 2 }
     public enum StationEquationType { Increasing = 1, Decreasing = 2 }
+    public enum AlignmentGeometryPointStationType { None = 0, PI = 1, TS = 2, SC = 3, CS = 4, ST = 5, PC = 6, PT = 7, CPI = 8, SPI = 9, BP = 10, EP = 11 }
 }
 
 namespace Autodesk.Civil.ApplicationServices
@@ -41,6 +34,14 @@ namespace Autodesk.Civil.ApplicationServices
 
 namespace Autodesk.Civil.DatabaseServices
 {
+    public enum AlignmentEntityType
+    {
+        Line = 257, Arc = 258, Spiral = 259,
+        SpiralCurveSpiral = 260, SpiralLineSpiral = 261, SpiralLine = 262, LineSpiral = 263, SpiralCurve = 264, CurveSpiral = 265,
+        SpiralSpiralCurveSpiralSpiral = 266, MultipleSegments = 267, SpiralSpiral = 268, SpiralSpiralCurve = 269, CurveSpiralSpiral = 270,
+        CurveLineCurve = 271, CurveReverseCurve = 272, CurveCurveReverseCurve = 273, SpiralCurveSpiralCurveSpiral = 274, SpiralCurveSpiralSpiralCurveSpiral = 275,
+    }
+    public enum AlignmentSubEntityType { Line = 1, Arc = 2, Spiral = 3 }
     /// <summary>One element or group of the layout, as the drawing file holds it (the stand-in's own shape).
     /// Type: Line, Arc, Spiral, or a group type whose Parts are its Line/Arc/Spiral pieces in order.
     /// Start [x,y] and Direction are optional: left out, an element starts where the one before ends.
@@ -135,7 +136,7 @@ namespace Autodesk.Civil.DatabaseServices
     }
 
     /// <summary>A Civil alignment: horizontal geometry from entities, stationed from StartingStation.</summary>
-    public class Alignment : Entity
+    public partial class Alignment : Entity
     {
         [JsonProperty] public double StartingStation { get; set; }
         [JsonProperty] public double StationIndexIncrement { get; set; } = 100;
@@ -438,6 +439,15 @@ namespace Autodesk.Civil.DatabaseServices
         public SpiralDirectionType Direction => piece.Sign > 0 ? SpiralDirectionType.DirectionLeft : SpiralDirectionType.DirectionRight;
         public double StartDirection => piece.Direction0;
         public double EndDirection => AlignmentPiece.Normalize(piece.EndDirection);
+    }
+
+    /// <summary>A station of the alignment with its point and kind.</summary>
+    public class Station
+    {
+        public Station(double rawStation, Point3d location, AlignmentGeometryPointStationType type) { RawStation = rawStation; Location = location; GeometryStationType = type; }
+        public double RawStation { get; }
+        public Point3d Location { get; }
+        public AlignmentGeometryPointStationType GeometryStationType { get; }
     }
 
     // ---- Station equations ----
