@@ -156,6 +156,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public bool IsReadOnly => false;
         public bool IsNamedDrawing => System.IO.File.Exists(Name);
         public Hashtable UserData { get; }
+        public Autodesk.AutoCAD.Windows.Window Window { get; } = new Autodesk.AutoCAD.Windows.Window();
         public object AcadDocument => Interop.AcadStandIn.DocumentOf(this);
         public int LockCount { get; internal set; }
         public DocumentLockMode LockMode(bool b = false) => LockCount > 0 ? DocumentLockMode.Write : DocumentLockMode.NotLocked;

@@ -67,6 +67,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Point3d Pextmin => SpaceExtents(0x1E).MinPoint;
         public Point3d Pextmax => SpaceExtents(0x1E).MaxPoint;
         public bool TileMode { get; set; } = true;
+        public Point2d Limmin { get; set; } = new Point2d(0, 0);
+        public Point2d Limmax { get; set; } = new Point2d(420, 297);
         public DatabaseSummaryInfo SummaryInfo { get; set; } = new DatabaseSummaryInfo();
 
         public ObjectId GetObjectId(bool createIfNotFound, Handle handle, int identifier) =>

@@ -26,6 +26,7 @@ namespace Autodesk.AutoCAD.EditorInput
     public class PromptDoubleResult : PromptResult { internal PromptDoubleResult(PromptStatus s, string t, double v) : base(s, t) { Value = v; } public double Value { get; } }
     public class PromptIntegerResult : PromptResult { internal PromptIntegerResult(PromptStatus s, string t, int v) : base(s, t) { Value = v; } public int Value { get; } }
     public class PromptEntityResult : PromptResult { internal PromptEntityResult(PromptStatus s, string t, ObjectId id, Point3d p) : base(s, t) { ObjectId = id; PickedPoint = p; } public ObjectId ObjectId { get; } public Point3d PickedPoint { get; } }
+    public class PromptFileNameResult : PromptResult { internal PromptFileNameResult(PromptStatus s, string t) : base(s, t) { } }
     public class PromptSelectionResult : PromptResult { internal PromptSelectionResult(PromptStatus s, SelectionSet v) : base(s, null) { Value = v; } public SelectionSet Value { get; } }
 
     public class Keyword { public Keyword(string global, string local) { GlobalName = global; LocalName = local; DisplayName = local; } public string GlobalName { get; } public string LocalName { get; } public string DisplayName { get; set; } public bool Visible { get; set; } = true; public bool Enabled { get; set; } = true; }
@@ -92,6 +93,13 @@ namespace Autodesk.AutoCAD.EditorInput
         public int DefaultValue { get; set; }
         public int LowerLimit { get; set; } = int.MinValue;
         public int UpperLimit { get; set; } = int.MaxValue;
+    }
+    public class PromptSaveFileOptions : PromptOptions
+    {
+        public PromptSaveFileOptions(string m) : base(m) { }
+        public string Filter { get; set; } = "";
+        public string InitialDirectory { get; set; } = "";
+        public string InitialFileName { get; set; } = "";
     }
     public class PromptStringOptions : PromptOptions
     {
@@ -330,6 +338,13 @@ namespace Autodesk.AutoCAD.EditorInput
                 if (k != null) return new PromptIntegerResult(PromptStatus.Keyword, k.GlobalName, 0);
                 HostHooks.Write("Requires an integer value." + Environment.NewLine);
             }
+        }
+        /// <summary>The file name typed at the prompt (FILEDIA off).</summary>
+        public PromptFileNameResult GetFileNameForSave(PromptSaveFileOptions o)
+        {
+            var s = Ask(o.Text + ": ");
+            if (Cancelled(s) || s.Trim().Length == 0) return new PromptFileNameResult(PromptStatus.Cancel, null);
+            return new PromptFileNameResult(PromptStatus.OK, s.Trim());
         }
         public PromptResult GetString(string message) => GetString(new PromptStringOptions(message));
         public PromptResult GetString(PromptStringOptions o)

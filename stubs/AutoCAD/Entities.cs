@@ -134,6 +134,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public virtual bool IsPlanar => true;
         public virtual double Area => 0;
         public virtual Vector3d Normal { get; set; } = Vector3d.ZAxis;
+        /// <summary>The plane of a planar curve: through its start point, normal to it.</summary>
+        public Plane GetPlane() => new Plane(StartPoint, Normal);
         public abstract Point3d GetPointAtParameter(double param);
         public abstract double GetDistanceAtParameter(double param);
         public abstract double GetParameterAtDistance(double dist);

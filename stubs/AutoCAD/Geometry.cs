@@ -86,6 +86,13 @@ namespace Autodesk.AutoCAD.Geometry
         public Point3d TransformBy(Matrix3d m) => m.Apply(this);
         public Point2d Convert2d(Plane plane) { var p = TransformBy(Matrix3d.WorldToPlane(plane)); return new Point2d(p.X, p.Y); }
         public Point3d RotateBy(double angle, Vector3d axis, Point3d center) => TransformBy(Matrix3d.Rotation(angle, axis, center));
+        /// <summary>The point moved along the direction onto the plane.</summary>
+        public Point3d Project(Plane plane, Vector3d direction)
+        {
+            var n = plane.N; double d = direction.DotProduct(n);
+            if (Math.Abs(d) < 1e-12) throw new InvalidOperationException("direction parallel to the plane");
+            return this + direction * ((plane.PointOnPlane - this).DotProduct(n) / d);
+        }
         public double[] ToArray() => new[] { X, Y, Z };
         public bool IsEqualTo(Point3d p) => IsEqualTo(p, Tolerance.Global);
         public bool IsEqualTo(Point3d p, Tolerance t) => DistanceTo(p) <= t.EqualPoint;

@@ -22,6 +22,9 @@ namespace Autodesk.AutoCAD.Interop
         void Update();
     }
 
+    /// <summary>The application's ActiveX interface (the type the code declares the attached object as).</summary>
+    public interface IAcadApplication : AcadApplication { }
+
     public interface AcadDocuments : System.Collections.IEnumerable
     {
         int Count { get; }
@@ -64,7 +67,7 @@ namespace Autodesk.AutoCAD.Interop
             throw new COMException("Problem in loading application: " + progId);
         }
 
-        class App : AcadApplication
+        class App : AcadApplication, IAcadApplication
         {
             public AcadDocument ActiveDocument
             {

@@ -95,5 +95,7 @@ namespace Autodesk.AutoCAD.Runtime
         public bool AutoDelete { get; set; }
         public void Dispose() { IsDisposed = true; DeleteUnmanagedObject(); }
         protected virtual void DeleteUnmanagedObject() { }
+        public static bool operator ==(DisposableWrapper a, DisposableWrapper b) => ReferenceEquals(a, b);
+        public static bool operator !=(DisposableWrapper a, DisposableWrapper b) => !ReferenceEquals(a, b);
     }
 }

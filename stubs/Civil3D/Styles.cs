@@ -60,7 +60,7 @@ namespace Autodesk.Civil.DatabaseServices.Styles
     public class PointStyleCollection : StyleCollectionBase<PointStyle> { public PointStyleCollection(Database db) : base(db) { } }
     public class LabelStyleCollection : StyleCollectionBase<LabelStyle> { public LabelStyleCollection(Database db) : base(db) { } }
 
-    public class StylesRoot
+    public partial class StylesRoot
     {
         readonly Database db;
         public StylesRoot(Database db) { this.db = db; LabelStyles = new LabelStylesRoot(db); }

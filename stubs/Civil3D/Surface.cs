@@ -183,6 +183,31 @@ namespace Autodesk.Civil.DatabaseServices
             Points = points.ToList(); Triangles = faces.Select(f => new[] { f[0], f[1], f[2] }).ToList(); index = null;
         }
 
+        /// <summary>Host side (-LANDXMLIN, ImportXML): a TIN surface in model space for each &lt;Surface&gt; of a
+        /// LandXML file, from its &lt;Pnts&gt; ("northing easting elevation") and visible &lt;Faces&gt;.</summary>
+        public static List<ObjectId> CreateFromLandXml(Database db, string path)
+        {
+            var ids = new List<ObjectId>();
+            foreach (var se in System.Xml.Linq.XDocument.Load(path).Descendants().Where(e => e.Name.LocalName == "Surface"))
+            {
+                var def = se.Elements().FirstOrDefault(e => e.Name.LocalName == "Definition");
+                if (def == null) continue;
+                var pts = new List<Point3d>(); var byId = new Dictionary<string, int>();
+                foreach (var p in def.Descendants().Where(e => e.Name.LocalName == "P"))
+                {
+                    var v = p.Value.Split(new[] { ' ', '\t', '\r', '\n' }, StringSplitOptions.RemoveEmptyEntries).Select(t => double.Parse(t, CultureInfo.InvariantCulture)).ToArray();
+                    byId[(string)p.Attribute("id") ?? (pts.Count + 1).ToString()] = pts.Count;
+                    pts.Add(new Point3d(v[1], v[0], v.Length > 2 ? v[2] : 0));
+                }
+                var faces = def.Descendants().Where(e => e.Name.LocalName == "F" && (string)e.Attribute("i") != "1")
+                    .Select(f => f.Value.Split(new[] { ' ', '\t' }, StringSplitOptions.RemoveEmptyEntries).Take(3).Select(t => byId[t]).ToArray()).ToList();
+                var s = new TinSurface { Name = (string)se.Attribute("name") ?? "Surface" + (ids.Count + 1), Description = (string)se.Attribute("desc") ?? "" };
+                if (faces.Count > 0) s.SetTriangles(pts, faces); else s.AddVertices(new Point3dCollection(pts.ToArray()));
+                ids.Add(Append(db, s));
+            }
+            return ids;
+        }
+
         public override double FindElevationAtXY(double x, double y)
         {
             if (!InsideBoundaries(x, y)) throw OffSurface(x, y);
