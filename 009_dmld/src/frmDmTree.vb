@@ -92,11 +92,13 @@ Public Class frmDmTree
             Dim LayName As String
             Dim strport As String
             Dim LayerMode As Integer = oDmInfo.LayerMode
+            Dim ElmCode As Collection = oDmInfo.ElmCode
 
 
             ' The first read in SelectDmfile only listed codes for the tree. Here the file is read
-            ' again with ReadReal on to get geometry. LayerMode is copied across because the new
-            ' instance starts without it.
+            ' again with ReadReal on to get geometry. LayerMode and the layer list (ElmCode, as
+            ' edited in 画層オプション) are carried across because the new instance starts with
+            ' the defaults.
             oDmInfo = Nothing
             oDmInfo = New CdmInfo
             oDmInfo.LayerMode = LayerMode
@@ -104,10 +106,11 @@ Public Class frmDmTree
                 .ReadReal = True
                 .Options = fDmOpt
                 .ReadDMfile(Me.txFileName.Text)
+                .ElmCode = ElmCode
 
                 Dim strTypeName As String
                 CdmlUtil.CheckTextStyle()
-                CdmlUtil.InitODTable()
+                If fDmOpt.ShowOdFlag Then CdmlUtil.InitODTable()
                 ' Entities are added from a form event rather than a command, so the active
                 ' document is locked for the whole loop and released before ClsODTable.
                 Using oDocLock As Autodesk.AutoCAD.ApplicationServices.DocumentLock = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.LockDocument
@@ -176,7 +179,7 @@ Public Class frmDmTree
                         oDm = Nothing
                     Next
                 End Using
-                CdmlUtil.ClsODTable()
+                If fDmOpt.ShowOdFlag Then CdmlUtil.ClsODTable()
                 ' Moving back to x=248 hides the bar again, since the form is only 248 wide.
                 pt.X = 248
                 Me.ProgressBar.Location = pt

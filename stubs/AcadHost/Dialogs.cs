@@ -3,6 +3,7 @@
 //   @set NAME=VALUE   text, combo, numeric, check or radio value of the control NAME
 //   @check NAME / @uncheck NAME, @select NAME=INDEX, @tab NAME=INDEX
 //   @click NAME       a button or menu item;  @show  prints the controls;  @close  closes the form
+//   @file PATH        answers an open/save file dialog with PATH
 //   @msgbox ANSWER    answers a message box (OK, Cancel, Yes, No, Abort, Retry, Ignore); unanswered ones get their first button
 using System;
 using System.Collections.Generic;
@@ -137,6 +138,7 @@ namespace AcadHost
             if (verb == "msgbox") { if (IsMessageBox(form)) AnswerMessageBox(form, arg); else Say("[Dialog] no message box is open"); return; }
             if (verb == "show") { Show(form); return; }
             if (verb == "close") { form.Close(); return; }
+            if (verb == "file") { AnswerFileDialog(form, arg); return; }
             var target = Find(form, name);
             if (target == null) { Say("[Dialog] no control " + name + " on " + form.Name); return; }
             switch (verb)
@@ -144,6 +146,7 @@ namespace AcadHost
                 case "click":
                     if (target is Button b) b.PerformClick();
                     else if (target is ToolStripItem ti) ti.PerformClick();
+                    else if (target is MenuItem mn) mn.PerformClick();
                     else if (target is CheckBox cb) cb.Checked = !cb.Checked;
                     else if (target is RadioButton rb) rb.Checked = true;
                     break;
@@ -173,6 +176,16 @@ namespace AcadHost
                     break;
                 default: Say("[Dialog] unknown action " + verb); break;
             }
+        }
+
+        /// <summary>@file PATH: types PATH into an open/save file dialog's file name box and presses its OK button.</summary>
+        static void AnswerFileDialog(Form form, string path)
+        {
+            var name = AllControls(form).OfType<ComboBox>().FirstOrDefault(c => c.DropDownStyle == ComboBoxStyle.DropDown);
+            var ok = AllControls(form).OfType<Button>().FirstOrDefault(b => b.Text == "Open" || b.Text == "Save");
+            if (name == null || ok == null) { Say("[Dialog] " + form.Text + " is not a file dialog"); return; }
+            name.Text = System.IO.Path.GetFullPath(path);
+            ok.PerformClick();
         }
 
         static void SetChecked(object target, bool on)
