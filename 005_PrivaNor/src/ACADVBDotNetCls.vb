@@ -456,7 +456,7 @@ Public Class ACADVBDotNetCls
             If IsNothing(m_oAcadApp) Then
                 ' Attaches to a running AutoCAD session. A new instance is started only if this
                 ' throws.
-                m_oAcadApp = GetObject(, "Autocad.Application")
+                m_oAcadApp = Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication
 
             End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception

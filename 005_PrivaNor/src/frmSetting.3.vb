@@ -200,18 +200,18 @@ Partial Public Class frmSetting
 
     End Sub
 
-    Private Sub ToolStripMenuItem3_Click(sender As Object, e As EventArgs)
+    Private Sub ToolStripMenuItem3_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem3.Click
         _tabPageManager.ChangeTabPageVisible(0, True)
     End Sub
 
 
-    Private Sub CheckBox1_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub CheckBox1_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBox1.CheckedChanged
         'CheckBox1 Click
         INITIALFILENAME.CsvOutput = CheckBox1.Checked       'CSV出力フラグ
     End Sub
 
     '2022/01/26
-    Private Sub バージョン情報ToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub バージョン情報ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles バージョン情報ToolStripMenuItem.Click
 
         Dim frm As New frmVersion()
 
@@ -220,7 +220,7 @@ Partial Public Class frmSetting
 
     End Sub
 
-    Private Sub ヘルプ表示ToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ヘルプ表示ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ヘルプ表示ToolStripMenuItem.Click
 
         Dim p As New System.Diagnostics.ProcessStartInfo
         'プロセス起動を行うProcessオブジェクトを作成する
@@ -279,12 +279,12 @@ Partial Public Class frmSetting
 
     End Sub
 
-    Private Sub ZoomToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ZoomToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ZoomToolStripMenuItem.Click
 
     End Sub
 
 
-    Private Sub 選択表示ToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub 選択表示ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles 選択表示ToolStripMenuItem.Click
 
         ' SendStringToExecute only queues these commands. They run after control returns to
         ' AutoCAD, so after the zoom and the alert below.
@@ -329,7 +329,7 @@ Partial Public Class frmSetting
 
     End Sub
 
-    Private Sub 設計サーフェスzoomToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub 設計サーフェスzoomToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles 設計サーフェスzoomToolStripMenuItem.Click
 
         Dim SurfaceDataList As SURFACELISTINFO
         SurfaceDataList = DKanri.GetSurfaceData()
@@ -356,7 +356,7 @@ Partial Public Class frmSetting
         BasePt = Nothing
     End Sub
 
-    Private Sub イメージ出力ToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub イメージ出力ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles イメージ出力ToolStripMenuItem.Click
         Call OutputHeatMap()
     End Sub
 
@@ -366,7 +366,7 @@ Partial Public Class frmSetting
 
     End Sub
 
-    Private Sub btn_MakeCSV_Click(sender As Object, e As EventArgs)
+    Private Sub btn_MakeCSV_Click(sender As Object, e As EventArgs) Handles btn_MakeCSV.Click
         '　input:なし　return なし
         '　詳細　CSV出力
         'PointObjectをCSVファイルに出力する
