@@ -293,7 +293,7 @@ namespace AeccCustomDraw
 
                     // The view counts as handled for any recognised banner type, including bold
                     // styles that skip most of the geometry.
-                    bret = (nBannertype != BANNERTYPE.btNone);
+                    bret = (nBannertype != BANNERTYPE.btUnknown);
                     if (nBannertype == BANNERTYPE.btJH || nBannertype == BANNERTYPE.btMLIT)
                     {
                         // 보조 눈금 영역 (짧은 선)

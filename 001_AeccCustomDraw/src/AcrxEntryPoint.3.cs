@@ -3,7 +3,6 @@ using Autodesk.AutoCAD.ApplicationServices;
 using Autodesk.AutoCAD.Colors;
 using Autodesk.AutoCAD.Customization;
 using Autodesk.AutoCAD.DatabaseServices;
-using Autodesk.AutoCAD.DocSupport;
 using Autodesk.AutoCAD.GraphicsInterface;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AECC.Interop.Land;
@@ -17,16 +16,6 @@ namespace AeccCustomDraw
 {
     public partial class AcrxEntryPoint : DrawableOverrule
     {
-        private double bandx;
-
-        private double bandtxtheight;
-
-        private string bandName;
-
-        private string dbstrForm;
-
-        AeccDisplayOrientation viewMode;
-
         #region 绘制纪念式断链线型
 
         private static void drawjudansenkei(AeccDisplayOrientation viewMode, IAeccProfileView profileView, int nBandIndex,

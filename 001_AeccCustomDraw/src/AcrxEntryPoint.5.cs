@@ -1,7 +1,6 @@
 using System;
 using System.Windows.Forms;
 using System.IO;
-using Autodesk.AECC.Interop.UiLandStub;
 
 // Reactor
 using Autodesk.AutoCAD.Runtime;
@@ -23,13 +22,8 @@ using Autodesk.AutoCAD.ApplicationServices;
 namespace AeccCustomDraw
 {
     //首先实现一个自己的绘图对象类，该类必须继承自DrawableOverrule类。
-    public class AcrxEntryPoint : Autodesk.AutoCAD.GraphicsInterface.DrawableOverrule
+    public partial class AcrxEntryPoint : Autodesk.AutoCAD.GraphicsInterface.DrawableOverrule
     {
-        private double bandx;
-        private double bandtxtheight;
-        private string bandName;
-        private string dbstrForm;
-        private AeccDisplayOrientation viewMode;
 
         /// <summary>
         /// Draws the vertical-geometry band for one band of a profile view. It places a circle at

@@ -489,9 +489,8 @@ namespace AeccCustomDraw
         //-------切土高---------
         private static void drawkiridotaka(AeccDisplayOrientation viewMode, IAeccProfileView profileView, int nBandIndex, Point3d varOriginBand, string titletxt, bool Is2009, WorldDraw wd, AcrxEntryPoint acrxEntryPoint)
         {
-            // Draws only the frame and loads the band style. No ticks or values are drawn; the
-            // only lasting effect is writing the style's text height and format back to the shared
-            // fields.
+            // Draws the cut height band: at each station it shows ground elevation minus design
+            // elevation, but only where the ground is above the design.
             IAeccProfileView varPV = profileView;
             IAeccAlignment varAlign = varPV.Parent;
             IAeccStationEquations varAlignSes = varAlign.StationEquations;
@@ -549,6 +548,108 @@ namespace AeccCustomDraw
             acrxEntryPoint.getBandStyle(profileView, "profiledata", acrxEntryPoint.bandName, ref col, ref txth, ref txtf);
             acrxEntryPoint.bandtxtheight = txth;
             acrxEntryPoint.dbstrForm = txtf;
+
+            AeccProfiles profiles = varAlign.Profiles;
+
+            AeccProfileType fptype = fp.Type;
+            AeccProfileType epgptype = epgp.Type;
+            IAeccProfile ffgProfile;
+            IAeccProfile epgProfile;
+
+            // The profiles are assigned by type in either order. If the types don't form a
+            // finished/existing pair, the first profile is treated as design and the second as
+            // ground, without any type check.
+            if (fptype == AeccProfileType.aeccFinishedGround && epgptype == AeccProfileType.aeccExistingGround)
+            {
+                ffgProfile = fp;
+                epgProfile = epgp;
+            }
+            else if (epgptype == AeccProfileType.aeccFinishedGround && fptype == AeccProfileType.aeccExistingGround)
+            {
+                ffgProfile = epgp;
+                epgProfile = fp;
+            }
+            else
+            {
+
+                ffgProfile = fp;
+                epgProfile = epgp;
+            }
+
+            List<double> lsPoint = new List<double>();
+            List<double> lsPointHL = new List<double>();
+            List<STAPRO> lsSTAPRO = new List<STAPRO>();
+            acrxEntryPoint.getAllStation(profileView, fp, epgp, ref lsPoint, ref lsPointHL, ref lsSTAPRO);
+            double startSta1 = 0.0;
+            double endSta1 = 0.0;
+            double startSta2 = 0.0;
+            double endSta2 = 0.0;
+
+            startSta1 = ffgProfile.StartingStation;
+            endSta1 = ffgProfile.EndingStation;
+            startSta2 = epgProfile.StartingStation;
+            endSta2 = epgProfile.EndingStation;
+
+
+            for (int i = 0; i < lsSTAPRO.Count; i++)
+            {
+
+                double sta = lsSTAPRO[i].oldval;
+                if (sta >= sv && sta <= ev)
+                {
+                    string text;
+
+                    Point3d ed = new Point3d(sta - sv + orgBand.X, bandXHalf + orgBand.Y, 0.0);
+                    Point3d ec = new Point3d(sta - sv + orgBand.X, bandXHalf - acrxEntryPoint.bandtxtjiku + orgBand.Y, 0.0);
+
+                    Point3d sc = new Point3d(sta - sv + orgBand.X, 0.0 + orgBand.Y, 0.0);
+                    Point3d sd = new Point3d(sta - sv + orgBand.X, acrxEntryPoint.bandtxtjiku + orgBand.Y, 0.0);
+
+                    Line l1 = new Line(ed, ec);
+                    Line l2 = new Line(sc, sd);
+
+                    //----文字------
+
+                    Point3d pt = new Point3d(sta - sv + orgBand.X, bandXHalf / 2.0 + orgBand.Y, 0.0);
+
+                    // Text is written only where both profiles cover the station; ticks are still
+                    // drawn across the whole view range.
+                    if (sta >= startSta1 && sta <= endSta1 && sta >= startSta2 && sta <= endSta2)
+                    {
+                        double ev1 = 0.0;
+                        double ev2 = 0.0;
+                        ev1 = epgProfile.ElevationAt(sta);
+                        ev2 = ffgProfile.ElevationAt(sta);
+
+                        // Only positive differences are labelled: ground above design.
+                        if (ev1 - ev2 > 0)
+                        {
+                            MText mtxt = new MText();
+                            text = string.Format(acrxEntryPoint.dbstrForm, ev1 - ev2);
+                            mtxt.ColorIndex = col;
+                            mtxt.Contents = text;
+                            mtxt.Location = pt;
+                            mtxt.Rotation = Math.PI / 2.0;
+                            mtxt.TextHeight = acrxEntryPoint.bandtxtheight;
+                            mtxt.Attachment = AttachmentPoint.MiddleCenter;
+
+                            mtxt.Layer = strLayerName;
+                            wd.Geometry.Draw(mtxt);
+                        }
+                    }
+
+                    l1.Layer = strLayerName;
+                    l2.Layer = strLayerName;
+                    l1.ColorIndex = col;
+                    l2.ColorIndex = col;
+
+                    wd.Geometry.Draw(l1);
+                    wd.Geometry.Draw(l2);
+
+                }
+            }
+
+
 
         }
 

@@ -163,7 +163,7 @@ namespace AeccCustomDraw
 		}
 
 		//コマンドの終了時にコールされるイベント
-		private static void OnCommandEnded(System.Object sender, CommandEventArgs e)
+		public static void OnCommandEnded(System.Object sender, CommandEventArgs e)
 		{
 			// [EXPLODE]コマンド後に、容積計算図表の尺度を更新する。 //【20110104】
 			ExplodeCommandCheck();
@@ -296,12 +296,12 @@ namespace AeccCustomDraw
 			// release's COM server is not registered.
 			string progID_AeccUiApp = "AeccXUiLand.AeccApplication.13.5";
 
-			// GetActiveObject throws when no AutoCAD instance is registered as running. The
-			// exception is swallowed, so acadApp keeps whatever value it had before.
+			// The host's own ActiveX application object is read. Any exception is swallowed, so
+			// acadApp keeps whatever value it had before.
 			try
 			{
 				acadApp = (Autodesk.AutoCAD.Interop.IAcadApplication)
-							Marshal.GetActiveObject(progID_AutoCADApp);
+							Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication;
 			}
 			catch (System.Exception)
 			{

@@ -20,9 +20,12 @@ namespace AeccCustomDraw
             Application.DocumentManager.DocumentCreated += AcrxEntryPoint.OnCreated;
             Application.DocumentManager.DocumentToBeDestroyed += AcrxEntryPoint.OnDestroyed;
             // Documents already open before load raise no DocumentCreated, so their
-            // CommandWillStart handlers are attached here.
+            // CommandWillStart and CommandEnded handlers are attached here.
             foreach (Document doc in Application.DocumentManager)
+            {
                 doc.CommandWillStart += AcrxEntryPoint.CommandWillStart;
+                doc.CommandEnded += AcrxEntryPoint.OnCommandEnded;
+            }
 
             acrxEntryPoint.Start();
         }
@@ -31,7 +34,10 @@ namespace AeccCustomDraw
         {
             // Detach from every open document so no handler outlives the unload.
             foreach (Document doc in Application.DocumentManager)
+            {
                 doc.CommandWillStart -= AcrxEntryPoint.CommandWillStart;
+                doc.CommandEnded -= AcrxEntryPoint.OnCommandEnded;
+            }
 
             Application.DocumentManager.DocumentToBeDestroyed -= AcrxEntryPoint.OnDestroyed;
             Application.DocumentManager.DocumentCreated -= AcrxEntryPoint.OnCreated;

@@ -83,6 +83,10 @@ namespace Autodesk.AutoCAD.GraphicsInterface
         }
     }
 
+}
+
+namespace Autodesk.AutoCAD.DatabaseServices
+{
     public struct Extents2d
     {
         public Extents2d(double minX, double minY, double maxX, double maxY) { MinPoint = new Point2d(minX, minY); MaxPoint = new Point2d(maxX, maxY); }
@@ -90,6 +94,10 @@ namespace Autodesk.AutoCAD.GraphicsInterface
         public Point2d MinPoint { get; }
         public Point2d MaxPoint { get; }
     }
+}
+
+namespace Autodesk.AutoCAD.GraphicsInterface
+{
 
     public abstract class WorldDraw : RXObject
     {

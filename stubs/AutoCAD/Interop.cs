@@ -37,7 +37,7 @@ namespace Autodesk.AutoCAD.Interop
         string FullName { get; }
         string Path { get; }
         void SendCommand(string command);
-        object Database { get; }
+        Common.AcadDatabase Database { get; }
         AcadApplication Application { get; }
         void Regen(int which);
         AcadSummaryInfo SummaryInfo { get; }
@@ -100,7 +100,7 @@ namespace Autodesk.AutoCAD.Interop
             public string FullName => Document.Name;
             public string Path => System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(Document.Name));
             public void SendCommand(string command) => HostHooks.Execute(Document, command);
-            public object Database => Document.Database;
+            public Common.AcadDatabase Database => Document.Database;
             public AcadApplication Application => AcadStandIn.Application;
             public void Regen(int which) => Document.Editor.Regen();
             public AcadSummaryInfo SummaryInfo => new SummaryInfoStandIn(Document.Database);

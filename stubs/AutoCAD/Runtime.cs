@@ -86,6 +86,7 @@ namespace Autodesk.AutoCAD.Runtime
     public class RXObject : DisposableWrapper
     {
         public RXClass GetRXClass() => RXClass.GetClass(GetType());
+        public static RXClass GetClass(Type t) => RXClass.GetClass(t);
     }
 
     public class DisposableWrapper : MarshalByRefObject, IDisposable

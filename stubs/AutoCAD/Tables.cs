@@ -135,7 +135,20 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Point3d Target { get; set; }
         public Vector3d ViewDirection { get; set; } = Vector3d.ZAxis;
         public double ViewTwist { get; set; }
+        /// <summary>The orthographic view the direction looks along (none when oblique).</summary>
+        public OrthographicView ViewOrthographic
+        {
+            get
+            {
+                var d = ViewDirection;
+                if (d.X == 0 && d.Y == 0) return d.Z > 0 ? OrthographicView.TopView : d.Z < 0 ? OrthographicView.BottomView : OrthographicView.NonOrthoView;
+                if (d.Z == 0 && d.X == 0) return d.Y > 0 ? OrthographicView.BackView : OrthographicView.FrontView;
+                if (d.Z == 0 && d.Y == 0) return d.X > 0 ? OrthographicView.RightView : OrthographicView.LeftView;
+                return OrthographicView.NonOrthoView;
+            }
+        }
     }
+    public enum OrthographicView { NonOrthoView = 0, TopView = 1, BottomView = 2, FrontView = 3, BackView = 4, LeftView = 5, RightView = 6 }
     public class ViewTableRecord : AbstractViewTableRecord { }
 
     public enum LineWeight { ByLineWeightDefault = -3, ByBlock = -2, ByLayer = -1, LineWeight000 = 0, LineWeight005 = 5, LineWeight009 = 9, LineWeight013 = 13, LineWeight015 = 15, LineWeight018 = 18, LineWeight020 = 20, LineWeight025 = 25, LineWeight030 = 30, LineWeight035 = 35, LineWeight040 = 40, LineWeight050 = 50, LineWeight053 = 53, LineWeight060 = 60, LineWeight070 = 70, LineWeight080 = 80, LineWeight090 = 90, LineWeight100 = 100 }

@@ -28,5 +28,23 @@ namespace AeccCustomDraw.Common
         public static extern Autodesk.AutoCAD.Runtime.ErrorStatus FromAcDbTextStyle(IntPtr style, string styleName);
         private const string StyleNameStandard = "Standard";
 
+        /// <summary>
+        /// Extents of text at textHeight in the drawing's Standard text style. The graphics text
+        /// style is filled from the Standard text style record through the managed API.
+        /// </summary>
+        public static Extents2d FromAcDbTextStyleAndExtents(string text, double textHeight)
+        {
+            Autodesk.AutoCAD.GraphicsInterface.TextStyle style = new Autodesk.AutoCAD.GraphicsInterface.TextStyle();
+            Database db = HostApplicationServices.WorkingDatabase;
+            using (Transaction tr = db.TransactionManager.StartTransaction())
+            {
+                TextStyleTable table = (TextStyleTable)tr.GetObject(db.TextStyleTableId, OpenMode.ForRead);
+                if (table.Has(StyleNameStandard)) style.FromTextStyleTableRecord(table[StyleNameStandard]);
+                tr.Commit();
+            }
+            style.TextSize = textHeight;
+            return style.ExtentsBox(text, true, false, null);
+        }
+
     }
 }

@@ -10,7 +10,7 @@ namespace AeccCustomDraw.Logic
     /// HatchType selects the fill: 0 fills the right half, 2 the left half and 1 the whole circle.
     /// Any other value draws only the leader and the text.
     /// </summary>
-    internal class CircleLeaderMark
+    internal class CGPCirLineHM
     {
         public double Radius;
         public string TextString;
@@ -25,7 +25,7 @@ namespace AeccCustomDraw.Logic
         /// space record of the working database.
         /// </summary>
         public BlockTableRecord BlockTableRecord;
-        public CircleLeaderMark()
+        public CGPCirLineHM()
         {
             TextString = string.Empty;
             Radius = 0;
@@ -36,7 +36,7 @@ namespace AeccCustomDraw.Logic
             // Colour index 256 means ByLayer.
             Color = 256;
         }
-        ~CircleLeaderMark()
+        ~CGPCirLineHM()
         {
 
         }

@@ -1,0 +1,15 @@
+// The namespaces AcrxEntryPoint.11.cs imports; no member of theirs is used.
+namespace AeccCustomDraw.DataIo.SettingsIO
+{
+    internal static class SettingsIO { }
+}
+
+namespace AeccCustomDraw.Common.CADAPI
+{
+    internal static class CADAPI { }
+}
+
+namespace AeccCustomDraw.Common.CivilAPI
+{
+    internal static class CivilAPI { }
+}

@@ -1,0 +1,141 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Text;
+using System.Windows.Forms;
+using AcadHost;
+using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.AutoCAD.Geometry;
+using DMOut;
+
+namespace DMOut.Tests
+{
+    public class DMOutTests
+    {
+        static readonly Encoding Sjis = Encoding.GetEncoding("Shift_JIS");
+        const BindingFlags Any = BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public;
+
+        /// <summary>A drawing with the frame properties 009 writes and a line, a circle and a text on DM layers.</summary>
+        static StringWriter NewDrawing()
+        {
+            var output = new StringWriter();
+            var db = new Host(new PeekableReader(new string[0]), output).NewDocument().Database;
+            string[] keys = { "図郭識別番号", "図郭名称", "地図情報レベル", "タイトル名", "修正回数", "バージョン", "左下座標", "右上座標", "座標値の単位",
+                "作成年月", "現地調査年月", "撮影コース数", "撮影コースレコード数", "入力機器名", "公共測量承認番号", "測地成果識別コード", "図郭識別コード",
+                "変換手法識別コード", "作業機関名", "端数左下", "端数右上" };
+            string[] vals = { "09KE3521", "例示町", "500", "題名", "0", "1", " -45300 -16000", " -45000 -15600", "1",
+                "2612", "2611", "0", "0", "TS", "R8-1", "2", "9", "0", "例示測量", "05000250", "00000000" };
+            for (int i = 0; i < keys.Length; i++) db.SummaryInfo.Custom.Add(new KeyValuePair<string, string>(keys[i], vals[i]));
+            using (var tr = db.TransactionManager.StartTransaction())
+            {
+                var ms = (BlockTableRecord)tr.GetObject(db.CurrentSpaceId, OpenMode.ForWrite);
+                var lt = (LayerTable)tr.GetObject(db.LayerTableId, OpenMode.ForWrite);
+                foreach (var name in new[] { "2101020", "4211030", "8101020" })
+                {
+                    var l = new LayerTableRecord { Name = name }; lt.Add(l); tr.AddNewlyCreatedDBObject(l, true);
+                }
+                Entity[] ents =
+                {
+                    new Line(new Point3d(-15950, -45250, 0), new Point3d(-15700, -45250, 0)) { Layer = "2101020" },
+                    new Circle(new Point3d(-15850, -45150, 0), Vector3d.ZAxis, 0.75) { Layer = "4211030" },
+                    new DBText { Position = new Point3d(-15860, -45240, 0), Height = 3.0, TextString = "例示町一丁目", Layer = "8101020" },
+                    new Line(new Point3d(0, 0, 0), new Point3d(1, 1, 0)) { Layer = "0" },
+                };
+                foreach (var e in ents) { ms.AppendEntity(e); tr.AddNewlyCreatedDBObject(e, true); }
+                tr.Commit();
+            }
+            return output;
+        }
+
+        static FrmPara OpenForm(string file)
+        {
+            var form = new FrmPara();
+            typeof(FrmPara).GetMethod("FrmPara_Load", Any).Invoke(form, new object[] { form, EventArgs.Empty });
+            Box(form, "txtFileName").Text = file;
+            return form;
+        }
+        static TextBox Box(Form f, string name) => (TextBox)typeof(FrmPara).GetField(name, Any).GetValue(f);
+        static void ClickOK(Form f) => typeof(FrmPara).GetMethod("btnOK_Click", Any).Invoke(f, new object[] { f, EventArgs.Empty });
+        static string Cut(byte[] rec, int col, int len) => Sjis.GetString(rec, col - 1, len);
+
+        [Fact]
+        public void OkWritesFrameHeaderAndOneRecordPerEntity()
+        {
+            var output = NewDrawing();
+            string file = Path.Combine(Path.GetTempPath(), "dmout_test_ok.dm");
+            File.Delete(file);
+            var form = OpenForm(file);
+            Assert.Equal("例示町", Box(form, "txtFrmName").Text);
+            ClickOK(form);
+            Assert.Equal(DialogResult.OK, form.DialogResult);
+            Assert.Contains("(3要素)", output.ToString());
+
+            var text = File.ReadAllText(file, Sjis);
+            Assert.EndsWith("\r\n", text);
+            var recs = text.Substring(0, text.Length - 2).Split(new[] { "\r\n" }, StringSplitOptions.None).Select(Sjis.GetBytes).ToList();
+            Assert.All(recs, r => Assert.Equal(84, r.Length));
+            Assert.Equal("M 09KE3521例示町", Cut(recs[0], 1, 16));
+            Assert.Equal("  500", Cut(recs[0], 31, 5));
+            Assert.Equal(" -45300 -16000 -45000 -15600", Cut(recs[1], 1, 28));
+            Assert.Equal("     3", Cut(recs[1], 32, 6));
+            Assert.Equal("  1", Cut(recs[1], 45, 3));
+            Assert.Equal("05000250", Cut(recs[4], 41, 8));
+
+            // Group 21: the line (E2, no table entry), X north / Y east in mm from the frame origin (-45299.5, -15999.75).
+            Assert.Equal("H 21  ", Cut(recs[6], 1, 6));
+            Assert.Equal("    1    0    0    1", Cut(recs[6], 19, 20));
+            Assert.Equal("E22101", Cut(recs[7], 1, 6));
+            Assert.Equal(" 22", Cut(recs[7], 19, 3));
+            Assert.Equal("   2   1", Cut(recs[7], 28, 8));
+            Assert.Equal("  49500  49750  49500 299750", Cut(recs[8], 1, 28));
+            // Group 42: the circle as three points on it.
+            Assert.Equal("H 42  ", Cut(recs[9], 1, 6));
+            Assert.Equal("E34211", Cut(recs[10], 1, 6));
+            var c = Enumerable.Range(0, 3).Select(i => new Point2d(int.Parse(Cut(recs[11], 8 + 14 * i, 7)) / 1000.0 - 15999.75, int.Parse(Cut(recs[11], 1 + 14 * i, 7)) / 1000.0 - 45299.5));
+            Assert.All(c, p => Assert.Equal(0.75, p.GetDistanceTo(new Point2d(-15850, -45150)), 2));
+            // Group 81: the text, its insert point, size 3.0 as 30 and the string from column 21.
+            Assert.Equal("E78101", Cut(recs[13], 1, 6));
+            Assert.Equal("   6   1  59500 139750", Cut(recs[13], 28, 22));
+            Assert.Equal("0      0   30", Cut(recs[14], 1, 13));
+            Assert.Equal("例示町一丁目", Cut(recs[14], 21, 12));
+            Assert.Equal(15, recs.Count);
+        }
+
+        [Fact]
+        public void FieldOverItsByteWidthIsRefused()
+        {
+            NewDrawing();
+            string file = Path.Combine(Path.GetTempPath(), "dmout_test_refused.dm");
+            File.Delete(file);
+            var form = OpenForm(file);
+            var name = Box(form, "txtFrmName");
+            name.Text = "一二三四五六七八九十一";  // 22 bytes in a 20-byte field
+            ClickOK(form);
+            Assert.False(File.Exists(file));
+            Assert.Equal("図郭名称は20バイト以内で入力してください。", ((Label)typeof(FrmPara).GetField("lblMsg", Any).GetValue(form)).Text);
+
+            // Typing: a double-byte character that would pass the width is dropped, a control character is not.
+            name.Text = "一二三四五六七八九十";
+            var onChar = name.GetType().GetMethod("OnChar", Any);
+            var key = new KeyPressEventArgs('一');
+            onChar.Invoke(name, new object[] { key });
+            Assert.True(key.Handled);
+            key = new KeyPressEventArgs('\b');
+            onChar.Invoke(name, new object[] { key });
+            Assert.False(key.Handled);
+        }
+
+        [Fact]
+        public void DmtestPrintsItsLine()
+        {
+            var output = new StringWriter();
+            var host = new Host(new PeekableReader(new string[0]), output);
+            host.NewDocument();
+            host.Load(typeof(FrmPara).Assembly);
+            host.RunLine("dmtest");
+            Assert.Contains("** DMTEST **", output.ToString());
+        }
+    }
+}
