@@ -19,7 +19,7 @@ namespace Autodesk.Civil.DatabaseServices
     /// <summary>A PVI as the drawing file holds it. Curve: None, Parabola (CurveLength), Circular (Radius),
     /// Asymmetric (Length1 before and Length2 after the PVI).</summary>
     [JsonObject(MemberSerialization.OptIn)]
-    public class ProfilePVI
+    public partial class ProfilePVI
     {
         [JsonProperty] public double Station { get; set; }
         [JsonProperty] public double Elevation { get; set; }
@@ -106,13 +106,13 @@ namespace Autodesk.Civil.DatabaseServices
         string Autodesk.AECC.Interop.Base.IAeccBaseObject.Handle => Handle.ToString();
         AeccProfileType IAeccProfile.Type => ProfileType == ProfileType.EG ? AeccProfileType.aeccExistingGround : AeccProfileType.aeccFinishedGround;
         bool IAeccProfile.Visible => Visible;
-        IAeccProfilePVIs IAeccProfile.PVIs => new PVIs(this);
+        IAeccProfilePVIs IAeccProfile.PVIs => new PVIItems(this);
         IAeccProfileStyle IAeccProfile.Style => StyleId.IsValid ? StyleId.GetObject(OpenMode.ForRead) as IAeccProfileStyle : null;
 
-        class PVIs : IAeccProfilePVIs
+        class PVIItems : IAeccProfilePVIs
         {
             readonly Profile p;
-            public PVIs(Profile p) { this.p = p; }
+            public PVIItems(Profile p) { this.p = p; }
             public int Count => p.PVIList.Count;
             public IAeccProfilePVI Item(int index)
             {
