@@ -825,7 +825,8 @@ Public Class CdmlUtil
     Public Shared Function AddODRecord(ByVal id As ObjectId, ByRef CElemRec As CInfo.ElemRec, ByVal acTrans As Autodesk.AutoCAD.DatabaseServices.Transaction, ByVal OptODF As Boolean) As Boolean
         If OptODF Then
             Dim records As MAP.Records = Table.GetObjectTableRecords(Convert.ToUInt32(0), id, MAP.Constants.OpenMode.OpenForWrite, False)
-            Dim record As MAP.Record = records.Item(0)
+            ' A new entity has no record yet, so nothing is taken from records here.
+            Dim record As MAP.Record = Nothing
             Try
                 Dim obj As DBObject = acTrans.GetObject(id, OpenMode.ForWrite)
                 ' レコードを生成（フィールド数はあらかじめ分かっている）
@@ -864,7 +865,7 @@ Public Class CdmlUtil
             Finally
                 ' record now holds the record built above, so this disposes it together with the
                 ' fetched collection.
-                record.Dispose()
+                If record IsNot Nothing Then record.Dispose()
                 records.Dispose()
             End Try
         End If

@@ -1,7 +1,7 @@
 // Dialogs of the host stand-in: real WinForms windows. While a modal dialog (or a message box) is open,
 // input lines starting with "@" act on it; any other line, or the end of input, cancels it.
 //   @set NAME=VALUE   text, combo, numeric, check or radio value of the control NAME
-//   @check NAME / @uncheck NAME, @select NAME=INDEX, @tab NAME=INDEX
+//   @check NAME / @uncheck NAME, @select NAME=INDEX, @tab NAME=INDEX, @check TREE=0/2 (a tree node by index path)
 //   @click NAME       a button or menu item;  @show  prints the controls;  @close  closes the form
 //   @file PATH        answers an open/save file dialog with PATH
 //   @msgbox ANSWER    answers a message box (OK, Cancel, Yes, No, Abort, Retry, Ignore); unanswered ones get their first button
@@ -114,7 +114,9 @@ namespace AcadHost
                 if (item != null) return item;
             }
             var field = form.GetType().GetField(name, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.IgnoreCase);
-            return field?.GetValue(form);
+            if (field != null) return field.GetValue(form);
+            // VB WithEvents controls are properties.
+            return form.GetType().GetProperty(name, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.IgnoreCase)?.GetValue(form);
         }
         static IEnumerable<ToolStripItem> Items(ToolStripItemCollection items)
         {
@@ -150,8 +152,8 @@ namespace AcadHost
                     else if (target is CheckBox cb) cb.Checked = !cb.Checked;
                     else if (target is RadioButton rb) rb.Checked = true;
                     break;
-                case "check": SetChecked(target, true); break;
-                case "uncheck": SetChecked(target, false); break;
+                case "check": SetChecked(target, true, value); break;
+                case "uncheck": SetChecked(target, false, value); break;
                 case "select":
                 case "tab":
                     int idx = int.Parse(value);
@@ -188,12 +190,18 @@ namespace AcadHost
             ok.PerformClick();
         }
 
-        static void SetChecked(object target, bool on)
+        static void SetChecked(object target, bool on, string value = null)
         {
             if (target is CheckBox cb) cb.Checked = on;
             else if (target is RadioButton rb) rb.Checked = on;
             else if (target is ToolStripMenuItem mi) mi.Checked = on;
         }
+            else if (target is TreeView tv)
+            {
+                var nodes = tv.Nodes; TreeNode node = null;
+                foreach (var i in (value ?? "0").Split('/')) { int k = int.Parse(i); node = k < nodes.Count ? nodes[k] : null; if (node == null) break; nodes = node.Nodes; }
+                if (node == null) Say("[Dialog] no tree node " + value); else node.Checked = on;
+            }
 
         /// <summary>Prints a form's controls: name, kind and text or value.</summary>
         public static void Show(Form form)

@@ -197,7 +197,7 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
             ["ACADVER"] = "24.2s (LMS Tech)", ["PRODUCT"] = "AutoCAD", ["LOCALE"] = "JPN", ["DIMSCALE"] = 1.0, ["LUNITS"] = 2, ["LUPREC"] = 4,
             ["FILEDIA"] = 1, ["CMDECHO"] = 1, ["OSMODE"] = 0, ["PICKFIRST"] = 1, ["TILEMODE"] = 1, ["CTAB"] = "Model", ["DWGPREFIX"] = "", ["DWGNAME"] = "Drawing1.dwg",
             ["TEXTSIZE"] = 2.5, ["INSUNITS"] = 6, ["VIEWDIR"] = new Geometry.Point3d(0, 0, 1), ["TEMPPREFIX"] = System.IO.Path.GetTempPath(), ["MYDOCUMENTSPREFIX"] = System.IO.Path.GetTempPath(),
-            ["ROAMABLEROOTPREFIX"] = System.IO.Path.GetTempPath(), ["LOCALROOTPREFIX"] = System.IO.Path.GetTempPath(), ["SDI"] = 0, ["NOMUTT"] = 0, ["EXPERT"] = 0, ["PDMODE"] = 0, ["PDSIZE"] = 0.0,
+            ["ROAMABLEROOTPREFIX"] = System.IO.Path.GetTempPath(), ["LOCALROOTPREFIX"] = System.IO.Path.GetTempPath(), ["SDI"] = 0, ["NOMUTT"] = 0, ["EXPERT"] = 0, ["PDMODE"] = 0, ["PDSIZE"] = 0.0, ["CVPORT"] = 2,
         };
         public static object GetSystemVariable(string name)
         {

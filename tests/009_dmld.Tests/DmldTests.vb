@@ -38,7 +38,10 @@ Public Class DmldTests
     <Fact>
     Public Sub LoadDrawsEachClassOnItsCodeLayerAndStoresTheFrameProperties()
         Dim host As New Host(New PeekableReader({"@file " & Sample}), New StringWriter())
-        Dim frm As frmDmTree = OpenSample(host, Sub(o) o.MapSym = COptionDm.eMapSymbole.Circle)
+        Dim frm As frmDmTree = OpenSample(host, Sub(o)
+                                                    o.MapSym = COptionDm.eMapSymbole.Circle
+                                                    o.ShowOdFlag = True
+                                                End Sub)
         CType(Member(frm, "TrView"), TreeView).Nodes(0).Checked = True
         Handler(frm, "btn読込_Click")
         frm.Close()
@@ -60,6 +63,8 @@ Public Class DmldTests
         Assert.Equal("2211010", arc.Layer)
         Near(2200, 1150, arc.Center)
         Assert.Equal(Math.PI, arc.TotalAngle, 6)
+        Dim od As Autodesk.Gis.Map.ObjectData.Table = Autodesk.Gis.Map.HostMapApplicationServices.Application.ActiveProject.ODTables("DMODTable")
+        Assert.Equal("E4", od.GetObjectTableRecords(0, arc.ObjectId, Autodesk.Gis.Map.ObjectData.Constants.OpenMode.OpenForRead, False)(0)(0).StrValue)
         ' No block 730100 in the drawing, so the symbol falls back to a circle of half the text size.
         Dim symbol As Circle = ents.OfType(Of Circle)().Single(Function(c) c.Layer = "7301010")
         Near(2300, 1200, symbol.Center)
