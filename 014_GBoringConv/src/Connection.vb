@@ -307,7 +307,7 @@ Public Module Connection
         For i As Integer = 0 To layers.GetCount() - 1
             ' A match needs both the group name and the layer name. A layer with the same name in
             ' another group does not count.
-            If (layers(i).GetGroup().Name = groupName AndAlso layers(i).Name = layerName) Then
+            If (layers(i).GetGroup() IsNot Nothing AndAlso layers(i).GetGroup().Name = groupName AndAlso layers(i).Name = layerName) Then
                 bAlreadyExist = True
             End If
         Next

@@ -139,7 +139,7 @@ Public Class Dialog1
             For Each mString In SDFList
                 ' For example, "C:\db\FDO_3.sdf" gives "FDO_3.sdf", while the tooltip keeps the
                 ' full path.
-                SdfFileName(irow) = mString.Remove(0, mString.LastIndexOf("\") + 1)
+                SdfFileName(irow) = mString.Remove(0, mString.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
                 DataGridView1.Rows(irow).Cells(0).Value = SdfFileName(irow)
                 DataGridView1.Rows(irow).Cells(0).ToolTipText = mString
                 DataGridView1.Rows(irow).Cells(0).Selected = True
@@ -735,10 +735,10 @@ Public Class Dialog1
 
                     ' Column 3 holds a folder ending in "\" (see Button_Add), which the plain
                     ' concatenation relies on.
-                    If System.IO.File.Exists(DataGridView2.Rows(SheetNo).Cells(3).Value + XmlBoringFile) Then
+                    If System.IO.File.Exists(Set_BaseMap.LocalPath(DataGridView2.Rows(SheetNo).Cells(3).Value, XmlBoringFile)) Then
 
-                        reader = XnlCreate(DataGridView2.Rows(SheetNo).Cells(3).Value + XmlBoringFile)
-                        XmlIndexRead(DataGridView2.Rows(SheetNo).Cells(3).Value + XmlIndexFile)
+                        reader = XnlCreate(Set_BaseMap.LocalPath(DataGridView2.Rows(SheetNo).Cells(3).Value, XmlBoringFile))
+                        XmlIndexRead(Set_BaseMap.LocalPath(DataGridView2.Rows(SheetNo).Cells(3).Value, XmlIndexFile))
                         ' XmlIndexRead fills the index values first. The ID and 業務略称 are then
                         ' replaced with IdNo and the grid's editable 略称 cell.
                         ElemName2(0, 2) = Format(IdNo)
@@ -748,14 +748,14 @@ Public Class Dialog1
                         ' index 0.
                         ReDim COREPIC(-1)
                         If DataGridView2.Rows(SheetNo).Cells(2).Value = "1/1" Then
-                            XmlPicRead(DataGridView2.Rows(SheetNo).Cells(3).Value + XmlPicFile) 'コア写真枚数取得
+                            XmlPicRead(Set_BaseMap.LocalPath(DataGridView2.Rows(SheetNo).Cells(3).Value, XmlPicFile)) 'コア写真枚数取得
                         Else
                             Dim aryPath As String = ""
 
                             ' For a multi-media row, core photos from every multi-media row's
                             ' folder are counted together.
                             For iMode = 0 To vArray2.Count - 1
-                                aryPath = aryPath & DataGridView2.Rows(vArray2(iMode)).Cells(3).Value + XmlPicFile & ","
+                                aryPath = aryPath & Set_BaseMap.LocalPath(DataGridView2.Rows(vArray2(iMode)).Cells(3).Value, XmlPicFile) & ","
                             Next
                             If aryPath.EndsWith(",") = True Then
                                 aryPath = aryPath.Remove(aryPath.Length - 1)
@@ -1011,8 +1011,8 @@ Public Class Dialog1
                 Dim fName As String
 
                 'SDFファイル名からcfnameを生成する
-                fPath = sdfFilePath.Remove(sdfFilePath.LastIndexOf("\") + 1)
-                fName = sdfFilePath.Remove(0, sdfFilePath.LastIndexOf("\") + 1)
+                fPath = sdfFilePath.Remove(sdfFilePath.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
+                fName = sdfFilePath.Remove(0, sdfFilePath.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
                 ' CFName is the file name without extension. For example, "FDO_2.sdf" gives
                 ' "FDO_2", which also names the support-path files deleted below.
                 Connection.CFName = fName.Remove(fName.LastIndexOf("."))
@@ -1070,7 +1070,7 @@ Public Class Dialog1
             Dim FileName As String
 
             If SDFList.Count > 0 Then
-                sInitialDirectory = SDFList.Item(0).Remove(SDFList.Item(0).LastIndexOf("\"))
+                sInitialDirectory = SDFList.Item(0).Remove(SDFList.Item(0).LastIndexOf(IO.Path.DirectorySeparatorChar))
             End If
 
             For iMode = 0 To DataGridView1.RowCount - 1
@@ -1138,7 +1138,7 @@ Public Class Dialog1
                 .FileName = "INDEX_D.XML"
                 If .ShowDialog() = Windows.Forms.DialogResult.Cancel Then Exit Sub
                 ' Keeps the trailing "\". For example, "D:\disk1\INDEX_D.XML" gives "D:\disk1\".
-                IndexPath = .FileName.Remove(.FileName.LastIndexOf("\") + 1)
+                IndexPath = .FileName.Remove(.FileName.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
                 XmlFilePath = IndexPath
             End With
 
@@ -1149,7 +1149,7 @@ Public Class Dialog1
                 End If
             Next
 
-            XmlIndexRead(IndexPath + XmlIndexFile)
+            XmlIndexRead(Set_BaseMap.LocalPath(IndexPath, XmlIndexFile))
 
             ImpDat.SdfId = DataGridView1.CurrentRow.Index
             ImpDat.Name = ElemName2(1, 2)

@@ -56,7 +56,7 @@ Public Class ShowListForm
                     CurrentFile = ""
                     Dim i As Integer
                     For i = 0 To sBf.Length - 1
-                        CurrentFile = CurrentFile & sBf(i).Remove(sBf(i).LastIndexOf("\") + 1) & sFolder & "\" & "REPORT.XML,"
+                        CurrentFile = CurrentFile & Set_BaseMap.LocalPath(sBf(i).Remove(sBf(i).LastIndexOf(IO.Path.DirectorySeparatorChar) + 1), sFolder & "\" & "REPORT.XML") & ","
                     Next
                     If CurrentFile.EndsWith(",") Then
                         CurrentFile = CurrentFile.Remove(CurrentFile.Length - 1)
@@ -120,7 +120,7 @@ Public Class ShowListForm
         ' Column 0 holds the file name in every mode. It is resolved against everything up to the
         ' last backslash in CurrentFile.
         sFile = CStr(ListGridView.Rows.Item(e.RowIndex).Cells(0).Value)
-        Dim NewCurrentFile As String = CurrentFile.Remove(CurrentFile.LastIndexOf("\") + 1)
+        Dim NewCurrentFile As String = CurrentFile.Remove(CurrentFile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
         If sFile <> "" Then
             Set_BaseMap.DoChkFileExist(NewCurrentFile & sFile, True, True)
         End If

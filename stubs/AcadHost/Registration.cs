@@ -23,6 +23,8 @@ namespace AcadHost
                     k.SetValue("AcadLocation", location);
                     k.SetValue("ProductName", "Autodesk Civil 3D 2023");
                 }
+                // The user's support folder (under ROAMABLEROOTPREFIX), as the installation leaves it.
+                System.IO.Directory.CreateDirectory(System.IO.Path.Combine(System.IO.Path.GetTempPath(), "Support"));
             }
             catch (Exception ex) { Console.Error.WriteLine("registry: " + ex.Message); }
         }

@@ -39,6 +39,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public static void ShowModelessDialog(IWin32Window owner, Form form) => HostHooks.ShowModeless(form, owner);
         public static void ShowModelessDialog(IWin32Window owner, Form form, bool persistSizeAndPosition) => HostHooks.ShowModeless(form, owner);
         public static Window MainWindow { get; } = new Window();
+        public static void AddObjectContextMenuExtension(Runtime.RXClass rxClass, Windows.ContextMenuExtension menu) => Windows.ObjectContextMenus.Add(rxClass, menu);
+        public static void RemoveObjectContextMenuExtension(Runtime.RXClass rxClass, Windows.ContextMenuExtension menu) => Windows.ObjectContextMenus.Remove(rxClass, menu);
         public static void UpdateScreen() { }
         public static event EventHandler Idle { add => Core.Application.Idle += value; remove => Core.Application.Idle -= value; }
         public static event EventHandler QuitWillStart;
@@ -192,6 +194,7 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         /// <summary>The ActiveX application object (AcadApplication).</summary>
         public static object AcadApplication => Interop.AcadStandIn.Application;
         public static Version Version { get; } = new Version(24, 2);
+        public static Window MainWindow => ApplicationServices.Application.MainWindow;
         static readonly Dictionary<string, object> sysvars = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase)
         {
             ["ACADVER"] = "24.2s (LMS Tech)", ["PRODUCT"] = "AutoCAD", ["LOCALE"] = "JPN", ["DIMSCALE"] = 1.0, ["LUNITS"] = 2, ["LUPREC"] = 4,

@@ -224,6 +224,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
     }
     public class HostApplicationServicesCurrent
     {
+        /// <summary>The product's machine registry key (AutoCAD Civil 3D 2023, Japanese: R24.2, ACAD-6100:411).</summary>
+        public string MachineRegistryProductRootKey => @"SOFTWARE\Autodesk\AutoCAD\R24.2\ACAD-6100:411";
         public string FindFile(string fileName, Database db, FindFileHint hint) =>
             System.IO.File.Exists(fileName) ? fileName : throw new Runtime.Exception(ErrorStatus.KeyNotFound, fileName);
     }

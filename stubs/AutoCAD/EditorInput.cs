@@ -202,7 +202,7 @@ namespace Autodesk.AutoCAD.EditorInput
         }
     }
 
-    public class SelectedObject
+    public partial class SelectedObject
     {
         internal SelectedObject(ObjectId id) { ObjectId = id; }
         public ObjectId ObjectId { get; }

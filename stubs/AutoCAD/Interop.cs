@@ -20,6 +20,8 @@ namespace Autodesk.AutoCAD.Interop
         void ZoomExtents();
         void ZoomAll();
         void Update();
+        object ListArx();
+        void LoadArx(string name);
     }
 
     /// <summary>The application's ActiveX interface (the type the code declares the attached object as).</summary>
@@ -84,6 +86,10 @@ namespace Autodesk.AutoCAD.Interop
             public void ZoomExtents() { }
             public void ZoomAll() { }
             public void Update() { }
+            /// <summary>The ObjectARX modules loaded (by LoadArx), as an array of names.</summary>
+            readonly System.Collections.Generic.List<string> arx = new System.Collections.Generic.List<string>();
+            public object ListArx() => arx.ToArray();
+            public void LoadArx(string name) { if (!arx.Contains(name, StringComparer.OrdinalIgnoreCase)) arx.Add(name); }
         }
         class Docs : AcadDocuments
         {

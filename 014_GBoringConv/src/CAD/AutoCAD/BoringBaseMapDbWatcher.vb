@@ -99,7 +99,7 @@ Public Class BoringBaseMapDbWatcher
     End Sub
 
     Private Sub SendCommandCancelled(ByVal sender As Object, ByVal e As CommandEventArgs)
-        If _sCommand.Equals(e.GlobalCommandName) Then
+        If e.GlobalCommandName.Contains(Trim(_sCommand.Replace("_", ""))) Then
             ' Handlers are detached before the event is raised. A CommandEnded subscriber can then
             ' call SendStringToExecute again without its new handlers being removed afterwards.
             RemoveDocumentHandler(_acDocument)
@@ -111,9 +111,8 @@ Public Class BoringBaseMapDbWatcher
     End Sub
 
     Private Sub SendCommandEnded(ByVal sender As Object, ByVal e As CommandEventArgs)
-        ' The end test checks for a substring with underscores removed. For example, "_LINE" is
-        ' stored as "_LINE", and a global name containing "LINE" matches. Cancel and fail require
-        ' an exact match with the stored text.
+        ' The end, cancel and fail tests check for a substring with underscores removed. For
+        ' example, "_LINE" is stored as "_LINE", and a global name containing "LINE" matches.
         If e.GlobalCommandName.Contains(Trim(_sCommand.Replace("_", ""))) Then
             RemoveDocumentHandler(_acDocument)
             Stop_()
@@ -122,7 +121,7 @@ Public Class BoringBaseMapDbWatcher
     End Sub
 
     Private Sub SendCommandFailed(ByVal sender As Object, ByVal e As CommandEventArgs)
-        If _sCommand.Equals(e.GlobalCommandName) Then
+        If e.GlobalCommandName.Contains(Trim(_sCommand.Replace("_", ""))) Then
             RemoveDocumentHandler(_acDocument)
             Stop_()
             RaiseEvent CommandEnded(Me, New TelnenixCommandEventArgs(True, False, e.GlobalCommandName))
