@@ -12,7 +12,7 @@ using System.Linq;
 
 namespace AlignmentCalc._Commands
 {
-    class Primary
+    public class Primary
     {
         /// <summary>
         /// Slot 0 is the label and slot 1 is overwritten with the alignment name on each run.
@@ -54,9 +54,9 @@ namespace AlignmentCalc._Commands
 
                 _Utils.IO.SaveToExcel(
                     title: "線形主要点",
-                    entityInfo: EntityName,
-                    itemNames: ListItemName,
-                    items: mainPointList
+                    entityName: EntityName,
+                    header: ListItemName,
+                    body: mainPointList
                     );
 
                 // Commit comes after the spreadsheet is saved, so an exception during saving
