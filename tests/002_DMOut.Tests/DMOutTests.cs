@@ -18,7 +18,13 @@ namespace DMOut.Tests
         const BindingFlags Any = BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public;
 
         /// <summary>A drawing with the frame properties 009 writes and a line, a circle and a text on DM layers.</summary>
-        static StringWriter NewDrawing()
+        static StringWriter NewDrawing() => NewDrawing(
+            new Line(new Point3d(-15950, -45250, 0), new Point3d(-15700, -45250, 0)) { Layer = "2101020" },
+            new Circle(new Point3d(-15850, -45150, 0), Vector3d.ZAxis, 0.75) { Layer = "4211030" },
+            new DBText { Position = new Point3d(-15860, -45240, 0), Height = 3.0, TextString = "例示町一丁目", Layer = "8101020" },
+            new Line(new Point3d(0, 0, 0), new Point3d(1, 1, 0)) { Layer = "0" });
+
+        static StringWriter NewDrawing(params Entity[] ents)
         {
             var output = new StringWriter();
             var db = new Host(new PeekableReader(new string[0]), output).NewDocument().Database;
@@ -32,17 +38,10 @@ namespace DMOut.Tests
             {
                 var ms = (BlockTableRecord)tr.GetObject(db.CurrentSpaceId, OpenMode.ForWrite);
                 var lt = (LayerTable)tr.GetObject(db.LayerTableId, OpenMode.ForWrite);
-                foreach (var name in new[] { "2101020", "4211030", "8101020" })
+                foreach (var name in ents.Select(e => e.Layer).Distinct().Where(n => n != "0"))
                 {
                     var l = new LayerTableRecord { Name = name }; lt.Add(l); tr.AddNewlyCreatedDBObject(l, true);
                 }
-                Entity[] ents =
-                {
-                    new Line(new Point3d(-15950, -45250, 0), new Point3d(-15700, -45250, 0)) { Layer = "2101020" },
-                    new Circle(new Point3d(-15850, -45150, 0), Vector3d.ZAxis, 0.75) { Layer = "4211030" },
-                    new DBText { Position = new Point3d(-15860, -45240, 0), Height = 3.0, TextString = "例示町一丁目", Layer = "8101020" },
-                    new Line(new Point3d(0, 0, 0), new Point3d(1, 1, 0)) { Layer = "0" },
-                };
                 foreach (var e in ents) { ms.AppendEntity(e); tr.AddNewlyCreatedDBObject(e, true); }
                 tr.Commit();
             }
@@ -101,6 +100,33 @@ namespace DMOut.Tests
             Assert.Equal("0      0   30", Cut(recs[14], 1, 13));
             Assert.Equal("例示町一丁目", Cut(recs[14], 21, 12));
             Assert.Equal(15, recs.Count);
+        }
+
+        static List<byte[]> Export(string file)
+        {
+            File.Delete(file);
+            ClickOK(OpenForm(file));
+            var text = File.ReadAllText(file, Sjis);
+            return text.Substring(0, text.Length - 2).Split(new[] { "\r\n" }, StringSplitOptions.None).Select(Sjis.GetBytes).ToList();
+        }
+
+        [Fact]
+        public void RecordTypesFollowTheTablesAndLongArcsSplit()
+        {
+            NewDrawing(
+                new Polyline { Layer = "3001020", Closed = true },  // 300100 in SrfLinTbl: face E1
+                new BlockReference(new Point3d(-15890, -45192.75, 0), ObjectId.Null) { Layer = "3503000" },  // 350300 in PDTbl: point E5
+                new Arc(new Point3d(-15700, -45230, 0), 20, 0, 1.5 * Math.PI) { Layer = "2101020" });  // 270 degrees
+            var recs = Export(Path.Combine(Path.GetTempPath(), "dmout_test_types.dm"));
+            var elems = recs.Where(r => r[0] == (byte)'E').Select(r => Cut(r, 1, 2) + Cut(r, 28, 8)).ToList();
+            Assert.Equal(new[] { "E4   6   1", "E1   0   0", "E5   1   0" }, elems);
+            var sym = recs.Single(r => Cut(r, 1, 2) == "E5");
+            Assert.Equal(" 106750 109750", Cut(sym, 36, 14));
+            // 009 rebuilds an arc from each point triple and keeps the part of at most 180 degrees: two halves.
+            var arc = recs[recs.FindIndex(r => Cut(r, 1, 2) == "E4") + 1];
+            var pts = Enumerable.Range(0, 6).Select(i => new Point2d(int.Parse(Cut(arc, 8 + 14 * i, 7)) / 1000.0 - 15999.75, int.Parse(Cut(arc, 1 + 14 * i, 7)) / 1000.0 - 45299.5)).ToList();
+            Assert.Equal(pts[2], pts[3]);
+            Assert.Equal(-45230 + 20 * Math.Sin(0.75 * Math.PI), pts[2].Y, 2);
         }
 
         [Fact]
