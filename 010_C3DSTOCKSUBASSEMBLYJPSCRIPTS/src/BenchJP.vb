@@ -144,7 +144,7 @@ Public Class BenchJP
                 If Not oParamS Is Nothing Then oParamS.Access = CType(2, ParamAccessType)
 
                 oParamS = strings.Add("FillBenchSlope", c_sFillBenchSlopeDefault)
-                If Not oParamL Is Nothing Then oParamS.Access = CType(2, ParamAccessType)
+                If Not oParamS Is Nothing Then oParamS.Access = CType(2, ParamAccessType)
 
                 oParamS = strings.Add("CutBenchSlope", c_sCutBenchSlopeDefault)
                 If Not oParamS Is Nothing Then oParamS.Access = CType(2, ParamAccessType)
@@ -185,6 +185,93 @@ Public Class BenchJP
             Utilities.RecordError(corridorState, ex)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Reads the parameters, targets and origin, decides fill or cut from the ground at the origin, finds the
+    ''' right-of-way point on TargetHA and grades the side bench by bench. With UseRetainWall 1 and a slope that
+    ''' would run past the right-of-way, it leaves the slope to the retaining wall applied next, which draws it
+    ''' from the data published here. Layout mode draws the first fill slope and bench.
+    ''' </summary>
+    Protected Overrides Sub DrawImplement(ByVal corridorState As CorridorState)
+        MyBase.DrawImplement(corridorState)
+        Dim data As New BenchJPData
+        Try
+            data.oRwyState = corridorState
+            data.iParamsLong = corridorState.ParamsLong
+            data.iParamsDouble = corridorState.ParamsDouble
+            data.iParamsString = corridorState.ParamsString
+            data.iParamsBool = corridorState.ParamsBool
+            Try
+                data.nSide = corridorState.ParamsLong.Value("Side")
+            Catch ex As Exception
+                data.nSide = c_nSideDefault
+            End Try
+            data.bLookRight = (data.nSide <> 1)
+            data.dFlip = IIf(data.nSide = 1, -1, 1)
+            data.bNeedRetainingWall = False
+            data.Xrow = 0
+            data.Yrow = 0
+            Call BenchJP_GetInputParameters(data)
+            Call BenchJP_FillCodesFromTable(data.sPointCodesArray, data.sLinkCodesArray)
+
+            Call Utilities.GetAlignmentAndOrigin(corridorState, data.oAlignmentID, data.oOriginStart)
+            data.oOrigin.Station = data.oOriginStart.Station
+            data.oOrigin.Offset = data.oOriginStart.Offset
+            data.oOrigin.Elevation = data.oOriginStart.Elevation
+
+            If corridorState.Mode = CorridorMode.Layout Then
+                data.bFillSituation = True
+                data.nBenchCount = 0
+                Call AddSlopeAndBench(data)
+                Exit Sub
+            End If
+
+            Try
+                data.oTargetDTMID = corridorState.ParamsSurface.Value("TargetDTM")
+            Catch ex As Exception
+                data.oTargetDTMID = Autodesk.AutoCAD.DatabaseServices.ObjectId.Null
+            End Try
+            If data.oTargetDTMID.IsNull Then
+                Call Utilities.RecordWarning(corridorState, CorridorError.BenchDitchModifiableStockSubassembly_NoSURFACE, "TargetDTM", "BenchJP")
+                Exit Sub
+            End If
+            data.bFillSituation = GroundElevation(data, data.oOriginStart.Offset) < data.oOriginStart.Elevation
+
+            Dim oRowId As Autodesk.AutoCAD.DatabaseServices.ObjectId = Autodesk.AutoCAD.DatabaseServices.ObjectId.Null
+            Try
+                oRowId = corridorState.ParamsAlignment.Value("TargetHA")
+            Catch ex As Exception
+            End Try
+            Dim bRowFound As Boolean = False
+            If Not oRowId.IsNull Then
+                Dim dRowX As Double, dRowElev As Double
+                bRowFound = Utilities.CalcAlignmentOffsetToThisAlignment2(corridorState, data.oAlignmentID, data.oOriginStart.Station, New WidthOffsetTarget(oRowId), Utilities.GetSide(data.nSide), data.Xrow, dRowX, dRowElev) = -1.0
+                If bRowFound Then data.Yrow = BenchJpUtilities.GetOffSetPointY(data)
+            End If
+
+            Call BenchJpUtilities.AdjustHmax(data)
+            If bRowFound And data.bUseRetainWall = 1 Then
+                data.bNeedRetainingWall = BenchJpUtilities.GetSkipFlag(data)
+            End If
+            If Not data.bNeedRetainingWall Then
+                Call DoBenchJP(data)
+            End If
+            data.Publish()
+        Catch ex As Exception
+            Utilities.RecordError(corridorState, ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Elevation of the target surface at the origin's station and the given offset from the baseline.
+    ''' </summary>
+    Private Function GroundElevation(ByVal data As BenchJPData, ByVal dOffset As Double) As Double
+        Dim oSurface As Surface = data.oTargetDTMID.GetObject(Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead)
+        Dim oAlignment As Alignment = data.oAlignmentID.GetObject(Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead)
+        Dim x As Double, y As Double
+        oAlignment.PointLocation(data.oOriginStart.Station, dOffset, x, y)
+        Return oSurface.FindElevationAtXY(x, y)
+    End Function
 
     ''' <summary>
     ''' Reads every parameter into data, and any value that cannot be read falls back to its
@@ -505,7 +592,7 @@ Public Class BenchJP
 
                         'intersect with next slope
                         oDaylightLastBench = Nothing 'drop any previous value
-                        oDaylightLastBench = data.oRwyState.IntersectSurface(data.oTargetDTMID, data.oAlignmentID, oBenchStartTemp2, data.nSide, data.cFillSlope(data.nBenchCount + 1).dValue)
+                        oDaylightLastBench = data.oRwyState.IntersectSurface(data.oTargetDTMID, data.oAlignmentID, oBenchStartTemp2, data.nSide <> 1, data.cFillSlope(data.nBenchCount + 1).dValue)
 
                         If Not oDaylightLastBench Is Nothing Then
                             ' dDistance is the vertical gap from the bench end to where the next
@@ -553,7 +640,7 @@ Public Class BenchJP
                         oDaylightLastBench = Nothing
                         ' The cut daylight grade is passed negated, while the fill branch passes
                         ' its ratio as stored.
-                        oDaylightLastBench = data.oRwyState.IntersectSurface(data.oTargetDTMID, data.oAlignmentID, oBenchStartTemp2, data.nSide, -1 * data.cCutSlope(data.nBenchCount + 1).dValue)
+                        oDaylightLastBench = data.oRwyState.IntersectSurface(data.oTargetDTMID, data.oAlignmentID, oBenchStartTemp2, data.nSide <> 1, -1 * data.cCutSlope(data.nBenchCount + 1).dValue)
 
                         If Not oDaylightLastBench Is Nothing Then
                             dDistance = Abs(oDaylightLastBench.Elevation - oBenchStartTemp2.Elevation)

@@ -295,8 +295,8 @@ Public Class BenchJpUtilities
         oPoint1Mem.Station = data.oRwyState.CurrentStation
         oPoint1Mem.Offset = data.oRwyState.CurrentOffset
         oPoint1Mem.Elevation = data.oRwyState.CurrentElevation
-        ' Falling out of the loop after nFillMaxBenchs benches returns the default False.
-        Do While iBenchNo <= data.nFillMaxBenchs
+        ' Falling out of the loop after the side's maximum benches returns the default False.
+        Do While iBenchNo <= IIf(data.bFillSituation, data.nFillMaxBenchs, data.nCutMaxBenchs)
             If data.bFillSituation = True Then
                 data.dSlope = data.cFillSlope(iBenchNo).dvalue
                 data.dSlope = 1 / data.dSlope * -1
@@ -537,7 +537,7 @@ Public Class BenchJpUtilities
     Public Shared Function AddLink(ByRef oLinks As Autodesk.Civil.DatabaseServices.LinkCollection, _
                                     ByVal sPoint As Autodesk.Civil.DatabaseServices.Point, _
                                     ByVal ePoint As Autodesk.Civil.DatabaseServices.Point, _
-                                    ByVal sCode1 As String, _
+                                    Optional ByVal sCode1 As String = "", _
                                     Optional ByVal sCode2 As String = "", _
                                     Optional ByVal sCode3 As String = "", _
                                     Optional ByVal sCode4 As String = "") As Autodesk.Civil.DatabaseServices.Link

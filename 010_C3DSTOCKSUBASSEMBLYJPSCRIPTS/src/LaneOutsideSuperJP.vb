@@ -236,7 +236,7 @@ epa:
                             Dim oTransMan As TransactionManager = Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.WorkingDatabase.TransactionManager
                             Dim oProfile As Profile = oTransMan.GetObject(surProfId, OpenMode.ForRead, False, False)
                             Dim alignmentId1 As ObjectId = oProfile.AlignmentId
-                            Dim oAlignment1 As Autodesk.AECC.Interop.Land.AeccAlignment = oTransMan.GetObject(alignmentId1, OpenMode.ForRead, False, False)
+                            Dim oAlignment1 As Autodesk.AECC.Interop.Land.AeccAlignment = CObj(oTransMan.GetObject(alignmentId1, OpenMode.ForRead, False, False))
                             Dim dProfileOffset As Double
                             Dim dProfileStation As Double
                             Utilities.DistanceToAlignment(oPointMem.Station, alignmentId, oAlignment1, dProfileOffset, dProfileStation) ' Range issue for offset

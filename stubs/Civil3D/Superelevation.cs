@@ -37,7 +37,7 @@ namespace Autodesk.Civil.DatabaseServices
         [JsonProperty] public string Name { get; set; } = "";
         [JsonProperty("CriticalStations")] internal List<SuperelevationCriticalStation> stations = new List<SuperelevationCriticalStation>();
         /// <summary>The curve's critical stations in ascending station.</summary>
-        public IEnumerable<SuperelevationCriticalStation> CriticalStations => stations.OrderBy(s => s.Station).ToList();
+        [JsonIgnore] public IEnumerable<SuperelevationCriticalStation> CriticalStations => stations.OrderBy(s => s.Station).ToList();
     }
 
     public class SuperelevationCriticalStation
