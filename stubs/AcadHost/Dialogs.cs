@@ -33,6 +33,7 @@ namespace AcadHost
             EnsureDriver();
             Say("[Dialog] " + form.Text + " (" + form.Name + ") opened");
             var r = form.ShowDialog();
+            form.Shown += (s, e) => RaiseActivated(form);
             Say("[Dialog] " + form.Text + " closed: " + r);
             return r;
         }
@@ -46,6 +47,10 @@ namespace AcadHost
         }
 
         /// <summary>The form that "@" lines address: a message box, the top modal form, else the last open form.</summary>
+        /// <summary>A shown dialog gets the focus, as under a window manager (Xvfb has none, so Mono raises no Activated).</summary>
+        static void RaiseActivated(Form form) =>
+            typeof(Form).GetMethod("OnActivated", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(form, new object[] { EventArgs.Empty });
+
         public static Form Target(bool modalOnly)
         {
             var forms = Application.OpenForms.Cast<Form>().Where(f => f.Visible).ToList();

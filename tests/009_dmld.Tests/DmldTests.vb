@@ -98,6 +98,20 @@ Public Class DmldTests
     End Sub
 
     <Fact>
+    Public Sub LayerPicksMadeIn画層オプションAreUsedByTheLoad()
+        ' 道路 (row 1) goes to layer "0" under 画層設定一覧に従う; the other classes keep their "dm" names.
+        Dim host As New Host(New PeekableReader({"@file " & Sample, "@select ListView1=1", "@set cmbLayList=0", "@click rgpLayerList", "@close"}), New StringWriter())
+        Dim frm As frmDmTree = OpenSample(host, Sub(o) o.MapSym = COptionDm.eMapSymbole.NoSymbol)
+        Handler(frm, "MenuItem6_Click")
+        CType(Member(frm, "TrView"), TreeView).Nodes(0).Checked = True
+        Handler(frm, "btn読込_Click")
+        frm.Close()
+        Dim ents As List(Of Entity) = host.Document.Database.AllObjects.OfType(Of Entity)().ToList()
+        Assert.Equal("0", ents.OfType(Of Polyline)().Single(Function(p) p.NumberOfVertices = 3).Layer)
+        Assert.Equal("dm道路施設", ents.OfType(Of Arc)().Single().Layer)
+    End Sub
+
+    <Fact>
     Public Sub ThreePointArcsThroughTheMinusXDirectionKeepTheirHalfTurn()
         Dim host As New Host(New PeekableReader(New String() {}), New StringWriter())
         host.NewDocument()
