@@ -107,7 +107,7 @@ namespace Autodesk.AECC.Interop.Land
                 if (interval <= 0 || (type != AeccStationType.aeccAll && type != t)) continue;
                 for (int k = 0; k + 1 < bounds.Count; k++)
                 {
-                    double r0 = bounds[k], r1 = bounds[k + 1], s0 = ShownStation(a, r0 + 1e-9);
+                    double r0 = bounds[k], r1 = bounds[k + 1], s0 = k == 0 ? r0 : eqs[k - 1].StationAhead;
                     int dir = k > 0 && eqs[k - 1].EquationType == Autodesk.Civil.StationEquationType.Decreasing ? -1 : 1;
                     double first = dir > 0 ? Math.Ceiling(s0 / interval - 1e-9) * interval : Math.Floor(s0 / interval + 1e-9) * interval;
                     for (double s = first; ; s += dir * interval)
