@@ -1412,6 +1412,7 @@ namespace LandXmlInEx
                 number++;
 
                 nameString = name + "_" + number.ToString();
+                SampleLineName2NumberPair[name] = number;
             }
             else
             {

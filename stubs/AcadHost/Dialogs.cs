@@ -20,7 +20,8 @@ namespace AcadHost
         static Host H => Host.Current;
         static void Say(string s) => H?.Output.WriteLine(s);
 
-        static void EnsureDriver()
+        /// <summary>Starts the timer that drives open dialogs (also those a plug-in shows itself with ShowDialog or MessageBox.Show).</summary>
+        internal static void EnsureDriver()
         {
             if (driver != null) return;
             driver = new Timer { Interval = 20 };
@@ -32,8 +33,8 @@ namespace AcadHost
         {
             EnsureDriver();
             Say("[Dialog] " + form.Text + " (" + form.Name + ") opened");
-            var r = form.ShowDialog();
             form.Shown += (s, e) => RaiseActivated(form);
+            var r = form.ShowDialog();
             Say("[Dialog] " + form.Text + " closed: " + r);
             return r;
         }
@@ -46,11 +47,11 @@ namespace AcadHost
             Application.DoEvents();
         }
 
-        /// <summary>The form that "@" lines address: a message box, the top modal form, else the last open form.</summary>
         /// <summary>A shown dialog gets the focus, as under a window manager (Xvfb has none, so Mono raises no Activated).</summary>
         static void RaiseActivated(Form form) =>
             typeof(Form).GetMethod("OnActivated", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(form, new object[] { EventArgs.Empty });
 
+        /// <summary>The form that "@" lines address: a message box, the top modal form, else the last open form.</summary>
         public static Form Target(bool modalOnly)
         {
             var forms = Application.OpenForms.Cast<Form>().Where(f => f.Visible).ToList();
@@ -200,13 +201,13 @@ namespace AcadHost
             if (target is CheckBox cb) cb.Checked = on;
             else if (target is RadioButton rb) rb.Checked = on;
             else if (target is ToolStripMenuItem mi) mi.Checked = on;
-        }
             else if (target is TreeView tv)
             {
                 var nodes = tv.Nodes; TreeNode node = null;
                 foreach (var i in (value ?? "0").Split('/')) { int k = int.Parse(i); node = k < nodes.Count ? nodes[k] : null; if (node == null) break; nodes = node.Nodes; }
                 if (node == null) Say("[Dialog] no tree node " + value); else node.Checked = on;
             }
+        }
 
         /// <summary>Prints a form's controls: name, kind and text or value.</summary>
         public static void Show(Form form)

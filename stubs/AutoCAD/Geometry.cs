@@ -140,6 +140,8 @@ namespace Autodesk.AutoCAD.Geometry
         public Vector3d TransformBy(Matrix3d m) => m.Apply(this);
         public Vector3d RotateBy(double angle, Vector3d axis) => TransformBy(Matrix3d.Rotation(angle, axis, Point3d.Origin));
         public Vector2d Convert2d(Plane plane) { var v = TransformBy(Matrix3d.WorldToPlane(plane)); return new Vector2d(v.X, v.Y); }
+        /// <summary>Angle of the vector's projection on the plane from the plane's X axis, counter-clockwise, in [0, 2π).</summary>
+        public double AngleOnPlane(Plane plane) { var v = Convert2d(plane); double a = Math.Atan2(v.Y, v.X); return a < 0 ? a + 2 * Math.PI : a; }
         public bool IsParallelTo(Vector3d v) => CrossProduct(v).Length <= 1e-10 * Math.Max(1, Length * v.Length);
         public bool IsPerpendicularTo(Vector3d v) => Math.Abs(DotProduct(v)) <= 1e-10 * Math.Max(1, Length * v.Length);
         public bool IsCodirectionalTo(Vector3d v) => IsParallelTo(v) && DotProduct(v) > 0;

@@ -92,10 +92,22 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return id;
         }
         internal void Attach(Entity e) { if (!entities.Contains(e.handle)) entities.Add(e.handle); }
-        public IEnumerator GetEnumerator() => entities.Where(h => !Database.Find(h).IsErased).Select(h => new ObjectId(Database, h)).ToList().GetEnumerator();
+        public BlockTableRecordEnumerator GetEnumerator() => new BlockTableRecordEnumerator(entities.Where(h => !Database.Find(h).IsErased).Select(h => new ObjectId(Database, h)).ToList());
+        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
         public IEnumerable IncludingErased => entities.Select(h => new ObjectId(Database, h)).ToList();
         public ObjectIdCollection GetBlockReferenceIds(bool directOnly, bool forceValidity) =>
             new ObjectIdCollection(Database.AllObjects.OfType<BlockReference>().Where(b => !b.IsErased && b.BlockTableRecord == ObjectId).Select(b => b.ObjectId).ToArray());
+    }
+
+    /// <summary>Enumerates a block's entities as ObjectIds (so foreach with var yields ObjectId, as in AutoCAD).</summary>
+    public class BlockTableRecordEnumerator : IEnumerator
+    {
+        readonly List<ObjectId> ids; int i = -1;
+        internal BlockTableRecordEnumerator(List<ObjectId> ids) { this.ids = ids; }
+        public ObjectId Current => ids[i];
+        object IEnumerator.Current => Current;
+        public bool MoveNext() => ++i < ids.Count;
+        public void Reset() => i = -1;
     }
 
     public class TextStyleTable : SymbolTable { internal override Type RecordType => typeof(TextStyleTableRecord); }

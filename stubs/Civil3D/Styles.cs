@@ -67,7 +67,7 @@ namespace Autodesk.Civil.DatabaseServices.Styles
         public PointStyleCollection PointStyles => new PointStyleCollection(db);
         public LabelStylesRoot LabelStyles { get; }
     }
-    public class LabelStylesRoot
+    public partial class LabelStylesRoot
     {
         readonly Database db;
         public LabelStylesRoot(Database db) { this.db = db; }

@@ -2,6 +2,8 @@
 namespace Autodesk.Gis.Map.Constants
 {
     public enum ErrorCode { OK = 0, ErrorInvalidArg = 1, ErrorObjectNotFound = 2, ErrorObjectAlreadyExists = 3 }
+    /// <summary>Spelled here as 019 spells it (Map.Constants.OpenMode).</summary>
+    public enum OpenMode { OpenForRead = 0, OpenForWrite = 1, OpenForReadAndReadShare = 2 }
 }
 
 namespace Autodesk.Gis.Map

@@ -15,6 +15,8 @@ namespace Autodesk.Gis.Map.Utilities
         public MapValue(string value) { StrValue = value ?? ""; }
         public string StrValue { get; private set; } = "";
         public MapValue Assign(string value) { StrValue = value ?? ""; return this; }
+        public MapValue Assign(double value) { StrValue = value.ToString("R", CultureInfo.InvariantCulture); return this; }
+        public double DoubleValue => double.Parse(StrValue, CultureInfo.InvariantCulture);
         public override string ToString() => StrValue;
     }
 }

@@ -86,8 +86,10 @@ namespace Autodesk.Gis.Map.ObjectData
             var list = new List<Record>();
             if (store.Records.TryGetValue(id.Handle.ToString(), out var rows))
                 foreach (var r in rows) list.Add(new Record(r.Select(v => new MapValue(v))));
-            return new Records(list);
+            return new Records(list) { store = store, key = id.Handle.ToString() };
         }
+        public Records GetObjectTableRecords(uint index, ObjectId id, Map.Constants.OpenMode mode, bool openXRecords) =>
+            GetObjectTableRecords(index, id, (Constants.OpenMode)(mode == Map.Constants.OpenMode.OpenForWrite ? 1 : 0), openXRecords);
 
         /// <summary>Gives the record one value per field, each set to the field's default.</summary>
         public void InitRecord(Record record) => record.Reset(store.Fields.Select(f => new MapValue(f.DefaultValue)));
@@ -100,6 +102,8 @@ namespace Autodesk.Gis.Map.ObjectData
             rows.Add(Enumerable.Range(0, record.Count).Select(i => record[i].StrValue).ToList());
         }
 
+        public void AddRecord(Record record, ObjectId id) => AddRecord(record, id.GetObject(OpenMode.ForRead));
+
         public void Dispose() { }
     }
 
@@ -107,6 +111,14 @@ namespace Autodesk.Gis.Map.ObjectData
     {
         readonly List<Record> list;
         internal Records(List<Record> list) { this.list = list; }
+        internal ObjectDataTableStore store; internal string key;
+        /// <summary>Writes the record's values back to the row it was read from.</summary>
+        public void UpdateRecord(Record record)
+        {
+            int i = list.IndexOf(record);
+            if (i < 0 || store == null) throw new MapException(Map.Constants.ErrorCode.ErrorInvalidArg, "record is not of these records");
+            store.Records[key][i] = Enumerable.Range(0, record.Count).Select(k => record[k].StrValue).ToList();
+        }
         public int Count => list.Count;
         public Record this[int index] => list[index];
         public IEnumerator GetEnumerator() => list.GetEnumerator();
@@ -129,6 +141,7 @@ namespace Autodesk.Gis.Map.ObjectData
     {
         readonly List<FieldDefinition> list = new List<FieldDefinition>();
         internal FieldDefinitions() { }
+        public static FieldDefinitions Create() => new FieldDefinitions();
         public int Count => list.Count;
         public FieldDefinition this[int index] => list[index];
         public void AddColumn(FieldDefinition definition, int index) => list.Insert(Math.Min(index, list.Count), definition);
@@ -141,5 +154,8 @@ namespace Autodesk.Gis.Map.ObjectData
         public string DefaultValue { get; private set; }
         public static FieldDefinition Create(string name, string description, string defaultValue) =>
             new FieldDefinition { Name = name, Description = description, DefaultValue = defaultValue };
+        /// <summary>A field whose default is a number (kept, like every value, as invariant text).</summary>
+        public static FieldDefinition Create(string name, string description, object defaultValue) =>
+            Create(name, description, System.Convert.ToString(defaultValue, System.Globalization.CultureInfo.InvariantCulture));
     }
 }

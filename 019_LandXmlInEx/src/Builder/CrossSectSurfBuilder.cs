@@ -54,10 +54,8 @@ namespace LandXmlInEx.Builder
                 return;
             }
             var civilDoc = CivilApplication.ActiveDocument;
-            // The lookup uses the absolute station, so -12.5 reads the vector stored under
-            // "12.500000"; the check above used the signed key.
-            var stationKeyValue = sta < 0 ? Math.Abs(sta) : sta;
-            VectorOfPoint vop = SingletonBase<Stack>.Instance.VectorsInSTA[stationKeyValue.ToString("F6")];
+            // The lookup uses the same signed key as the check above.
+            VectorOfPoint vop = SingletonBase<Stack>.Instance.VectorsInSTA[sta.ToString("F6")];
             if (string.IsNullOrEmpty(crossSectsName))
             {
                 crossSectsName = "CrossSect";
