@@ -1,0 +1,120 @@
+Imports System.IO
+Imports System.Reflection
+Imports AcadHost
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.Gis.Map.Platform
+Imports OSGeo.MapGuide
+
+Public Class GBoringConvTests
+
+    Private Shared ReadOnly Delivery As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "delivery")
+    Private Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+
+    Private Shared Function Invoke(ByVal o As Object, ByVal name As String, ParamArray args() As Object) As Object
+        Return o.GetType().GetMethod(name, Flags).Invoke(o, args)
+    End Function
+
+    ''' <summary>
+    ''' In the host, with the drawing on zone II: GBoringConv, then the dialog's SDF作成, one
+    ''' 電子納品データ追加 per delivery and SDF更新 (its question to connect answered with the first
+    ''' button, Yes). Returns the SDF's path.
+    ''' </summary>
+    Private Shared Function Convert(ByVal sdf As String, ByVal deliveries() As String) As String
+        Dim lines As New List(Of String) From {"@file " & sdf}
+        For Each d As String In deliveries
+            lines.Add("@file " & Path.Combine(d, "INDEX_D.XML"))
+        Next
+        Dim h As New Host(New PeekableReader(lines), New StringWriter())
+        h.NewDocument()
+        h.Load(GetType(GBoringConv.Com).Assembly)
+        Autodesk.Gis.Map.HostMapApplicationServices.Application.ActiveProject.Projection = "JGD2K-02-7P"
+        h.RunLine("GBoringConv")
+        Dim frm As GBoringConv.Dialog1 = Application.OpenForms.OfType(Of GBoringConv.Dialog1)().Last()
+        Invoke(frm, "Button_Create_Click", frm, EventArgs.Empty)
+        For Each d As String In deliveries
+            Invoke(frm, "Button_Add_Click", frm, EventArgs.Empty)
+        Next
+        Invoke(frm, "Button_Update_Click", frm, EventArgs.Empty)
+        frm.Hide()
+        Return sdf
+    End Function
+
+    Private Shared Function Rows(ByVal sdf As String, ByVal className As String) As List(Of Dictionary(Of String, Object))
+        Return OSGeo.FDO.Sdf.SdfStore.Load(sdf).Find(className).Rows
+    End Function
+
+    Private Shared Function NewSdf() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "gboring-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Return Path.Combine(dir, "FDO_1.sdf")
+    End Function
+
+    <Fact>
+    Public Sub SdfUpdateWritesBothBoringsAtPlaneCoordinatesAndConnectsTwoLayers()
+        Dim sdf As String = Convert(NewSdf(), {Delivery})
+
+        Dim borings As List(Of Dictionary(Of String, Object)) = Rows(sdf, "ボーリング情報_FDO_1")
+        Assert.Equal(2, borings.Count)
+        Dim b1 As Dictionary(Of String, Object) = borings.Single(Function(r) CStr(r("ボーリング名")) = "B-1")
+        ' 33°35'20" N 130°24'30" E on JGD2000, zone II (origin 33°N 131°E): worked out independently.
+        Assert.Equal(-54917.803, CDbl(b1("東座標")), 2)
+        Assert.Equal(65463.84, CDbl(b1("北座標")), 2)
+        Assert.Equal("新測地系", b1("測地系"))
+        Assert.Equal(3, b1("コア写真枚数"))
+        Assert.Equal("博多駅周辺地質調査業務", b1("業務名称"))
+        Assert.Equal(2, borings.Single(Function(r) CStr(r("ボーリング名")) = "B-2")("コア写真枚数"))
+        Dim index As Dictionary(Of String, Object) = Rows(sdf, "電子納品情報_FDO_1").Single()
+        Assert.Equal(1, index("id"))
+        Assert.Equal("九州地質株式会社", index("受注者名"))
+
+        ' Connected: the two layers in the group named after the file, one feature point per boring.
+        Dim layers As MgLayerCollection = AcMapMap.GetCurrentMap().GetLayers()
+        Assert.Equal({"ボーリング情報_FDO_1", "電子納品情報_FDO_1"}, layers.Cast(Of MgLayerBase)().Select(Function(l) l.Name).ToArray())
+        Assert.True(layers.Cast(Of MgLayerBase)().All(Function(l) l.GetGroup().Name = "FDO_1"))
+        Assert.Equal({sdf}, GBoringConv.Dialog1.GetConnectSDF().Cast(Of String)().ToArray())
+        Dim pts As List(Of DBPoint) = Host.Current.Document.Database.AllObjects.OfType(Of DBPoint)().ToList()
+        Assert.Equal(2, pts.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ContextMenuFindsTheBoringsFilesAndCorePhotos()
+        Convert(NewSdf(), {Delivery})
+        Dim db As Database = Host.Current.Document.Database
+        Dim b1 As DBPoint = db.AllObjects.OfType(Of DBPoint)().OrderBy(Function(p) p.Position.X).First()
+        Host.Current.Document.Editor.SetImpliedSelection({b1.ObjectId})
+
+        Dim menu As New GBoringConv.BoringContextMenu()
+        Dim args() As Object = {4, 0, "", "", -1}
+        Assert.True(CBool(Invoke(menu, "GetActiveFeatureProperty", args)))
+        Assert.Equal(1, args(1))
+        Assert.Equal("BED0001.XML", args(2))
+        Assert.Equal("_FDO_1", args(3))
+        Dim folder As String = CStr(Invoke(menu, "GetFilePath", args(1), args(3)))
+        Assert.True(GBoringConv.Set_BaseMap.DoChkFileExist(GBoringConv.Set_BaseMap.JoinFilePath(folder, "BORING\DATA\" & CStr(args(2))), False, False))
+
+        ' コア写真: the list of the delivery's core photos of this boring (serial 1) only.
+        Invoke(menu, "_CorePict_Click", menu, EventArgs.Empty)
+        Assert.Equal(1, GBoringConv.ShowListForm.CurrentId)
+        Dim list As New GBoringConv.ShowListForm()
+        Invoke(list, "ShowListForm_Load", list, EventArgs.Empty)
+        Dim grid As DataGridView = CType(list.GetType().GetProperty("ListGridView", Flags).GetValue(list, Nothing), DataGridView)
+        Dim photos As List(Of String) = grid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToList()
+        Assert.Equal({"C0001001.JPG", "C0001002.JPG", "C0001003.JPG"}, photos.ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub DeliveryWithoutBoringXmlAddsOnlyItsIndexRecord()
+        Dim bare As String = Path.Combine(Path.GetTempPath(), "gboring-bare-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(bare)
+        File.Copy(Path.Combine(Delivery, "INDEX_D.XML"), Path.Combine(bare, "INDEX_D.XML"))
+        Dim sdf As String = Convert(NewSdf(), {bare, Delivery})
+
+        Dim borings As List(Of Dictionary(Of String, Object)) = Rows(sdf, "ボーリング情報_FDO_1")
+        Assert.Equal(2, borings.Count)
+        ' The borings belong to the second row's delivery record.
+        Assert.True(borings.All(Function(r) CInt(r("電子納品情報ID")) = 2))
+        Dim index As List(Of Dictionary(Of String, Object)) = Rows(sdf, "電子納品情報_FDO_1")
+        Assert.Equal(2, index.Count)
+        Assert.StartsWith(bare, CStr(index.Single(Function(r) CInt(r("id")) = 1)("path")))
+    End Sub
+End Class
