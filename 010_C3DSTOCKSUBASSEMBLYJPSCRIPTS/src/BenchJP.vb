@@ -209,6 +209,7 @@ Public Class BenchJP
             data.bLookRight = (data.nSide <> 1)
             data.dFlip = IIf(data.nSide = 1, -1, 1)
             data.bNeedRetainingWall = False
+            data.nBenchCount = 0
             data.Xrow = 0
             data.Yrow = 0
             Call BenchJP_GetInputParameters(data)

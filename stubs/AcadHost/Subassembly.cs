@@ -74,7 +74,8 @@ namespace AcadHost
                 int eq = line.IndexOf('=');
                 if (eq <= 0) { Say("Expected name=value: " + line); continue; }
                 string key = line.Substring(0, eq).Trim(), val = line.Substring(eq + 1).Trim();
-                if (!Set(state, logical, key, val)) Say("Unknown parameter " + key + " set as given.");
+                try { if (!Set(state, logical, key, val)) Say("Unknown parameter " + key + " set as given."); }
+                catch (System.Exception ex) when (ex is ArgumentException || ex is FormatException || ex is OverflowException) { Say("; " + key + ": " + ex.Message); }
             }
 
             Say(type.Name + " at station " + F(state.CurrentStation) + ", offset " + F(state.CurrentOffset) + ", elevation " + F(state.CurrentElevation) + (state.Mode == CorridorMode.Layout ? " (layout)" : ""));
@@ -106,8 +107,8 @@ namespace AcadHost
         {
             var o = db.AllObjects.FirstOrDefault(x => !x.IsErased && string.Equals(x.GetType().GetProperty("Name")?.GetValue(x) as string, val, StringComparison.OrdinalIgnoreCase));
             if (o != null) return o.ObjectId;
-            try { if (db.TryGetObjectId(Handle.Parse(val), out var id)) return id; } catch (FormatException) { }
-            throw new ArgumentException("No object \"" + val + "\" in the drawing.");
+            try { if (db.TryGetObjectId(Handle.Parse(val), out var id)) return id; } catch (FormatException) { } catch (ArgumentException) { }
+            return ObjectId.Null;
         }
 
         static bool Set(CorridorState s, System.Collections.Generic.List<Tuple<string, ParamLogicalNameType>> logical, string key, string val)
@@ -115,14 +116,16 @@ namespace AcadHost
             switch (key.ToLowerInvariant())
             {
                 case "mode": s.Mode = (CorridorMode)Enum.Parse(typeof(CorridorMode), val, true); return true;
-                case "baseline": s.CurrentAlignmentId = Resolve(s.Database, val); return true;
+                case "baseline": s.CurrentAlignmentId = Resolve(s.Database, val); if (s.CurrentAlignmentId.IsNull) throw new ArgumentException("No alignment \"" + val + "\" in the drawing."); return true;
                 case "subassemblyoffset": s.CurrentSubassemblyOffset = double.Parse(val, inv); return true;
                 case "subassemblyelevation": s.CurrentSubassemblyElevation = double.Parse(val, inv); return true;
             }
             var target = logical.FirstOrDefault(t => string.Equals(t.Item1, key, StringComparison.OrdinalIgnoreCase));
-            if (target != null)
+            // A target names an object of the drawing; a value that names none goes to the input of that name.
+            var id = target == null ? ObjectId.Null : Resolve(s.Database, val);
+            if (target != null && (!id.IsNull || !(s.ParamsLong.Contains(key) || s.ParamsDouble.Contains(key) || s.ParamsBool.Contains(key) || s.ParamsString.Contains(key))))
             {
-                var id = Resolve(s.Database, val);
+                if (id.IsNull) throw new ArgumentException("No object \"" + val + "\" in the drawing.");
                 switch (target.Item2)
                 {
                     case ParamLogicalNameType.Alignment: s.ParamsAlignment.Add(target.Item1, id); break;
