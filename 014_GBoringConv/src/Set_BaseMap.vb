@@ -217,10 +217,9 @@ Public Class Set_BaseMap
         End Try
     End Function
 
-    ''' <summary>Drawing units and the drawing's insertion units to metres.</summary>
+    ''' <summary>The Civil 3D drawing units to metres.</summary>
     Public Shared Sub SetUnitMeters(ByVal settings As AeccSettingsDrawing)
         settings.UnitZoneSettings.DrawingUnits = AeccDrawingUnitType.aeccDrawingUnitMeters
-        Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database.Insunits = Autodesk.AutoCAD.DatabaseServices.UnitsValue.Meters
     End Sub
 
     ''' <summary>True when the product (registry ProductName) is Civil 3D.</summary>

@@ -53,7 +53,7 @@ namespace Autodesk.AECC.Interop.Land
 
     /// <summary>The drawing scale of the Civil drawing settings: the drawing file's header value
     /// "DrawingScale" (1000, a 1:1000 drawing, when the drawing sets none).</summary>
-    class DrawingSettingsView : IAeccSettingsRoot, IAeccSettingsDrawing, IAeccSettingsUnitZone
+    partial class DrawingSettingsView : IAeccSettingsRoot, IAeccSettingsDrawing, IAeccSettingsUnitZone
     {
         readonly Database db;
         public DrawingSettingsView(Database db) { this.db = db; }
