@@ -66,6 +66,7 @@ namespace AeccCustomDraw
             AeccDb.IAeccAlignment aeccAlignment = null;
 
             //バンドの表示に必要なオブジェクトの取得を行えているかどうか
+            this.pProfileView = null;
             if (false == GetInterface(aeccDoc, proFileView, ref this.pProfileView, ref aeccAlignment))
             {
                 // Returns false without drawing when the profile view or alignment interfaces

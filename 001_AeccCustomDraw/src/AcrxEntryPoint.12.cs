@@ -424,7 +424,7 @@ namespace AeccCustomDraw
                                 if (MyPlugin.acrxEntryPoint.commandName.ToUpper().CompareTo("EXPORTC3DDRAWING") == 0)
                                 {
                                     // 삼각형
-                                    drawtriangle(denpt, 15, 0, 2, iaxiscolor, strlayer);
+                                    drawtriangle(denpt, val_vertscale, 0, 2, iaxiscolor, strlayer);
                                 }
                                 else
                                 {
@@ -587,7 +587,7 @@ namespace AeccCustomDraw
                                 if (MyPlugin.acrxEntryPoint.commandName.ToUpper().CompareTo("EXPORTC3DDRAWING") == 0)
                                 {
                                     // 삼각형
-                                    drawtriangle(denpt, 15, 0, 2, iaxiscolor, strlayer);
+                                    drawtriangle(denpt, val_vertscale, 1, 2, iaxiscolor, strlayer);
                                 }
                                 else
                                 {

@@ -289,7 +289,7 @@ namespace AeccCustomDraw
                         IAeccProfilePVICurveParabolic profilepvicurveParabolic = (IAeccProfilePVICurveParabolic)profilepvicurve;
                         beginSta = profilepvicurveParabolic.BeginStation;
                         endSta = profilepvicurveParabolic.EndStation;
-                        beginElv = profilepvicurveParabolic.Elevation;
+                        beginElv = profilepvicurveParabolic.BeginElevation;
                         endElv = profilepvicurveParabolic.EndElevation;
                         _ = profilepvicurveParabolic.GradeIn;
                         _ = profilepvicurveParabolic.GradeOut;

@@ -356,6 +356,7 @@ namespace AeccCustomDraw {
                         Elevationq = pPF2f.ElevationAt(eleFrom);
 
                         Mtext = string.Format(acrxEntryPoint.dbstrForm, Elevationq);
+                        cgpobjrad.ShowTxt.Clear();
                         cgpobjrad.ShowTxt.Add(Mtext);
 
                         acrxEntryPoint.sokudenwakeview(acrxEntryPoint.getAheadSta(eleFrom, ref pSEs), ref Mtext, ref Mtext1);
@@ -389,6 +390,7 @@ namespace AeccCustomDraw {
                         Elevationh = pPF2f.ElevationAt(eleTo);
 
                         Mtext = string.Format(acrxEntryPoint.dbstrForm, Elevationh);
+                        cgpobjrad.ShowTxt.Clear();
                         cgpobjrad.ShowTxt.Add(Mtext);
 
                         acrxEntryPoint.sokudenwakeview(acrxEntryPoint.getAheadSta(eleTo, ref pSEs), ref Mtext, ref Mtext1);

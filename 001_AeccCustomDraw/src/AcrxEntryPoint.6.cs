@@ -623,16 +623,16 @@ namespace AeccCustomDraw
                             dbSpiralOut = pSpiralEntity.Length;
                             dbABZZ = pSpiralEntity.A;
                             dbWithRdiIn = pSpiralEntity.RadiusIn;
-                            // When the formatted radius contains '#', that end's radius is treated
+                            // An infinite radius (the tangent end) is treated
                             // as 0. iRadflg records the end where this happened: 0 for the in end
                             // or neither end, 1 for the out end.
-                            if (string.Format("{0:0.000}", dbWithRdiIn).IndexOf("#") >= 0)
+                            if (double.IsInfinity(dbWithRdiIn))
                             {
                                 dbWithRdiIn = 0.0;
                                 iRadflg = 0;
                             }
                             dbWithRdiOut = pSpiralEntity.RadiusOut;
-                            if (string.Format("{0:0.000}", dbWithRdiOut).IndexOf("#") >= 0)
+                            if (double.IsInfinity(dbWithRdiOut))
                             {
                                 dbWithRdiOut = 0.0;
                                 iRadflg = 1;
@@ -737,6 +737,7 @@ namespace AeccCustomDraw
                                         gphm.TextHeight = acrxEntryPoint.bandtxtheight;
 
                                         gphm.Outpos = new AcGeo.Point3d(dbStationMin - dbStationStart + varOriginBand.X, dbBandinitHeight / 2 + varOriginBand.Y, 0.0);
+                                        gphm.BlockTableRecord = new AcDb.BlockTableRecord();
                                         gphm.Create(wd);
                                     }
                                 }
@@ -813,6 +814,7 @@ namespace AeccCustomDraw
                                         gphm.TextHeight = acrxEntryPoint.bandtxtheight;
 
                                         gphm.Outpos = new AcGeo.Point3d(dbStationMax - dbStationStart + varOriginBand.X, dbBandinitHeight / 2 + varOriginBand.Y, 0.0);
+                                        gphm.BlockTableRecord = new AcDb.BlockTableRecord();
                                         gphm.Create(wd);
                                     }
                                 }
@@ -831,6 +833,7 @@ namespace AeccCustomDraw
                                         gphm.TextHeight = acrxEntryPoint.bandtxtheight;
 
                                         gphm.Outpos = new AcGeo.Point3d(dbStationMax - dbStationStart + varOriginBand.X, dbBandinitHeight / 2 + varOriginBand.Y, 0.0);
+                                        gphm.BlockTableRecord = new AcDb.BlockTableRecord();
                                         gphm.Create(wd);
                                     }
                                 }

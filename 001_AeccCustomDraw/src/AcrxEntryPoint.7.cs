@@ -70,7 +70,7 @@ namespace AeccCustomDraw
                 double y = 0;
                 object rotation = null;
                 profileView.FindXYAtStationAndElevation(startStat, 0, out x, out y, out rotation);
-                originBand = new Point3d(x, originBand.X, originBand.Y);
+                originBand = new Point3d(x, originBand.Y, originBand.Z);
             }
             else
             {
@@ -388,10 +388,9 @@ namespace AeccCustomDraw
                             tanpoint2 = new Point3d(tanpoint2.X, dfbandHeight / 2.0 + originBand.Y, tanpoint2.Z);
                             tanpoint1 = new Point3d(tanpoint1.X, dfbandHeight / 2.0 + originBand.Y, tanpoint1.Z);
                             // The offset chord runs level at the arc's offset height between the
-                            // clipped ends. endpt takes tanpoint2's Y, which still sits on the
-                            // baseline here.
+                            // clipped ends.
                             startpt = new Point3d(tanpoint1.X, tanpoint1.Y + 1000.0 * heightGap / radius, startpt.Z);
-                            endpt = new Point3d(tanpoint2.X, tanpoint2.Y, endpt.Z);
+                            endpt = new Point3d(tanpoint2.X, startpt.Y, endpt.Z);
                             Line arcline = new Line(startpt, endpt);
                             arcline.ColorIndex = (int)color;
                             arcline.Layer = layerName;
@@ -455,13 +454,13 @@ namespace AeccCustomDraw
                         int InOrOut = 0;//in_radius 0,out_radius 1;
                         spilength = spiral.Length; parameterA = spiral.A;
                         inradius = spiral.RadiusIn;
-                        // If the radius formatted to three decimals contains '#', it is replaced
+                        // An infinite radius is replaced
                         // by 0 and that end is taken as the straight end. When neither radius
                         // matches, InOrOut stays 0.
-                        if (string.Format("{0:0.000}", inradius).IndexOf("#") >= 0)
+                        if (double.IsInfinity(inradius))
                         { inradius = 0; InOrOut = 0; }
                         outradius = spiral.RadiusOut;
-                        if (string.Format("{0:0.000}", outradius).IndexOf("#") >= 0)
+                        if (double.IsInfinity(outradius))
                         {
                             outradius = 0; InOrOut = 1;
                         }

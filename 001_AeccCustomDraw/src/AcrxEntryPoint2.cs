@@ -312,10 +312,9 @@ namespace AeccCustomDraw
                                 pts2 = new Point3d(pts1.X + se - startingsta, pts2.Y, pts2.Z);
                             }
 
-                            // realdraw is reset here, so an arc that starts in the view never
-                            // reaches the shared line-drawing block below. Only its ticks and its
-                            // BC and EC labels are drawn, and the IP label is not.
-                            realdraw = false;
+                            // The arc starts in the view: its line and IP label are drawn by the
+                            // shared block below.
+                            realdraw = true;
 
 
                             lineEntityid = 0;
@@ -579,17 +578,17 @@ namespace AeccCustomDraw
                         spiralA = spiral.A;
                         spiralRIn = spiral.RadiusIn;
 
-                        // A formatted value that contains "#" is treated as an infinite radius and
+                        // An infinite radius is
                         // set to 0, which marks that end as the tangent end. spiralIfOut records
                         // which end that is: 0 means the spiral runs into the curve at its end,
                         // and 1 means it leaves the curve from its start.
-                        if (string.Format("{0:0.000}", spiralRIn).IndexOf("#") >= 0)
+                        if (double.IsInfinity(spiralRIn))
                         {
                             spiralRIn = 0;
                             spiralIfOut = 0;
                         }
                         spiralROut = spiral.RadiusOut;
-                        if (string.Format("{0:0.000}", spiralROut).IndexOf("#") >= 0)
+                        if (double.IsInfinity(spiralROut))
                         {
                             spiralROut = 0;
                             spiralIfOut = 1;

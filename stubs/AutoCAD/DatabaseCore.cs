@@ -180,16 +180,26 @@ namespace Autodesk.AutoCAD.DatabaseServices
         bool ended;
         internal Transaction(Database db, TransactionManager tm) { this.db = db; this.tm = tm; }
         public TransactionManager TransactionManager => tm;
-        public DBObject GetObject(ObjectId id, OpenMode mode) => id.GetObject(mode);
-        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased) => id.GetObject(mode, openErased);
-        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased, bool forceOpenOnLockedLayer) => id.GetObject(mode, openErased);
+        public DBObject GetObject(ObjectId id, OpenMode mode) => Track(id.GetObject(mode), mode);
+        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased) => Track(id.GetObject(mode, openErased), mode);
+        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased, bool forceOpenOnLockedLayer) => Track(id.GetObject(mode, openErased), mode);
         public void AddNewlyCreatedDBObject(DBObject obj, bool add) { if (add) added.Add(obj); }
+        /// <summary>Blocks opened for write here, with their entities at that time: Abort takes back what was appended since.</summary>
+        readonly List<KeyValuePair<BlockTableRecord, HashSet<long>>> written = new List<KeyValuePair<BlockTableRecord, HashSet<long>>>();
+        DBObject Track(DBObject o, OpenMode mode)
+        {
+            if (mode == OpenMode.ForWrite && o is BlockTableRecord b && !written.Any(w => w.Key == b))
+                written.Add(new KeyValuePair<BlockTableRecord, HashSet<long>>(b, new HashSet<long>(b.entities)));
+            return o;
+        }
         public void Commit() { ended = true; tm.open.Remove(this); }
         public void Abort()
         {
             if (ended) return;
             ended = true; tm.open.Remove(this);
             foreach (var o in added) if (!o.IsErased) o.Erase();
+            foreach (var w in written)
+                foreach (var h in w.Key.entities.Where(h => !w.Value.Contains(h)).ToList()) { var o = db.Find(h); if (o != null && !o.IsErased) o.Erase(); }
         }
         public new void Dispose() { Abort(); base.Dispose(); }
         void IDisposable.Dispose() => Dispose();

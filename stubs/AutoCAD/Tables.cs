@@ -33,6 +33,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (Has(record.Name)) throw new Runtime.Exception(ErrorStatus.DuplicateRecordName, record.Name);
             var id = Database.AddObject(record, ObjectId, handle);
             records.Add(record.handle);
+            if (record is BlockTableRecord b) b.AppendPending();
             return id;
         }
         public IncludingErasedEnumerable IncludingErased => new IncludingErasedEnumerable(records.Select(h => new ObjectId(Database, h)).ToList());
@@ -86,11 +87,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId LayoutId => ObjectId.Null;
         public ObjectId AppendEntity(Entity entity)
         {
-            if (Database == null) throw new Runtime.Exception(ErrorStatus.NotInDatabase);
+            // A block not in a database keeps the entity until the block is added to one.
+            if (Database == null) { pending.Add(entity); return ObjectId.Null; }
             var id = Database.AddObject(entity, ObjectId);
             entities.Add(entity.handle);
             return id;
         }
+        readonly List<Entity> pending = new List<Entity>();
+        internal void AppendPending() { foreach (var e in pending) if (e.Database == null) AppendEntity(e); pending.Clear(); }
         internal void Attach(Entity e) { if (!entities.Contains(e.handle)) entities.Add(e.handle); }
         public BlockTableRecordEnumerator GetEnumerator() => new BlockTableRecordEnumerator(entities.Where(h => !Database.Find(h).IsErased).Select(h => new ObjectId(Database, h)).ToList());
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();

@@ -346,7 +346,7 @@ namespace AeccCustomDraw.Logic
                 array[2] = new Line(new Point3d(x, num15, num17), new Point3d(num14, num16, num18));
                 point3d3 = new Point3d(num14, num16, num18);
                 num16 -= num2;
-                array[3] = new Line(new Point3d(x, num15, num17), new Point3d(num14, num16, num18));
+                array[3] = new Line(point3d3, new Point3d(num14, num16, num18));
                 point3d3 = new Point3d(num14, num16, num18);
                 num14 += num10;
                 // The slope ends 2·num2 above the tick top, which gives the same 15-degree climb
