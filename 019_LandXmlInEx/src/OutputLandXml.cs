@@ -129,8 +129,8 @@ namespace LandXmlInEx
                             CoordsFeatures.Select(item => item)
                             );
                             // These sections stay empty unless a match below replaces them, so the
-                            // output always holds all four. The whole Alignments container is
-                            // copied, including its other alignments. Elements taken from xdoc
+                            // output always holds all four. The Alignments container is copied
+                            // with the chosen alignment only. Elements taken from xdoc
                             // already have a parent, so LINQ to XML adds copies and leaves xdoc
                             // unchanged.
                             XElement xCgPoints = new XElement(ns + "CgPoints");
@@ -143,7 +143,7 @@ namespace LandXmlInEx
                             // 特定の名前の線形を使用してxlm配列を再作成
                             xAlignments = new XElement(ns + "Alignments",
                                 new XAttribute("name", alignmentBox.Attribute("name").Value),
-                                alignmentBox.Elements().Select(item => item)
+                                alignmentBox.Elements().Where(item => item.Name.LocalName != "Alignment" || item == alignment)
                             );
 
                             // 特定の（線形の）名前に一致するCgPointsを検出（入力画面でdescプロパティーを入力する必要ありき＆アンマッチなデータは検出不可能）

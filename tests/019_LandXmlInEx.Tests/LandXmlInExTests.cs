@@ -1,0 +1,136 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Xml.Linq;
+using AcadHost;
+using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.AutoCAD.Geometry;
+using Autodesk.Civil;
+using Autodesk.Civil.ApplicationServices;
+using Autodesk.Civil.DatabaseServices;
+using Autodesk.Gis.Map;
+
+namespace LandXmlInEx.Tests
+{
+    public class LandXmlInExTests
+    {
+        static readonly string Sample = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample.xml");
+
+        /// <summary>Runs the lines in a new drawing with the plug-in loaded; returns the drawing and what the command line printed.</summary>
+        static (Database db, string output) Run(params string[] lines)
+        {
+            var output = new StringWriter();
+            var host = new Host(new PeekableReader(lines), output);
+            var db = host.NewDocument().Database;
+            host.Load(typeof(LandXmlInEx).Assembly);
+            host.Run();
+            return (db, output.ToString());
+        }
+
+        /// <summary>A copy of a LandXML document in a folder of its own (the import writes its edited copy beside it).</summary>
+        static string Copy(XDocument doc)
+        {
+            var dir = Path.Combine(Path.GetTempPath(), "h5-019-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            var path = Path.Combine(dir, "sample.xml");
+            doc.Save(path);
+            return path;
+        }
+
+        static T[] All<T>(Database db) => db.AllObjects.OfType<T>().Where(o => !((DBObject)(object)o).IsErased).ToArray();
+
+        [Fact]
+        public void ImportOfTheExampleBuildsAlignmentPointsSectionsAndSuperelevation()
+        {
+            var file = Copy(XDocument.Load(Sample));
+            var (db, output) = Run("AeccLandXMLInEx", "@file " + file);
+
+            Assert.Contains("1 alignment(s), 2 profile(s), 1 surface(s), 5 point(s), 1 point group(s) imported", output);
+            var al = Assert.Single(All<Alignment>(db));
+            Assert.Equal(120, al.Length, 6);
+            Assert.Contains("道路名 = サンプル道路", al.Description);
+            Assert.Equal(60, al.DesignSpeeds.Single().Value);
+            Assert.Equal(new[] { "FG", "ProfSurf_EG" }, All<Profile>(db).Select(p => p.Name).OrderBy(n => n));
+            Assert.EndsWith("線形名=\"A1\"", Assert.Single(All<TinSurface>(db)).Description);
+
+            // The intermediate points: '_' becomes '+', the UDPs come from the file (angle in radians).
+            var classes = CivilDocument.GetCivilDocument(db).PointUDPClassifications.Cast<UDPClassification>().ToList();
+            var udpSta = (UDPString)classes.SelectMany(c => c.UDPs).Single(u => u.Name == "sta");
+            var udpAngle = (UDPDouble)classes.SelectMany(c => c.UDPs).Single(u => u.Name == "tangentDirectionAngle");
+            var p60 = All<CogoPoint>(db).Single(p => p.PointName == "0+060");
+            Assert.Equal("0+060.000", p60.GetUDPValue(udpSta));
+            Assert.Equal(84.2704 * Math.PI / 180, p60.GetUDPValue(udpAngle), 9);
+            Assert.Equal(18, All<CogoPoint>(db).Length);
+            var groups = All<PointGroup>(db).ToDictionary(g => g.Name);
+            Assert.Equal(new uint[] { 1, 2, 3, 4, 5 }, groups["IntermediatePnts"].GetPointNumbers());
+            Assert.Equal(3, groups["AlignPI"].GetPointNumbers().Length);
+            Assert.Single(groups["60.000000"].GetPointNumbers());
+
+            // Cross-section polylines carry their station in object data; one sample line per station.
+            var table = HostMapApplicationServices.Application.ActiveProject.ODTables["nilimCrossSectSurf"];
+            var ground = All<Polyline3d>(db).Where(p => p.Layer == "CS_EG_地盤線").ToList();
+            Assert.Equal(new[] { 20.0, 60.0 }, ground.Select(p => table.GetObjectTableRecords(0, p.ObjectId, Autodesk.Gis.Map.Constants.OpenMode.OpenForWrite, true)[0][1].DoubleValue));
+            Assert.Equal(new[] { "No.1:20", "No.3:60" }, All<SampleLine>(db).Select(s => s.Name + ":" + s.Station));
+            Assert.Equal(2, All<Polyline3d>(db).Count(p => p.Layer == "Formation"));
+
+            // Superelevation from the CSV the import wrote: the curve's critical stations with their slopes.
+            var curve = al.SuperelevationCurves.Single(c => c.Name == "Curve.1");
+            Assert.Equal(new[] { 30, 36, 40.66666667, 50, 90, 99.33333333, 104, 110 }, curve.CriticalStations.Select(s => Math.Round(s.Station, 8)));
+            var full = curve.CriticalStations.Single(s => s.Station == 50);
+            Assert.Equal(0.06, full.GetSlope(SuperelevationCrossSegmentType.LeftOutLaneCrossSlope), 9);
+            Assert.Equal(-0.06, full.GetSlope(SuperelevationCrossSegmentType.RightOutLaneCrossSlope), 9);
+
+            // The edited copy (one duplicate surface point moved) was deleted after the import.
+            Assert.False(File.Exists(Path.Combine(Path.GetDirectoryName(file), "sampleedited.xml")));
+            Assert.Equal(1050.001, Assert.Single(All<TinSurface>(db)).Points[9].X, 6);
+        }
+
+        [Fact]
+        public void FileWithTwoAlignmentsImportsTheOnePickedInTheSelectionForm()
+        {
+            var doc = XDocument.Load(Sample);
+            var a1 = doc.Descendants().Single(e => e.Name.LocalName == "Alignment");
+            var a2 = new XElement(a1);
+            a2.SetAttributeValue("name", "A2");
+            a1.AddAfterSelf(a2);
+            var (db, output) = Run("AeccLandXMLInEx", "@file " + Copy(doc), "@select cbAlignment=1", "@click btnSelect");
+
+            Assert.Equal("A2", Assert.Single(All<Alignment>(db)).Name);
+            var written = XDocument.Load(Path.Combine(Path.GetTempPath(), "newlandxml.xml"));
+            Assert.Equal(new[] { "A2" }, written.Descendants().Where(e => e.Name.LocalName == "Alignment").Select(e => (string)e.Attribute("name")));
+            Assert.DoesNotContain("正しく読み込まれない可能性があります", output);
+        }
+
+        [Fact]
+        public void SectionViewsAreMadeAtThePointAndGetTheSolidsOfTheirStation()
+        {
+            var (db, output) = Run("AeccLandXMLInEx", "@file " + Copy(XDocument.Load(Sample)),
+                "AeccLandSectionView", "1000,1900", "AeccAddObjectToSectionView", "ALL");
+
+            var views = All<SectionView>(db).OrderBy(v => v.Location.X).ToList();
+            Assert.Equal(new[] { new Point3d(1000, 1900, 0), new Point3d(1038, 1900, 0) }, views.Select(v => v.Location));
+            Assert.Equal(new[] { "No.1", "No.3" }, views.Select(v => ((SampleLine)v.ParentEntityId.GetObject(OpenMode.ForRead)).Name));
+            Assert.All(views, v => Assert.Single(v.Sections));
+
+            var solids = All<Solid3d>(db);
+            Assert.Equal(6, solids.Length);
+            Assert.All(solids, s => Assert.Equal("SolidForSection", s.Layer));
+            foreach (var v in views)
+            {
+                double x = ((SampleLine)v.ParentEntityId.GetObject(OpenMode.ForRead)).Vertices[0].X;
+                var own = solids.Where(s => Math.Abs(s.GeometricExtents.MinPoint.X - x) < 2).Select(s => s.ObjectId).ToList();
+                Assert.Equal(3, own.Count);
+                Assert.Subset(v.ProjectedObjectIds.ToHashSet(), own.ToHashSet());
+            }
+            Assert.Contains("Command: PROJECTOBJECTSTOMULTISECT", output);
+        }
+
+        [Fact]
+        public void SectionViewCommandInADrawingWithoutSampleLinesSaysSo()
+        {
+            var (db, output) = Run("AeccLandSectionView");
+            Assert.Contains("抽出ライン情報がありません。", output);
+            Assert.Empty(All<SectionView>(db));
+        }
+    }
+}
