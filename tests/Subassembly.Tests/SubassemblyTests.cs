@@ -18,8 +18,17 @@ namespace Subassembly.Tests
         public SubassemblyTests()
         {
             Directory.CreateDirectory(HostDir); Directory.CreateDirectory(SaDir);
-            foreach (var f in new[] { "AcadHost.exe", "AutoCAD.dll", "Civil3D.dll", "Newtonsoft.Json.dll", "ProxyDllTemplate.tpl" })
-                File.Copy(Path.Combine(bin, f), Path.Combine(HostDir, f));
+            File.Copy(Path.Combine(bin, "ProxyDllTemplate.tpl"), Template);
+            CopyWithReferences(typeof(AcadHost.Host).Assembly);
+        }
+        /// <summary>The host and the assemblies it needs from the build folder.</summary>
+        void CopyWithReferences(System.Reflection.Assembly a)
+        {
+            var target = Path.Combine(HostDir, Path.GetFileName(a.Location));
+            if (File.Exists(target)) return;
+            File.Copy(a.Location, target);
+            foreach (var r in a.GetReferencedAssemblies())
+                if (File.Exists(Path.Combine(bin, r.Name + ".dll"))) CopyWithReferences(System.Reflection.Assembly.LoadFrom(Path.Combine(bin, r.Name + ".dll")));
         }
         public void Dispose() { try { Directory.Delete(root, true); } catch (IOException) { } }
 
