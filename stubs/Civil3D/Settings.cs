@@ -29,10 +29,11 @@ namespace Autodesk.Civil.Settings
         [JsonProperty] public SortedDictionary<string, string> Values { get; set; } = new SortedDictionary<string, string>();
         public override string Describe() => string.Join(" ", Values.Select(kv => kv.Key + "=" + kv.Value));
 
-        internal static CivilSettingsStore Of(Database db)
+        /// <summary>The drawing's store; made on the first write (reading a drawing without one adds nothing).</summary>
+        internal static CivilSettingsStore Of(Database db, bool create = true)
         {
             var s = db.AllObjects.OfType<CivilSettingsStore>().FirstOrDefault(o => !o.IsErased);
-            if (s == null) { s = new CivilSettingsStore(); db.AddObject(s, db.NamedObjectsDictionaryId); }
+            if (s == null && create) { s = new CivilSettingsStore(); db.AddObject(s, db.NamedObjectsDictionaryId); }
             return s;
         }
     }
@@ -46,7 +47,8 @@ namespace Autodesk.Civil.Settings
         {
             get
             {
-                if (!CivilSettingsStore.Of(db).Values.TryGetValue(key, out var s)) return fallback;
+                string s = null;
+                if (!(CivilSettingsStore.Of(db, false)?.Values.TryGetValue(key, out s) ?? false)) return fallback;
                 return typeof(T).IsEnum ? (T)Enum.Parse(typeof(T), s) : (T)Convert.ChangeType(s, typeof(T), System.Globalization.CultureInfo.InvariantCulture);
             }
             set => CivilSettingsStore.Of(db).Values[key] = Convert.ToString(value, System.Globalization.CultureInfo.InvariantCulture);
