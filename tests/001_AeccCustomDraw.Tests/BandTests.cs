@@ -16,23 +16,23 @@ namespace AeccCustomDraw.Tests
     /// (HRDB bands), each band 0.015 × 1000 = 15 high, band i spanning Y0-15(i+1) … Y0-15i.</summary>
     public class BandTests
     {
-        static Host host;
+        internal static Host host;
         static string Example()
         {
             var dir = AppDomain.CurrentDomain.BaseDirectory;
             while (!File.Exists(Path.Combine(dir, "001_AeccCustomDraw", "example", "bands.json"))) dir = Path.GetDirectoryName(dir);
             return Path.Combine(dir, "001_AeccCustomDraw", "example", "bands.json");
         }
-        static Database Open()
+        internal static Database Open()
         {
             host = new Host(new PeekableReader(new string[0]), new StringWriter());
             var db = host.Open(Example()).Database;
             host.Load(typeof(MyPlugin).Assembly);
             return db;
         }
-        static ProfileView View(Database db, string handle) => (ProfileView)db.GetObjectId(false, new Handle(Convert.ToInt64(handle, 16)), 0).GetObject(OpenMode.ForRead);
+        internal static ProfileView View(Database db, string handle) => (ProfileView)db.GetObjectId(false, new Handle(Convert.ToInt64(handle, 16)), 0).GetObject(OpenMode.ForRead);
         /// <summary>Draws the view as the host's regen does: through the registered overrule.</summary>
-        static List<Primitive> Draw(ProfileView v) { var wd = new RecordingWorldDraw(); v.WorldDraw(wd); return wd.Primitives; }
+        internal static List<Primitive> Draw(ProfileView v) { var wd = new RecordingWorldDraw(); v.WorldDraw(wd); return wd.Primitives; }
         /// <summary>Texts of band i of a view whose origin is at y0, by X.</summary>
         static Dictionary<double, string> Texts(List<Primitive> ps, double y0, int band) =>
             ps.Where(p => p.Kind == "text" && p.Points[0].Y < y0 - 15 * band && p.Points[0].Y > y0 - 15 * (band + 1))

@@ -1,0 +1,111 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using Autodesk.AutoCAD.ApplicationServices;
+using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.AutoCAD.Geometry;
+using Autodesk.AutoCAD.GraphicsInterface;
+using Autodesk.Civil.DatabaseServices;
+using AeccCustomDraw.Logic;
+using static AeccCustomDraw.Tests.BandTests;
+
+namespace AeccCustomDraw.Tests
+{
+    /// <summary>The example's geometry views (bands 0.03 × 1000 = 30 high): D2 JH at Y=-1100, D3 MLIT at -1500
+    /// (VG, HG, MLIT_2009HG), D4 HRDB at -1900. Alignment: tangent 0–100, spiral A=√(40·200) 100–140, arc R=200
+    /// left 140–220, spiral 220–260, tangent; the arc level sits 12.5 below the centre line (1000·2.5/200).</summary>
+    public class GeometryBandTests
+    {
+        static Primitive Text(List<Primitive> ps, string s) => ps.First(p => p.Text != null && p.Text.Contains(s));
+        static bool HasLine(List<Primitive> ps, double x1, double y1, double x2, double y2) => ps.Any(p => p.Kind == "line"
+            && Math.Abs(p.Points[0].X - x1) < 1e-3 && Math.Abs(p.Points[0].Y - y1) < 1e-3 && Math.Abs(p.Points[1].X - x2) < 1e-3 && Math.Abs(p.Points[1].Y - y2) < 1e-3);
+        static IEnumerable<DBObject> ModelSpace(Database db) => ((BlockTableRecord)db.CurrentSpaceId.GetObject(OpenMode.ForRead)).Cast<ObjectId>().Select(id => id.GetObject(OpenMode.ForRead));
+
+        [Fact]
+        public void JhLayoutShowsCurvePointsMarkersAndTheBanner()
+        {
+            var ps = Draw(View(Open(), "D2"));
+            Assert.Equal(157.875, Text(ps, "2000.000").Points[0].X, 3);      // PVI symbol at 150: radius, length, grades, station
+            Assert.Contains(ps, p => p.Text == "80.000");
+            Assert.Contains(ps, p => p.Text == "2.000 %");
+            Assert.Equal(109.167, Text(ps, "52.700").Points[0].X, 3);         // slip 7: BVC marker captions 50.5+0.02·110
+            Assert.Contains(ps, p => p.Text == "+10.000");
+            Assert.Equal(-1157.25, Text(ps, "R=200.000").Points[0].Y, 3);     // arc level 12.5 below the centre line
+            Assert.Contains(ps, p => p.Text == "1+0.000");                    // KA station marker
+            Assert.True(HasLine(ps, 220, -1157.5, 260, -1145));               // outgoing spiral ramps back (infinite radius out)
+            Assert.Contains(ps, p => p.Text == "{\\fStandard;DL=45.0}");
+            Assert.True(HasLine(ps, 110, -1023, 110, -1100));                 // slip 5: BVC drop line from 52.7, not the PVI's 53.5
+        }
+
+        [Fact]
+        public void MlitLayoutShowsGradesLevelChordAnd2009Band()
+        {
+            var ps = Draw(View(Open(), "D3"));
+            Assert.Contains(ps, p => p.Text == "i=2.000 %");
+            Assert.Contains(ps, p => p.Text == "L=150.000m");
+            Assert.Equal(new Point3d(150, -1515, 0), Text(ps, "53.500").Points[0]);
+            Assert.True(HasLine(ps, 140, -1557.5, 220, -1557.5));              // slip 2: level chord
+            Assert.Contains(ps, p => p.Text == "{\\fStandard;R=200.000}" && Math.Abs(p.Points[0].Y + 1587.25) < 1e-3); // slip 1: 2009 band in place
+            Assert.Contains(ps, p => p.Text == "{\\fStandard;VCL=80.000m}");
+        }
+
+        [Fact]
+        public void HrdbLayoutShowsSignedGradesIpLabelAndDropLines()
+        {
+            var ps = Draw(View(Open(), "D4"));
+            Assert.Equal(225, Text(ps, "I=-2.000 %").Points[0].X, 3);
+            var ip = Text(ps, "IP.1 (L)");                                    // slip 3: an arc inside the view keeps its line and IP label
+            Assert.Contains("TL=40.542 CL=80.000 SL=4.068", ip.Text);         // 200·tan(0.2), 80, 200·(1/cos(0.2)-1)
+            Assert.True(HasLine(ps, 140, -1957.5, 220, -1957.5));
+            Assert.Contains(ps, p => p.Text == "{\\fStandard;KE=260.000}");
+            Assert.Contains(ps, p => p.Text == "{\\fStandard;P=1+50.000}");
+        }
+
+        [Fact]
+        public void ExplodeAfterARegenAddsOneTriangle()
+        {
+            var db = Open();
+            host.RunLine("REGEN");
+            host.RunLine("EXPLODE");
+            var texts = ModelSpace(db).OfType<MText>().Select(t => t.Contents).ToList();
+            Assert.Equal(new[] { "{\\fStandard;1:1000}", "{\\fStandard;1:100}", "{\\fStandard;S}" }, texts); // last banner: HRDB, flag 1
+            Assert.Equal(3, ModelSpace(db).OfType<Line>().Count());
+        }
+
+        [Fact]
+        public void ExportDrawsTheTriangleWithTheVerticalScaleAndHrdbFlag()
+        {
+            var db = Open();
+            AcrxEntryPoint.CommandWillStart(null, new CommandEventArgs("EXPORTC3DDRAWING"));
+            try { Draw(View(db, "D2")); Draw(View(db, "D4")); }
+            finally { AcrxEntryPoint.CommandWillStart(null, new CommandEventArgs("")); }
+            var texts = ModelSpace(db).OfType<MText>().Select(t => t.Contents).ToList();
+            Assert.Equal(2, texts.Count(t => t == "{\\fStandard;1:100}"));   // slip 4: 1000/10, not 1000/15
+            Assert.Single(texts, "{\\fStandard;S}");                         // slip 4: HRDB flag 1
+        }
+
+        [Fact]
+        public void AViewNotFoundDrawsNoBandOfAnotherView()
+        {
+            var db = Open();
+            var d0 = View(db, "D0");
+            Draw(d0);
+            var wd = new RecordingWorldDraw();
+            var stray = new ProfileView { AlignmentId = d0.AlignmentId, BottomBands = d0.BottomBands };
+            Assert.False(MyPlugin.acrxEntryPoint.JPAeccProfileViewBandDraw(stray, new Point3d(0, -300, 0), 0, wd)); // slip 6
+            Assert.Empty(wd.Primitives);
+        }
+
+        [Fact]
+        public void LiftedGradeLabelStepsStraightDown()
+        {
+            Open();
+            var g = new CGPObjEx { DrawType = 2, IsLiftUp = true, Length = 5, Radius = 2, TextHeight = 2.5, Position = new Point3d(0, 0, 0) };
+            var wd = new RecordingWorldDraw();
+            g.Create(wd);
+            var lines = wd.Primitives.Where(p => p.Kind == "line").ToList();
+            Assert.Contains(lines, p => p.Points[0].X == 1 && p.Points[1].X == 1 && p.Points[1].Y < p.Points[0].Y); // slip 8: the step
+            Assert.DoesNotContain(lines, p => p.Points[0].X == 0 && p.Points[1].X == 1 && p.Points[1].Y < p.Points[0].Y);
+        }
+    }
+}
