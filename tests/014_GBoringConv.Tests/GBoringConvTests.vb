@@ -117,4 +117,29 @@ Public Class GBoringConvTests
         Assert.Equal(2, index.Count)
         Assert.StartsWith(bare, CStr(index.Single(Function(r) CInt(r("id")) = 1)("path")))
     End Sub
+
+    <Fact>
+    Public Sub ReconnectSkipsLayersAlreadyInTheMapBesideAnUngroupedOne()
+        Dim sdf As String = Convert(NewSdf(), {Delivery})
+        Dim layers As MgLayerCollection = AcMapMap.GetCurrentMap().GetLayers()
+        Dim loose As MgLayerBase = AcMapLayer.Create(layers.GetItem(0).GetLayerDefinition(), New MgResourceService())
+        loose.SetName("その他")
+        layers.Add(loose)
+        Dim frm As GBoringConv.Dialog1 = Application.OpenForms.OfType(Of GBoringConv.Dialog1)().Last()
+        Assert.True(CBool(Invoke(frm, "SdfFileConnect", sdf)))
+        Assert.Equal(3, layers.Count)
+    End Sub
+
+    <Fact>
+    Public Sub WatcherReportsACancelledCommand()
+        Dim h As New Host(New PeekableReader(New String() {}), New StringWriter())
+        Dim doc As Autodesk.AutoCAD.ApplicationServices.Document = h.NewDocument()
+        Dim watcher As New GBoringConv.CAD.AutoCAD.BoringBaseMapDbWatcher(doc)
+        Dim ended As GBoringConv.CAD.AutoCAD.TelnenixCommandEventArgs = Nothing
+        AddHandler watcher.CommandEnded, Sub(s, e) ended = e
+        watcher.SendStringToExecute("_ADESETCRDSYS", False, True, False)
+        doc.RaiseCommandCancelled("ADESETCRDSYS")
+        Assert.NotNull(ended)
+        Assert.True(ended.Cancel)
+    End Sub
 End Class
