@@ -610,9 +610,9 @@ Public Class ACADVBDotNetCls
         ' The image is captured at the window's device-independent size.
         Using img = doc.CapturePreviewImage(Convert.ToUInt32(sz.Width), Convert.ToUInt32(sz.Height))
 
-            ' Save it, indicating the format (based on the original filename)
+            ' Save it, indicating the format (based on the chosen filename)
 
-            img.Save(FileName, GetFormat(s))
+            img.Save(FileName, GetFormat(FileName))
         End Using
     End Sub
 

@@ -423,8 +423,6 @@ Public Class Dekigatakanri
                                           True)
                 objKanriSurface.Rebuild()
 
-                tr.Commit()
-
                 'サーフェス名を配列に記録
                 Dim sPinfo As GeneralSurfaceProperties = objKanriSurface.GetGeneralProperties
                 Dim sVinfo As VolumeSurfaceProperties = objKanriSurface.GetVolumeProperties
@@ -435,6 +433,7 @@ Public Class Dekigatakanri
                 flineobjID = Nothing
                 objKanriSurface.Dispose()
             Next ii
+            tr.Commit()
         End Using
 
         Return makeGridVolumeSurf
@@ -948,6 +947,7 @@ Public Class Dekigatakanri
                 Try
                     Dim civilDoc As CivilDocument = CivilApplication.ActiveDocument
                     Dim cogoPoints As CogoPointCollection = civilDoc.CogoPoints
+                    Dim RemoveNumbers As New List(Of UInteger)
                     For Each cogoPointId As ObjectId In cogoPoints
 
                         Dim cogoPnt As CogoPoint =
@@ -959,7 +959,10 @@ Public Class Dekigatakanri
                                 Exit For
                             End If
                         Next
-                        If found = True Then cogoPoints.Remove(cogoPnt.PointNumber) '存在する場合
+                        If found = True Then RemoveNumbers.Add(cogoPnt.PointNumber) '存在する場合
+                    Next
+                    For Each Number As UInteger In RemoveNumbers
+                        cogoPoints.Remove(Number)
                     Next
                     tr.Commit()
                 Catch ex As System.SystemException

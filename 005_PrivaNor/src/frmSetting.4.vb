@@ -18,6 +18,11 @@ Partial Public Class frmSetting
         _tabPageManager.ChangeTabPageVisible(3, False)
         _tabPageManager.ChangeTabPageVisible(2, False)
 
+        'Grid間隔と設計エリア指定の欄を表示する
+        GrpGridInterval.Visible = True
+        Panel1.Visible = True
+        dgvDesignArea.Visible = True
+
         '格子間隔の初期値
         GridInterval = GetGridIntervalFromView()
         DKanri.SetGridInterval(GridInterval)
@@ -292,14 +297,16 @@ Partial Public Class frmSetting
             If p > 0 Then Values(Line.Substring(0, p).Trim()) = Line.Substring(p + 1).Trim()
         Next
         Dim V = Function(Key As String) If(Values.ContainsKey(Key), Values(Key), "")
+        'ファイル・フォルダ名は完全パスにする（相対パスは現在のフォルダから）
+        Dim F = Function(Key As String) If(V(Key) = "", "", Path.GetFullPath(V(Key)))
 
-        txtTemplateFolder.Text = V("TemplateFolder")
-        txtKanriKijunFile.Text = V("KanrichiINIFileName")
-        txtImportFolder.Text = V("ImportFolder")
-        txtExportFolder.Text = V("ExportFolder")
-        txtLegendTableIni.Text = V("LegendTabalesINIFileName")
-        txtLandXMLFileName.Text = V("LandXMLFileName")
-        txtCloudFile.Text = V("CloudFile")
+        txtTemplateFolder.Text = F("TemplateFolder")
+        txtKanriKijunFile.Text = F("KanrichiINIFileName")
+        txtImportFolder.Text = F("ImportFolder")
+        txtExportFolder.Text = F("ExportFolder")
+        txtLegendTableIni.Text = F("LegendTabalesINIFileName")
+        txtLandXMLFileName.Text = F("LandXMLFileName")
+        txtCloudFile.Text = F("CloudFile")
         txtDesignSurface.Text = V("DesignSurface")
         txtPointXloudSurface.Text = V("PointCloudSurface")
         CheckBox1.Checked = (V("CsvOutput") = "True")

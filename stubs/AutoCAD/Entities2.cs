@@ -83,6 +83,39 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return Segments;
         }
         public override double GetParameterAtPoint(Point3d p) => ClosestParam(p);
+        /// <summary>The polyline moved sideways by the distance (positive: to the left of its direction),
+        /// segments joined where their offset lines meet; for straight segments only.</summary>
+        public override DBObjectCollection GetOffsetCurves(double offsetDist)
+        {
+            if (HasBulges) return base.GetOffsetCurves(offsetDist);
+            int n = Vertices.Count, segs = Segments;
+            var lines = new List<(Point2d a, Vector2d d)>();
+            for (int i = 0; i < segs; i++)
+            {
+                Point2d a = Vertices[i].Point, b = Vertices[(i + 1) % n].Point;
+                var d = (b - a).GetNormal(); var left = new Vector2d(-d.Y, d.X) * offsetDist;
+                lines.Add((a + left, d));
+            }
+            Point2d Meet(int i, int j)
+            {
+                var (p, u) = lines[i]; var (q, v) = lines[j];
+                double c = u.X * v.Y - u.Y * v.X;
+                if (Math.Abs(c) < 1e-12) return q;
+                double t = ((q.X - p.X) * v.Y - (q.Y - p.Y) * v.X) / c;
+                return p + u * t;
+            }
+            var r = new Polyline { Closed = Closed, Elevation = Elevation, Normal = Normal, Layer = Layer, Color = Color };
+            for (int i = 0; i < n; i++)
+            {
+                Point2d pt;
+                if (Closed) pt = Meet((i - 1 + segs) % segs, i);
+                else if (i == 0) pt = lines[0].a;
+                else if (i == n - 1) pt = lines[segs - 1].a + lines[segs - 1].d * (Vertices[i].Point - Vertices[i - 1].Point).Length;
+                else pt = Meet(i - 1, i);
+                r.AddVertexAt(i, pt, 0, 0, 0);
+            }
+            return new DBObjectCollection { r };
+        }
         public override double Area
         {
             get

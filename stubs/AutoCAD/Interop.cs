@@ -105,7 +105,8 @@ namespace Autodesk.AutoCAD.Interop
             public string Name => System.IO.Path.GetFileName(Document.Name);
             public string FullName => Document.Name;
             public string Path => System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(Document.Name));
-            public void SendCommand(string command) => HostHooks.Execute(Document, command);
+            /// <summary>Runs at once (as ActiveX SendCommand does from outside a command), the words answering its prompts.</summary>
+            public void SendCommand(string command) => HostHooks.RunNow(Document, command.Split(' ', '\r', '\n'));
             public Common.AcadDatabase Database => Document.Database;
             public AcadApplication Application => AcadStandIn.Application;
             public void Regen(int which) => Document.Editor.Regen();

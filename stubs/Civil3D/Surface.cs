@@ -142,6 +142,37 @@ namespace Autodesk.Civil.DatabaseServices
             }
             throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NotApplicable, "boundary from " + e.GetType().Name);
         }
+        /// <summary>The triangles the surface shows (TIN faces, or the two triangles of each grid cell), in plan.</summary>
+        protected virtual IEnumerable<Point3d[]> DisplayTriangles() => Enumerable.Empty<Point3d[]>();
+        /// <summary>The surface's border when it has no outer boundary.</summary>
+        protected virtual List<Point3d> DefaultBorder() => new List<Point3d>();
+        /// <summary>The outlines of its border: the outer boundaries, else the default border; closed.</summary>
+        internal List<List<Point3d>> Borders()
+        {
+            var outer = Boundaries.Where(b => b.BoundaryType == SurfaceBoundaryType.Outer).Select(b => b.Outline.ToList()).ToList();
+            if (outer.Count == 0 && DefaultBorder().Count > 2) outer.Add(DefaultBorder());
+            foreach (var o in outer) if (o.Count > 0 && o[0].DistanceTo(o[o.Count - 1]) > 1e-9) o.Add(o[0]);
+            return outer;
+        }
+        Styles.SurfaceStyle Style => StyleId.IsValid ? StyleId.GetObject(OpenMode.ForRead) as Styles.SurfaceStyle : null;
+        bool Shows(Styles.SurfaceDisplayStyleType t) => Style == null || Style.GetDisplayStylePlan(t).Visible;
+        /// <summary>What the surface's style shows, as one block reference (an anonymous block added to the
+        /// drawing) holding a closed 3D polyline per border (when the style shows the border and the exterior
+        /// boundaries) and per triangle (when it shows triangles).</summary>
+        public override void Explode(DBObjectCollection entitySet)
+        {
+            var parts = new List<Autodesk.AutoCAD.DatabaseServices.Entity>();
+            if (Shows(Styles.SurfaceDisplayStyleType.Border) && (Style == null || Style.BoundaryStyle.DisplayExteriorBoundaries))
+                foreach (var b in Borders()) parts.Add(new Polyline3d(Poly3dType.SimplePoly, new Point3dCollection(b.Take(b.Count - 1).ToArray()), true) { Layer = Layer });
+            if (Shows(Styles.SurfaceDisplayStyleType.Triangles))
+                foreach (var t in DisplayTriangles()) parts.Add(new Polyline3d(Poly3dType.SimplePoly, new Point3dCollection(t), true) { Layer = Layer });
+            var bt = (BlockTable)Database.BlockTableId.GetObject(OpenMode.ForWrite);
+            int n = 1; while (bt.Has("*U" + n)) n++;
+            var rec = new BlockTableRecord { Name = "*U" + n };
+            var recId = bt.Add(rec);
+            foreach (var e in parts) rec.AppendEntity(e);
+            entitySet.Add(new BlockReference(Point3d.Origin, recId) { Layer = Layer });
+        }
         protected static ObjectId Append(Database db, Surface s)
         {
             var bt = (BlockTable)db.BlockTableId.GetObject(OpenMode.ForRead);
@@ -229,9 +260,10 @@ namespace Autodesk.Civil.DatabaseServices
             GeneralSurfaceProperties.Of(Points.Where(p => Boundaries.Count == 0 || InsideBoundaries(p.X, p.Y)));
 
         protected override IEnumerable<Point3d> ExtentPoints() => Points;
+        protected override IEnumerable<Point3d[]> DisplayTriangles() => Triangles.Select(t => new[] { Points[t[0]], Points[t[1]], Points[t[2]] });
         protected override void DrawGeometry(WorldDraw wd)
         {
-            foreach (var t in Triangles) wd.Geometry.Polygon(new Point3dCollection { Points[t[0]], Points[t[1]], Points[t[2]] });
+            foreach (var t in Triangles) wd.Geometry.Polyline(new Point3dCollection { Points[t[0]], Points[t[1]], Points[t[2]], Points[t[0]] }, Vector3d.ZAxis, IntPtr.Zero);
         }
 
         // Bucket index of the triangles by their plan bounds, made on first look-up.
@@ -302,7 +334,9 @@ namespace Autodesk.Civil.DatabaseServices
     {
         [JsonProperty] public ObjectId BaseSurfaceId { get; set; }
         [JsonProperty] public ObjectId ComparisonSurfaceId { get; set; }
-        public override string DisplayName => "TIN Volume Surface";
+        /// <summary>The host names a volume surface by the kind of surface it is built as (the code finds
+        /// grid-volume surfaces among "Grid Surface"s).</summary>
+        public override string DisplayName => "TIN Surface";
         public static ObjectId Create(string name, ObjectId baseSurfaceId, ObjectId comparisonSurfaceId) =>
             Append(baseSurfaceId.Database, new TinVolumeSurface { Name = name, BaseSurfaceId = baseSurfaceId, ComparisonSurfaceId = comparisonSurfaceId });
         Surface Base => (Surface)BaseSurfaceId.GetObject(OpenMode.ForRead);
@@ -353,9 +387,40 @@ namespace Autodesk.Civil.DatabaseServices
         }
         public override GeneralSurfaceProperties GetGeneralProperties() => GeneralSurfaceProperties.Of(NodePoints());
         protected override IEnumerable<Point3d> ExtentPoints() => NodePoints();
+        /// <summary>The cells whose four corners have values, as (lower-left, lower-right, upper-right, upper-left).</summary>
+        IEnumerable<Point3d[]> Cells()
+        {
+            for (long j = J0; j < J0 + Rows - 1; j++) for (long i = I0; i < I0 + Columns - 1; i++)
+                {
+                    double?[] z = { Node(i, j), Node(i + 1, j), Node(i + 1, j + 1), Node(i, j + 1) };
+                    if (z.Any(v => v == null)) continue;
+                    yield return new[] { new Point3d(i * SpacingX, j * SpacingY, z[0].Value), new Point3d((i + 1) * SpacingX, j * SpacingY, z[1].Value),
+                        new Point3d((i + 1) * SpacingX, (j + 1) * SpacingY, z[2].Value), new Point3d(i * SpacingX, (j + 1) * SpacingY, z[3].Value) };
+                }
+        }
+        protected override IEnumerable<Point3d[]> DisplayTriangles() => Cells().SelectMany(c => new[] { new[] { c[0], c[1], c[2] }, new[] { c[0], c[2], c[3] } });
+        protected override List<Point3d> DefaultBorder()
+        {
+            var p = NodePoints().ToList();
+            if (p.Count == 0) return new List<Point3d>();
+            double x0 = p.Min(q => q.X), y0 = p.Min(q => q.Y), x1 = p.Max(q => q.X), y1 = p.Max(q => q.Y);
+            return new List<Point3d> { new Point3d(x0, y0, 0), new Point3d(x1, y0, 0), new Point3d(x1, y1, 0), new Point3d(x0, y1, 0) };
+        }
+        /// <summary>The border; with an elevation analysis, each cell filled in the colour of the band that
+        /// holds its mean value.</summary>
         protected override void DrawGeometry(WorldDraw wd)
         {
-            foreach (var b in Boundaries) wd.Geometry.Polyline(new Point3dCollection(b.Outline.ToArray()), Vector3d.ZAxis, IntPtr.Zero);
+            short own = wd.SubEntityTraits.Color;
+            foreach (var c in ElevationRanges.Count == 0 ? Enumerable.Empty<Point3d[]>() : Cells())
+            {
+                double z = c.Average(p => p.Z);
+                var band = ElevationRanges.FirstOrDefault(r => r.MinimumElevation <= z && z <= r.MaximumElevation);
+                if (band?.Scheme == null) continue;
+                wd.SubEntityTraits.Color = band.Scheme.ColorIndex;
+                wd.Geometry.Polygon(new Point3dCollection(c.Select(p => new Point3d(p.X, p.Y, 0)).ToArray()));
+            }
+            wd.SubEntityTraits.Color = own;
+            foreach (var b in Borders()) wd.Geometry.Polyline(new Point3dCollection(b.ToArray()), Vector3d.ZAxis, IntPtr.Zero);
         }
         /// <summary>Fills the nodes over the plan box from the value function (null: no value there).</summary>
         protected void Sample(double minX, double minY, double maxX, double maxY, Func<double, double, double?> value)
@@ -380,7 +445,7 @@ namespace Autodesk.Civil.DatabaseServices
     {
         [JsonProperty] public ObjectId BaseSurfaceId { get; set; }
         [JsonProperty] public ObjectId ComparisonSurfaceId { get; set; }
-        public override string DisplayName => "Grid Volume Surface";
+        public override string DisplayName => "Grid Surface";
 
         public static ObjectId Create(string name, ObjectId baseSurfaceId, ObjectId comparisonSurfaceId, double spacingX, double spacingY, double orientation)
         {
