@@ -278,7 +278,7 @@ Public Module Connection
             Return Nothing
         End If
 
-        SaveXml(Supportpth + "\" + resource.Name + ".layer", layerDefXml)
+        SaveXml(Supportpth + IO.Path.DirectorySeparatorChar + resource.Name + ".layer", layerDefXml)
 
         Dim buffer As Byte() = StringToBytes(layerDefXml)
         Dim byteSource = New MgByteSource(buffer, buffer.Length)
