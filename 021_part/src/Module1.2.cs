@@ -948,7 +948,7 @@ internal partial class Module1
 
     internal static unsafe void ClearSafeArrayHolder(ATL.SafeArrayHolder* self)
     {
-        int hr = DestroySafeArray(self);
+        int hr = DestroySafeArray((SafeArrayHandle*)self);
     }
 
     internal static unsafe ATL.SafeArrayHolder* InitSafeArrayHolder(ATL.SafeArrayHolder* self, tagSAFEARRAY* psaSrc)
@@ -1332,11 +1332,11 @@ internal partial class Module1
 
     /// <summary>
     /// The length is measured up to the terminator and passed through CheckedLength before the
-    /// three-argument overload copies. _Ptr must be non-null and terminated.
+    /// counted copy (AssignChars) copies. _Ptr must be non-null and terminated.
     /// </summary>
     internal static unsafe std.NativeHandle32* AssignFromCString(std.NativeHandle32* self, char* _Ptr)
     {
-        std.NativeHandle32* result = AssignFromCString(self, _Ptr, CheckedLength(GetCStringLength(_Ptr)));
+        std.NativeHandle32* result = AssignChars(self, _Ptr, CheckedLength(GetCStringLength(_Ptr)));
         return result;
     }
 

@@ -1,0 +1,404 @@
+// Stand-in for the native types 021_part's Module1 points at (MSVC STL `std`, ATL, the plug-in's
+// `GeometryInterop` records and its own native types, the COM interfaces as raw interface pointers):
+// opaque unmanaged structs, only ever used through pointers. Generated from the build errors.
+public struct AbsHandle { }
+public struct AeccCursor { }
+public struct AeccDocumentHolder { }
+public struct AeccExportSiteAlignment { public struct AeccAilgnmentInfo { } public struct AeccSiteInfo { } }
+public struct AeccPoint { }
+public struct AeccRoadGmExportCMD { }
+public struct AhaHandle { }
+public struct AhbHandle { }
+public struct AhcHandle { }
+public struct AhdHandle { }
+public struct AhwHandle { }
+public struct AhyHandle { }
+public struct AiaHandle { }
+public struct AigHandle { }
+public struct AiiHandle { }
+public struct AikHandle { }
+public struct AimHandle { }
+public struct AinHandle { }
+public struct AipHandle { }
+public struct AiqHandle { }
+public struct AisHandle { }
+public struct AiuHandle { }
+public struct AiwHandle { }
+public struct AixHandle { }
+public struct AklTarget { }
+public struct AlignmentEntitiesHandle { }
+public struct AlignmentEntitiesTarget { }
+public struct AlignmentHandle { }
+public struct AlignmentRef { }
+public struct AlignmentSetHandle { }
+public struct AlignmentSetTarget { }
+public struct AlignmentsHandle { }
+public struct AlignmentSlotRefB { }
+public struct AlignmentsRef { }
+public struct AlignmentsTarget { }
+public struct AlignmentStyleHandle { }
+public struct AlignmentStylesCollectionHandle { }
+public struct AlignmentStylesHandle { }
+public struct AlignmentStylesRef { }
+public struct AlignmentStylesTarget { }
+public struct AlignmentTarget { }
+public struct AnlHandle { }
+public struct AnmHandle { }
+public struct AnnHandle { }
+public struct AnoHandle { }
+public struct BstrWrapper { public struct Data_t { } }
+public struct BufferPtr { }
+public struct ComBstr { }
+public struct ComparerRef { }
+public struct e { public struct __clr_placement_new_t { } }
+public struct ExceptionPlacement { public struct __clr_placement_new_t { } }
+public struct HICON__ { }
+public struct Holder { }
+public struct IAcadApplication { }
+public struct IAcadDatabase { }
+public struct IAcadDocument { }
+public struct IAcadLayer { }
+public struct IAcadSummaryInfo { }
+public struct IAeccAlignment { }
+public struct IAeccAlignmentCSGroup { }
+public struct IAeccAlignmentCSSGroup { }
+public struct IAeccAlignmentEntities { }
+public struct IAeccAlignmentEntity { }
+public struct IAeccAlignments { }
+public struct IAeccAlignmentSCGroup { }
+public struct IAeccAlignmentSCSCSGroup { }
+public struct IAeccAlignmentSCSGroup { }
+public struct IAeccAlignmentSCSSCSGroup { }
+public struct IAeccAlignmentSSCGroup { }
+public struct IAeccAlignmentSSGroup { }
+public struct IAeccAlignmentsSiteless { }
+public struct IAeccAlignmentSTGroup { }
+public struct IAeccAlignmentSTSGroup { }
+public struct IAeccAlignmentStyle { }
+public struct IAeccAlignmentStyles { }
+public struct IAeccAlignmentTSGroup { }
+public struct IAeccApplication { }
+public struct IAeccDatabase { }
+public struct IAeccDocument { }
+public struct IAeccLabelMinorStationSet { }
+public struct IAeccLabelMinorStationSetItem { }
+public struct IAeccPointGroup { }
+public struct IAeccProfile { }
+public struct IAeccProfilePVI { }
+public struct IAeccProfilePVICurve { }
+public struct IAeccProfilePVIs { }
+public struct IAeccProfiles { }
+public struct IAeccPropertyEnumCorridorType { }
+public struct IAeccPropertyString { }
+public struct IAeccSettingsAlignment { }
+public struct IAeccSettingsAlignmentStyles { }
+public struct IAeccSettingsAlignmentSuperElevation { }
+public struct IAeccSettingsCoordinateSystem { }
+public struct IAeccSettingsDrawing { }
+public struct IAeccSettingsProfile { }
+public struct IAeccSettingsProfileStyles { }
+public struct IAeccSettingsRoot { }
+public struct IAeccSettingsUnitZone { }
+public struct IAeccSite { }
+public struct IDispatch { }
+public struct IteratorBase { }
+public struct IteratorResult { }
+public struct LayerHandle { }
+public struct LayerRef { }
+public struct LayerTarget { }
+public struct ListIterator { }
+public struct ListNode { }
+public struct NativeHandle8A { }
+public struct NativeHandle8B { }
+public struct NativeHandle8C { }
+public struct NativeHandle8D { }
+public struct NodeAllocator5 { }
+public struct NodeIterator { }
+public struct ObjectCoreA { }
+public struct ObjectRefA { }
+public struct ProfileHandle { }
+public struct ProfilePviHandle { }
+public struct ProfilePvisHandle { }
+public struct ProfilePvisTarget { }
+public struct ProfileRefHandle { }
+public struct ProfilesHandle { }
+public struct ProfilesRef { }
+public struct ProfilesTarget { }
+public struct ProfileStylesHandle { }
+public struct ProfileStylesRef { }
+public struct ProfileStylesTarget { }
+public struct ProfileTarget { }
+public struct PropertyStringHandle { }
+public struct PropertyStringRef { }
+public struct PropertyStringTarget { }
+public struct RecordPlacement { public struct __clr_placement_new_t { } }
+public struct RoadGmBase { }
+public struct RoadGmHandle { }
+public struct RoadGmNode { }
+public struct SafeArrayHandle { }
+public struct SettingsAlignmentHandle { }
+public struct SettingsAlignmentRef { }
+public struct SettingsAlignmentTarget { }
+public struct SettingsProfileHandle { }
+public struct SettingsProfileRef { }
+public struct SettingsProfileTarget { }
+public struct SettingsRootHandle { }
+public struct SettingsRootRef { }
+public struct SettingsRootTarget { }
+public struct SitelessAlignmentsHandle { }
+public struct SitelessAlignmentsRef { }
+public struct SitelessAlignmentsTarget { }
+public struct StrArg { }
+public struct StringComparer { }
+public struct StringVectorPlacement { public struct __clr_placement_new_t { } }
+public struct tagSAFEARRAY { }
+public struct tagSAFEARRAYBOUND { }
+public struct TreeHead { }
+public struct TreeHeadRef { }
+public struct TreeRoot { }
+public struct ValueNodePlacement { public struct __clr_placement_new_t { } }
+public struct ValueRef { }
+public struct VectorPlacement { public struct __clr_placement_new_t { } }
+
+namespace ATL
+{
+    public struct AbsHandle { }
+    public struct AeccApplicationHandle { }
+    public struct AeccApplicationHolder { }
+    public struct AeccApplicationRef { }
+    public struct AeccDatabaseHolder { }
+    public struct AeccDatabaseRef { }
+    public struct AeccDocumentHolder { }
+    public struct AeccDocumentRef { }
+    public struct AimHandle { }
+    public struct AlignmentSlotHandle { }
+    public struct AlignmentSlotHandleB { }
+    public struct AlignmentSlotRefB { }
+    public struct AlignmentStyleSlot { }
+    public struct AlignmentStylesSlot { }
+    public struct CComVariant { }
+    public struct CoordinateSystemHandle { }
+    public struct CoordinateSystemHolder { }
+    public struct CoordinateSystemRef { }
+    public struct CorridorTypeHandle { }
+    public struct CorridorTypeHolder { }
+    public struct CorridorTypeRef { }
+    public struct CSGroupHandle { }
+    public struct CSGroupHolder { }
+    public struct CSGroupRef { }
+    public struct CSSGroupHandle { }
+    public struct CSSGroupHolder { }
+    public struct CSSGroupRef { }
+    public struct DatabaseHandle { }
+    public struct DatabaseHolder { }
+    public struct DatabaseRef { }
+    public struct DispatchHandle { }
+    public struct DispatchRef { }
+    public struct DocumentHandle { }
+    public struct DocumentHolder { }
+    public struct DocumentRef { }
+    public struct DrawingHandle { }
+    public struct DrawingHolder { }
+    public struct DrawingRef { }
+    public struct EntityHandle { }
+    public struct EntityHolder { }
+    public struct EntityWrapper { }
+    public struct ObjectCoreA { }
+    public struct ObjectCoreC { }
+    public struct ObjectCoreD { }
+    public struct ObjectRefA { }
+    public struct ObjectRefB { }
+    public struct ObjectRefC { }
+    public struct ObjectRefD { }
+    public struct PointGroupRef { }
+    public struct ProfileHandle2 { }
+    public struct ProfilePviHandle { }
+    public struct PVICurveHandle { }
+    public struct PVICurveHolder { }
+    public struct PVICurveRef { }
+    public struct SafeArrayHolder { }
+    public struct SCGroupHandle { }
+    public struct SCGroupHolder { }
+    public struct SCGroupRef { }
+    public struct SCSCSGroupHandle { }
+    public struct SCSCSGroupHolder { }
+    public struct SCSCSGroupRef { }
+    public struct SCSGroupHandle { }
+    public struct SCSGroupHolder { }
+    public struct SCSGroupRef { }
+    public struct SCSSCSGroupHandle { }
+    public struct SCSSCSGroupHolder { }
+    public struct SCSSCSGroupRef { }
+    public struct SSCGroupHandle { }
+    public struct SSCGroupHolder { }
+    public struct SSCGroupRef { }
+    public struct SSGroupHandle { }
+    public struct SSGroupHolder { }
+    public struct SSGroupRef { }
+    public struct STGroupHandle { }
+    public struct STGroupHolder { }
+    public struct STGroupRef { }
+    public struct STSGroupHandle { }
+    public struct STSGroupHolder { }
+    public struct STSGroupRef { }
+    public struct SummaryInfoHandle { }
+    public struct SummaryInfoHolder { }
+    public struct SummaryInfoRef { }
+    public struct SuperElevationHandle { }
+    public struct SuperElevationHolder { }
+    public struct SuperElevationRef { }
+    public struct TSGroupHandle { }
+    public struct TSGroupHolder { }
+    public struct TSGroupRef { }
+    public struct UnitZoneHandle { }
+    public struct UnitZoneHolder { }
+    public struct UnitZoneRef { }
+}
+
+namespace GeometryInterop
+{
+    public struct CurveCollectionImpl { }
+    public struct Exception { }
+    public struct GmCurveBuffer { }
+    public struct GmPntsRecord { }
+    public struct GridCell { }
+    public struct ILxNode { }
+    public struct IParserEventSink { public enum EventCode { kOk } }
+    public struct IStream { }
+    public struct IValidationEventSink { }
+    public struct NativeBlock01 { }
+    public struct NativeBlock02 { }
+    public struct NativeBlock05 { }
+    public struct NativeBlock06 { }
+    public struct NativeBlock07 { }
+    public struct NativeBlock08 { }
+    public struct NativeBlock10 { }
+    public struct NativeBlock15 { }
+    public struct NativeBlock17 { }
+    public struct NativeBlock17Derived { }
+    public struct NativeBlock22 { }
+    public struct NativeBlock23 { }
+    public struct NativeBlock24 { }
+    public struct NativeBlock25 { }
+    public struct NativeBlock27 { }
+    public struct NativeBlock28 { }
+    public struct NativeBlock29 { }
+    public struct NativeBlock30 { }
+    public struct NativeBlock37 { }
+    public struct NativeBlock38 { }
+    public struct NativeBlock39 { }
+    public struct NativeBlock41 { }
+    public struct NativeBlock42 { }
+    public struct NativeBlock42Derived { }
+    public struct NativeRecord082 { }
+    public struct NativeRecord092 { }
+    public struct NativeRecord111 { }
+    public struct NativeRecord111Derived { }
+    public struct NativeRecord113 { }
+    public struct NativeRecord113Derived { }
+    public struct NativeRecord114 { }
+    public struct NativeRecord114Derived { }
+    public struct NativeRecord115 { }
+    public struct NativeRecord123 { }
+    public struct NativeRecord125 { }
+    public struct NativeRecord126 { }
+    public struct NativeRecord127 { }
+    public struct NativeRecord132 { }
+    public struct NativeRecord14 { }
+    public struct NativeRecord172 { }
+    public struct NativeRecord192 { }
+    public struct NativeRecord372 { }
+    public struct NativeRecord572 { }
+    public struct NativeRecord652 { }
+    public struct NativeRecord662 { }
+    public struct NativeRecord672 { }
+    public struct NativeRecord822 { }
+    public struct Object { public enum ValidityEnum { kOk, EntireObjectIsValid = kOk } }
+    public struct PIImpl { }
+    public struct PIsImpl { }
+    public struct ProjectInfoImpl { }
+    public struct ProjectNameBaseLayout { }
+    public struct ProjectNameImpl { }
+    public struct ProjectPhaseImpl { }
+    public struct ProjectPhaseRootLayout { }
+    public struct PVI { }
+    public struct PVICollectionImpl { }
+    public struct PVIImpl { }
+    public struct PVIPntImpl { }
+    public struct RemarkBaseLayout { }
+    public struct RemarkImpl { }
+    public struct RoadGmCollectionImpl { }
+    public struct ValueNode { }
+    public struct Win32Exception { }
+}
+
+namespace fb
+{
+    public struct __l2 { public struct Pred { } }
+}
+
+namespace std
+{
+    public struct _Container_base0 { }
+    public struct _Iterator_base0 { }
+    public struct _One_then_variadic_args_t { }
+    public struct _Value_init_tag { }
+    public struct _Zero_then_variadic_args_t { }
+    public struct AlignmentInfoList { }
+    public struct Blob16Bytes039 { }
+    public struct Blob24Bytes017 { }
+    public struct Blob8Bytes014 { }
+    public struct Blob8Bytes036 { }
+    public struct Blob8Bytes058 { }
+    public struct Blob8Bytes065 { }
+    public struct CharPtrAllocator { }
+    public struct CharPtrHolder { }
+    public struct DoubleAllocator { }
+    public struct DoubleVector { }
+    public struct DoubleVectorPair { }
+    public struct DoubleVectorStorage { }
+    public struct DoubleVectorTidyGuard { }
+    public struct IntAllocator { }
+    public struct IntBlockAllocator { }
+    public struct IntHolder { }
+    public struct IntNodeAllocator { }
+    public struct IntVector { }
+    public struct LinkHandle { }
+    public struct LsAllocator { }
+    public struct MapBase { }
+    public struct MoveDispatchTag { }
+    public struct NativeHandle32 { }
+    public struct NodeAddressBase { }
+    public struct NodeAllocator { }
+    public struct NodeBaseHandle { }
+    public struct OrderedMapRef { }
+    public struct OrderedSetRef { }
+    public struct PointAllocator { }
+    public struct PviList { }
+    public struct PviListPair { }
+    public struct PviNodeAllocator { }
+    public struct RecordHandle { }
+    public struct RoadGmList { }
+    public struct SetBase { }
+    public struct SetHandle { }
+    public struct SiteInfoList { }
+    public struct SlotCursor { }
+    public struct SlotIterator { }
+    public struct SlotRef { }
+    public struct StringRef { }
+    public struct StringVector { }
+    public struct TreeBase { }
+    public struct TreeIteratorHolder { }
+    public struct TreeMapBase { }
+    public struct TreeMapCore { }
+    public struct TreeNodeBase2 { }
+    public struct TreeNodeCore { }
+    public struct TreeSlotA { }
+    public struct TreeSlotB { }
+    public struct TreeSlotC { }
+    public struct UIntAllocator { }
+    public struct UIntVector { }
+    public struct UIntVectorPair { }
+    public struct UIntVectorStorage { }
+    public struct UIntVectorTidyGuard { }
+}
