@@ -86,6 +86,19 @@ namespace LandXmlInEx.Tests
         }
 
         [Fact]
+        public void RepeatedCrossSectionNamesGetRisingSerialNumbers()
+        {
+            var doc = XDocument.Load(Sample);
+            var sects = doc.Descendants().Where(e => e.Name.LocalName == "CrossSect").ToList();
+            var third = new XElement(sects[1]);
+            third.SetAttributeValue("sta", "40");
+            sects[0].AddAfterSelf(third);
+            foreach (var c in doc.Descendants().Where(e => e.Name.LocalName == "CrossSect")) c.SetAttributeValue("name", "No.1");
+            var (db, _) = Run("AeccLandXMLInEx", "@file " + Copy(doc));
+            Assert.Equal(new[] { "No.1:20", "No.1_2:40", "No.1_3:60" }, All<SampleLine>(db).OrderBy(s => s.Station).Select(s => s.Name + ":" + s.Station));
+        }
+
+        [Fact]
         public void FileWithTwoAlignmentsImportsTheOnePickedInTheSelectionForm()
         {
             var doc = XDocument.Load(Sample);
