@@ -64,6 +64,33 @@ namespace AlignmentCalc.Tests
         }
 
         [Fact]
+        public void GroupWithoutItsLastPartTurningLeftAndABackwardEquation()
+        {
+            var db = new Host(new PeekableReader(new string[0]), new StringWriter()).NewDocument().Database;
+            var al = (Alignment)Alignment.Create(CivilDocument.GetCivilDocument(db), "SC", ObjectId.Null, "0", "", "").GetObject(OpenMode.ForWrite);
+            al.StationIndexIncrement = 1000;
+            al.Entities.Add(new AlignmentEntityDefinition { Type = AlignmentEntityType.Line, Start = new[] { 0.0, 0.0 }, Direction = 0, Length = 100 });
+            al.Entities.Add(new AlignmentEntityDefinition
+            {
+                Type = AlignmentEntityType.SpiralCurve,
+                Parts = new List<AlignmentEntityDefinition>
+                {
+                    new AlignmentEntityDefinition { Type = AlignmentEntityType.Spiral, RadiusOut = 150, Length = 40, Turn = "Left" },
+                    new AlignmentEntityDefinition { Type = AlignmentEntityType.Arc, Radius = 150, Length = 50, Turn = "Left" },
+                },
+            });
+            al.Entities.Add(new AlignmentEntityDefinition { Type = AlignmentEntityType.Line, Length = 60 });
+            al.StationEquations.Add(130, 100, Autodesk.Civil.StationEquationType.Increasing);
+
+            var rows = MainPoints(al);
+            Assert.Equal(new[] { "BP", "KA1-1", "KE1-1", "EC1", "EP" }, rows.Select(r => F(r, "name")));
+            // From raw 130 on the stations run 30 back; those below the equation's back station get "#".
+            Assert.Equal(new[] { "0+00.000000", "0+100.000000", "#0+110.000000", "0+160.000000", "0+220.000000" }, rows.Select(r => F(r, "station")));
+            Assert.Equal(new double?[] { double.NegativeInfinity, -150, Math.Round(-Math.Sqrt(150 * 40), 9) }, new[] { "radiusIn", "radiusOut", "aValue" }.Select(f => (double?)F(rows[1], f)).Select(v => v.HasValue ? Math.Round(v.Value, 9) : v));
+            Assert.Equal(-150, (double?)F(rows[2], "radiusIn"));
+        }
+
+        [Fact]
         public void UnsupportedEntityStopsWithTheMessage()
         {
             var db = new Host(new PeekableReader(new string[0]), new StringWriter()).NewDocument().Database;
