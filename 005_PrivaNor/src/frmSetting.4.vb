@@ -27,9 +27,15 @@ Partial Public Class frmSetting
         GridInterval = GetGridIntervalFromView()
         DKanri.SetGridInterval(GridInterval)
 
-        '一時保管した設定があれば読み込む
+        '一時保管した設定があれば読み込む。なければこのセッションで設定済みのファイル・フォルダを引き継ぐ
         If File.Exists(Path.GetTempPath() & SettingTmpFileName) Then
             Call ReadSettingFile(Path.GetTempPath() & SettingTmpFileName)
+        ElseIf INITIALFILENAME.TemplateFolder <> "" OrElse INITIALFILENAME.KanrichiINIFileName <> "" OrElse INITIALFILENAME.ImportFolder <> "" OrElse
+               INITIALFILENAME.ExportFolder <> "" OrElse INITIALFILENAME.LegendTabalesINIFileName <> "" Then
+            Call ApplySettings(New Dictionary(Of String, String) From {
+                {"TemplateFolder", INITIALFILENAME.TemplateFolder}, {"KanrichiINIFileName", INITIALFILENAME.KanrichiINIFileName},
+                {"ImportFolder", INITIALFILENAME.ImportFolder}, {"ExportFolder", INITIALFILENAME.ExportFolder},
+                {"LegendTabalesINIFileName", INITIALFILENAME.LegendTabalesINIFileName}, {"CsvOutput", INITIALFILENAME.CsvOutput.ToString()}})
         End If
     End Sub
 
@@ -296,7 +302,12 @@ Partial Public Class frmSetting
             Dim p As Integer = Line.IndexOf("="c)
             If p > 0 Then Values(Line.Substring(0, p).Trim()) = Line.Substring(p + 1).Trim()
         Next
-        Dim V = Function(Key As String) If(Values.ContainsKey(Key), Values(Key), "")
+        Call ApplySettings(Values)
+    End Sub
+
+    '設定（名前→値）をフォームと管理値に反映する
+    Private Sub ApplySettings(ByVal Values As Dictionary(Of String, String))
+        Dim V = Function(Key As String) If(Values.ContainsKey(Key) AndAlso Values(Key) IsNot Nothing, Values(Key), "")
         'ファイル・フォルダ名は完全パスにする（相対パスは現在のフォルダから）
         Dim F = Function(Key As String) If(V(Key) = "", "", Path.GetFullPath(V(Key)))
 
