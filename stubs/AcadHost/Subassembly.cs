@@ -31,8 +31,7 @@ namespace AcadHost
         }
 
         /// <summary>SUBASSEMBLY: assembly file, class name, "station,offset,elevation", then name=value lines
-        /// (parameters, targets by handle or name; Mode=Layout, Baseline=alignment, SubassemblyOffset=,
-        /// SubassemblyElevation=) up to an empty line.</summary>
+        /// (parameters, targets by handle or name; Mode=Layout, Baseline=alignment, SubassemblyOffset=) up to an empty line.</summary>
         [CommandMethod("SUBASSEMBLY")]
         public static void Subassembly()
         {
@@ -118,7 +117,6 @@ namespace AcadHost
                 case "mode": s.Mode = (CorridorMode)Enum.Parse(typeof(CorridorMode), val, true); return true;
                 case "baseline": s.CurrentAlignmentId = Resolve(s.Database, val); if (s.CurrentAlignmentId.IsNull) throw new ArgumentException("No alignment \"" + val + "\" in the drawing."); return true;
                 case "subassemblyoffset": s.CurrentSubassemblyOffset = double.Parse(val, inv); return true;
-                case "subassemblyelevation": s.CurrentSubassemblyElevation = double.Parse(val, inv); return true;
             }
             var target = logical.FirstOrDefault(t => string.Equals(t.Item1, key, StringComparison.OrdinalIgnoreCase));
             // A target names an object of the drawing; a value that names none goes to the input of that name.

@@ -12,7 +12,7 @@ using Autodesk.Civil.DatabaseServices;
 namespace Autodesk.Civil.Runtime
 {
     public enum ParamAccessType { Input = 1, Output = 2 }
-    public enum ParamLogicalNameType { Alignment = 1, Surface = 2, Profile = 3, OffsetTarget = 4, ElevationTarget = 5 }
+    public enum ParamLogicalNameType { Alignment = 1, Surface = 2, Profile = 3, OffsetTarget = 4 }
     public enum CorridorMode { Design = 0, Layout = 1 }
     public enum CorridorError
     {
@@ -116,10 +116,8 @@ namespace Autodesk.Civil.Runtime
         public double CurrentOffset { get; set; }
         public double CurrentElevation { get; set; }
         public double CurrentSubassemblyOffset { get; set; }
-        public double CurrentSubassemblyElevation { get; set; }
-        /// <summary>The baseline alignment and profile of the corridor region (Null: a straight baseline along X).</summary>
+        /// <summary>The baseline alignment of the corridor region (Null: a straight baseline along X).</summary>
         public ObjectId CurrentAlignmentId { get; set; }
-        public ObjectId CurrentProfileId { get; set; }
         public List<CorridorMessage> Messages { get; } = new List<CorridorMessage>();
 
         public void RecordError(int number, string description, string source) => Record("Error", number, description, source);
