@@ -106,12 +106,18 @@ namespace LandXmlInEx.Tests
             var a2 = new XElement(a1);
             a2.SetAttributeValue("name", "A2");
             a1.AddAfterSelf(a2);
+            var road = doc.Descendants().Single(e => e.Name.LocalName == "Roadway");
+            var road2 = new XElement(road);
+            road2.SetAttributeValue("alignmentRefs", "A2");
+            road.AddAfterSelf(road2);
             var (db, output) = Run("AeccLandXMLInEx", "@file " + Copy(doc), "@select cbAlignment=1", "@click btnSelect");
 
             Assert.Equal("A2", Assert.Single(All<Alignment>(db)).Name);
             var written = XDocument.Load(Path.Combine(Path.GetTempPath(), "newlandxml.xml"));
             Assert.Equal(new[] { "A2" }, written.Descendants().Where(e => e.Name.LocalName == "Alignment").Select(e => (string)e.Attribute("name")));
             Assert.DoesNotContain("正しく読み込まれない可能性があります", output);
+            Assert.DoesNotContain("[MessageBox] Error", output);
+            Assert.Equal(2, All<SampleLine>(db).Length);
         }
 
         [Fact]
