@@ -64,6 +64,21 @@ namespace AlignmentCalc.Tests
         }
 
         [Fact]
+        public void PrimaryInTheHostReachesTheSaveDialogOrTheListWindow()
+        {
+            var output = new StringWriter();
+            var host = new Host(new PeekableReader(new[] { "A0", "*CANCEL*" }), output);
+            host.Open(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "alignment.json"));
+            host.Load(typeof(Primary).Assembly);
+            host.RunLine("PRIMARY");  // picked by handle: main points computed, then the save dialog (cancelled)
+            host.RunLine("PRIMARY");  // no pick: the list window of the drawing's alignments (cancelled)
+            Assert.Null(host.LastError);
+            var text = output.ToString().Replace("\r", "");
+            Assert.Contains("[WPF SaveFileDialog] 線形主要点 を出力する Excel シートを選択", text);
+            Assert.Contains("[WPF window] 線形を選択 (AlignmentWindow)\n  ComboBox ComboBox_IdName:\n    > 中心線 No.1", text);
+        }
+
+        [Fact]
         public void GroupWithoutItsLastPartTurningLeftAndABackwardEquation()
         {
             var db = new Host(new PeekableReader(new string[0]), new StringWriter()).NewDocument().Database;
