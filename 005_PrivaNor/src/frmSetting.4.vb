@@ -6,7 +6,7 @@ Imports Autodesk.Civil.DatabaseServices
 
 Partial Public Class frmSetting
 
-    '設定ファイル（保存・読込・一時保管）の項目名
+    '一時保管の設定ファイル名（%TEMP%に置く）
     Const SettingTmpFileName As String = "Degigata.tmp"
 
     'フォーム読込時：タブページ管理の作成と初期表示
