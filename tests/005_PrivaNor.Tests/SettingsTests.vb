@@ -82,6 +82,8 @@ Public Class SettingsTests
         Handler(frm, "終了ToolStripMenuItem_Click")
         Assert.False(frm.Visible)
 
+        ' A new session: nothing carried over but the saved file.
+        INITIALFILENAME.KanrichiINIFileName = Nothing : INITIALFILENAME.ExportFolder = Nothing
         host.RunLine("PRIVANOR")
         Dim frm2 As frmSetting = Application.OpenForms.OfType(Of frmSetting)().Last()
         Assert.NotSame(frm, frm2)
