@@ -85,6 +85,10 @@ Partial Public Class frmSetting
 
     'Grid土量サーフェスの作成：フィーチャーラインごとに設計サーフェスと点群サーフェスのグリッドボリュームサーフェスを作成する
     Private Sub btn_GridSurface_Click(sender As Object, e As EventArgs) Handles btn_GridSurface.Click
+        If DKanri.GetSurfaceID(0, txtDesignSurface.Text).IsNull OrElse DKanri.GetSurfaceID(0, txtPointXloudSurface.Text).IsNull Then
+            ShowAlertDialog("設計サーフェスと点群サーフェスの名前を確認してください。")
+            Exit Sub
+        End If
         GridInterval = GetGridIntervalFromView()
         DKanri.SetGridInterval(GridInterval)
         If DKanri.makeGridVolume2(txtDesignSurface.Text, txtPointXloudSurface.Text) Then
