@@ -384,7 +384,7 @@ namespace Autodesk.AutoCAD.EditorInput
                 var s = Ask(o.Text);
                 if (Cancelled(s)) return new PromptEntityResult(PromptStatus.Cancel, null, ObjectId.Null, Point3d.Origin);
                 s = s.Trim();
-                if (s.Length == 0) { if (o.AllowNone) return new PromptEntityResult(PromptStatus.None, "", ObjectId.Null, Point3d.Origin); continue; }
+                if (s.Length == 0) return new PromptEntityResult(o.AllowNone ? PromptStatus.None : PromptStatus.Error, "", ObjectId.Null, Point3d.Origin);
                 var k = o.Keywords.Match(s);
                 var parts = s.Split(new[] { ' ' }, 2, StringSplitOptions.RemoveEmptyEntries);
                 var id = FindHandle(parts[0]);

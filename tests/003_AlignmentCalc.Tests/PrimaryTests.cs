@@ -67,11 +67,11 @@ namespace AlignmentCalc.Tests
         public void PrimaryInTheHostReachesTheSaveDialogOrTheListWindow()
         {
             var output = new StringWriter();
-            var host = new Host(new PeekableReader(new[] { "A0", "*CANCEL*" }), output);
+            var host = new Host(new PeekableReader(new[] { "A0", "" }), output);
             host.Open(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "alignment.json"));
             host.Load(typeof(Primary).Assembly);
             host.RunLine("PRIMARY");  // picked by handle: main points computed, then the save dialog (cancelled)
-            host.RunLine("PRIMARY");  // no pick: the list window of the drawing's alignments (cancelled)
+            host.RunLine("PRIMARY");  // Enter: the list window of the drawing's alignments (cancelled)
             Assert.Null(host.LastError);
             var text = output.ToString().Replace("\r", "");
             Assert.Contains("[WPF SaveFileDialog] 線形主要点 を出力する Excel シートを選択", text);
