@@ -24,7 +24,7 @@ namespace LandXmlInEx
         {
             // Returns true only after the file is written; returns false when the dialog gives an
             // empty name or no alignment has that name.
-            string landXmlText = new StreamReader(temppath).ReadToEnd();
+            string landXmlText = File.ReadAllText(temppath);
             // Loads through an XmlReader so its NameTable can seed the namespace manager below.
             XmlReader xmlReader = XmlReader.Create(new StringReader(landXmlText));
             XDocument xdoc = XDocument.Load(xmlReader, LoadOptions.SetLineInfo);
@@ -242,7 +242,7 @@ namespace LandXmlInEx
         {
             // True when the file holds at least two Alignment elements, counted across all
             // Alignments containers.
-            string landXmlText = new StreamReader(xmlPath).ReadToEnd();
+            string landXmlText = File.ReadAllText(xmlPath);
             XmlReader xmlReader = XmlReader.Create(new StringReader(landXmlText));
             XDocument xdoc = XDocument.Load(xmlReader, LoadOptions.SetLineInfo);
             XmlNamespaceManager nsmgr = new XmlNamespaceManager(xmlReader.NameTable);
