@@ -15,7 +15,7 @@ namespace AcadHost
     public static class Dialogs
     {
         static Timer driver;
-        static bool busy;
+        static readonly HashSet<Form> handling = new HashSet<Form>();
 
         static Host H => Host.Current;
         static void Say(string s) => H?.Output.WriteLine(s);
@@ -66,21 +66,31 @@ namespace AcadHost
 
         static void Tick()
         {
-            if (busy || H == null) return;
+            if (H == null) return;
             var form = Target(true);
-            if (form == null) return;
-            busy = true;
-            try
+            // A form being answered may open another (a message box, a file dialog's overwrite
+            // question, a nested dialog): that one is answered inside, the same form is not. The
+            // answer runs after this tick returns, since Mono does not tick a timer again while its
+            // Tick runs and a nested window needs the ticks.
+            if (form == null || handling.Contains(form)) return;
+            handling.Add(form);
+            form.BeginInvoke(new Action(() =>
             {
-                var next = H.PeekLine();
-                if (next != null && next.TrimStart().StartsWith("@")) { H.NextLine(); Apply(form, next.Trim()); return; }
-                if (IsMessageBox(form)) { AnswerMessageBox(form, null); return; }
-                Say("[Dialog] " + form.Text + ": no more dialog input, cancelled");
-                form.DialogResult = DialogResult.Cancel;
-                form.Close();
-            }
-            catch (Exception ex) { Say("[Dialog] " + ex.GetType().Name + ": " + ex.Message); }
-            finally { busy = false; }
+                try { Answer(form); }
+                catch (Exception ex) { Say("[Dialog] " + ex.GetType().Name + ": " + ex.Message); }
+                finally { handling.Remove(form); }
+            }));
+        }
+
+        static void Answer(Form form)
+        {
+            var next = H.PeekLine()?.Trim();
+            // A message box takes only an "@msgbox" line; without one it gets its first button.
+            if (next != null && next.StartsWith("@") && (!IsMessageBox(form) || next.StartsWith("@msgbox", StringComparison.OrdinalIgnoreCase))) { H.NextLine(); Apply(form, next); return; }
+            if (IsMessageBox(form)) { AnswerMessageBox(form, null); return; }
+            Say("[Dialog] " + form.Text + ": no more dialog input, cancelled");
+            form.DialogResult = DialogResult.Cancel;
+            form.Close();
         }
 
         static string MessageText(Form box)
@@ -96,7 +106,7 @@ namespace AcadHost
             if (bf?.GetValue(box) is Button[] arr) buttons = arr.Where(b => b != null).ToList();
             var pick = answer == null ? buttons.FirstOrDefault()
                 : buttons.FirstOrDefault(b => string.Equals(b.DialogResult.ToString(), answer, StringComparison.OrdinalIgnoreCase) || string.Equals(b.Text.Replace("&", ""), answer, StringComparison.OrdinalIgnoreCase));
-            Say("[MessageBox] " + box.Text + ": " + MessageText(box).Replace("\r", "").Replace("\n", " / ") + " -> " + (pick?.DialogResult.ToString() ?? "Cancel"));
+            Say("[MessageBox] " + box.Text + ": " + MessageText(box).Replace("\r", "").Replace("\n", " / ") + " -> " + (pick == null ? "Cancel" : pick.DialogResult != DialogResult.None ? pick.DialogResult.ToString() : pick.Text.Replace("&", "")));
             if (pick != null) pick.PerformClick();
             else { box.DialogResult = DialogResult.Cancel; box.Close(); }
         }
