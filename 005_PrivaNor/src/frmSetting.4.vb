@@ -1,9 +1,3 @@
-Imports System.IO
-Imports System.Globalization
-Imports Autodesk.AutoCAD.ApplicationServices.Core.Application
-Imports Autodesk.AutoCAD.DatabaseServices
-Imports Autodesk.Civil.DatabaseServices
-
 Partial Public Class frmSetting
 
     '一時保管の設定ファイル名（%TEMP%に置く）
@@ -375,7 +369,7 @@ Partial Public Class frmSetting
         GetGridDoryoSurface = New SURFACELISTINFO
         Using tr As Transaction = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction()
             For Sno = 0 To SurfaceDataList.SurfaceDataNo - 1
-                If TypeOf tr.GetObject(SurfaceDataList.SurfaceData(Sno).SurfaceID, OpenMode.ForRead) Is GridVolumeSurface Then
+                If TypeOf tr.GetObject(SurfaceDataList.SurfaceData(Sno).SurfaceID, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead) Is Autodesk.Civil.DatabaseServices.GridVolumeSurface Then
                     GetGridDoryoSurface.Add(SurfaceDataList.SurfaceData(Sno))
                 End If
             Next

@@ -1,8 +1,3 @@
-Imports System.IO
-Imports Autodesk.AutoCAD.ApplicationServices.Core.Application
-Imports Autodesk.AutoCAD.DatabaseServices
-Imports Autodesk.Civil.DatabaseServices
-
 Partial Public Class frmSetting
 
     '設計サーフェスの作成：設計LandXMLファイルからTINサーフェスを作成する

@@ -1,7 +1,3 @@
-Imports Autodesk.AutoCAD.DatabaseServices
-Imports Autodesk.Civil.DatabaseServices
-Imports Autodesk.Civil.Runtime
-
 ''' <summary>
 ''' The state BenchJP works in at one station: its parameters and per-bench tables, the targets, the origin,
 ''' fill or cut, the right-of-way point (Xrow: offset of the right-of-way line from the baseline; Yrow: ground

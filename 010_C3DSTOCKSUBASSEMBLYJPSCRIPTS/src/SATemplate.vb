@@ -1,8 +1,6 @@
 ' Stand-in for the subassembly framework of the Civil 3D SDK (SATemplate), written from its callers here: the
 ' base class of each subassembly. Civil 3D calls the four public entry points with no arguments; each takes the
 ' host's current corridor state and hands it to the subassembly's ...Implement override.
-Imports Autodesk.Civil.ApplicationServices
-Imports Autodesk.Civil.Runtime
 
 Public Class SATemplate
 

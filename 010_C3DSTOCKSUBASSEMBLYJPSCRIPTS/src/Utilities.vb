@@ -1,9 +1,6 @@
 ' Stand-in for the subassembly framework of the Civil 3D SDK (Utilities), written from its callers here: errors
 ' and warnings recorded on the corridor state, the host version, the baseline alignment and origin, offsets to a
 ' target alignment, superelevation and the distance to another alignment.
-Imports Autodesk.AutoCAD.DatabaseServices
-Imports Autodesk.Civil.DatabaseServices
-Imports Autodesk.Civil.Runtime
 
 Public Module Utilities
 
@@ -56,8 +53,8 @@ Public Module Utilities
     ''' </summary>
     Public Function CalcAlignmentOffsetToThisAlignment2(ByVal corridorState As CorridorState, ByVal alignmentId As ObjectId, ByVal dStation As Double, ByVal oTarget As WidthOffsetTarget, ByVal nSide As Integer, ByRef dOffset As Double, ByRef dX As Double, ByRef dElev As Double) As Double
         If oTarget Is Nothing OrElse oTarget.TargetId.IsNull Then Return 0
-        Dim oBase As Alignment = alignmentId.GetObject(OpenMode.ForRead)
-        Dim oTargetAl As Alignment = oTarget.TargetId.GetObject(OpenMode.ForRead)
+        Dim oBase As Alignment = alignmentId.GetObject(Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead)
+        Dim oTargetAl As Alignment = oTarget.TargetId.GetObject(Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead)
         Dim dDir As Double = If(nSide = 1, -1.0, 1.0)
         ' Secant search for the offset o (on the side) whose point lies on the target alignment.
         Dim o0 As Double = 0, o1 As Double = dDir
@@ -89,7 +86,7 @@ Public Module Utilities
     ''' linearly between the critical stations of its superelevation curves and held beyond the first and last.
     ''' </summary>
     Public Function SuperelevationAtStation(ByVal dStation As Double, ByVal alignmentId As ObjectId, ByVal segment As Autodesk.AECC.Interop.Land.AeccSuperElevCrossSegType) As Double
-        Dim oAlignment As Alignment = alignmentId.GetObject(OpenMode.ForRead)
+        Dim oAlignment As Alignment = alignmentId.GetObject(Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead)
         Dim eType As SuperelevationCrossSegmentType = CType(CInt(segment) + 1, SuperelevationCrossSegmentType)
         Dim oStations As New List(Of SuperelevationCriticalStation)
         For Each oCurve As SuperelevationCurve In oAlignment.SuperelevationCurves
@@ -114,7 +111,7 @@ Public Module Utilities
     Public Sub DistanceToAlignment(ByVal dStation As Double, ByVal alignmentId As ObjectId, ByVal oOther As Autodesk.AECC.Interop.Land.AeccAlignment, ByRef dOffset As Double, ByRef dOtherStation As Double)
         Dim sFailure As String = Nothing
         Try
-            Dim oBase As Alignment = alignmentId.GetObject(OpenMode.ForRead)
+            Dim oBase As Alignment = alignmentId.GetObject(Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead)
             Dim x As Double, y As Double
             oBase.PointLocation(dStation, 0, x, y)
             CType(CObj(oOther), Alignment).StationOffset(x, y, dOtherStation, dOffset)

@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Xml
-Imports Autodesk.AECC.Interop.Land
-Imports Autodesk.AECC.Interop.UiLand
-
 ''' <summary>
 ''' Helpers shared by the commands, the converter dialog, the base-map wizard and the context menu:
 ''' the AutoCAD version from the registry, dialogs, the Map coordinate system, Google Earth, the

@@ -25,6 +25,8 @@ namespace AcadHost
                 }
                 // The user's support folder (under ROAMABLEROOTPREFIX), as the installation leaves it.
                 System.IO.Directory.CreateDirectory(System.IO.Path.Combine(System.IO.Path.GetTempPath(), "Support"));
+                // The user's desktop, where a file dialog starts when it has no folder of its own.
+                System.IO.Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop));
             }
             catch (Exception ex) { Console.Error.WriteLine("registry: " + ex.Message); }
         }

@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-Imports AcadHost
-Imports ClosedXML.Excel
-
 ''' <summary>The 作成/結果 work on the example (design plane, point cloud a few cm off it, three design
 ''' areas) through the form's own handlers, as the buttons run it.</summary>
 Public Class EvaluationTests

@@ -1,9 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-Imports AcadHost
-Imports Autodesk.AutoCAD.DatabaseServices
-Imports Autodesk.AutoCAD.Geometry
-
 ''' <summary>The PRIVANOR dialog's settings, through the form's own handlers (file dialogs answered by "@file").</summary>
 Public Class SettingsTests
 

@@ -1,9 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-Imports AcadHost
-Imports Autodesk.AutoCAD.DatabaseServices
-Imports Autodesk.AutoCAD.Geometry
-
 Public Class DmldTests
 
     Private Shared ReadOnly Sample As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample.dm")

@@ -1,8 +1,3 @@
-Imports System.IO
-Imports AcadHost
-Imports Autodesk.Civil.DatabaseServices
-Imports Autodesk.Civil.Runtime
-
 ''' <summary>Each subassembly drawn by the host's SUBASSEMBLY command on the example drawing: a centre line, a
 ''' right-of-way line 12 to its right (用地境界) and a plane ground at 90 on the centre line falling 0.1 per unit of
 ''' offset to the right (現況地盤), at station 100.</summary>
@@ -25,7 +20,7 @@ Public Class SubassemblyTests
         Return SubassemblyCommands.LastState
     End Function
 
-    Private Shared Sub AssertPoint(ByVal p As Point, ByVal offset As Double, ByVal elevation As Double, ByVal ParamArray codes() As String)
+    Private Shared Sub AssertPoint(ByVal p As Autodesk.Civil.DatabaseServices.Point, ByVal offset As Double, ByVal elevation As Double, ByVal ParamArray codes() As String)
         Assert.Equal(offset, p.Offset, 6)
         Assert.Equal(elevation, p.Elevation, 6)
         For Each c As String In codes
@@ -70,7 +65,7 @@ Public Class SubassemblyTests
         Dim s As CorridorState = Draw({"BenchJP", "96", "TargetDTM=現況地盤", "TargetHA=用地境界", "UseRetainWall=1"},
                                       {"GravityType", "96"})
         ' Right-of-way 12 less RowOffset 0.5; the ground there is 90 - 1.15, 7.15 below the origin.
-        Dim edge As Point = s.Points.Single(Function(p) p.Codes.Contains("RW_Edge_OUT"))
+        Dim edge As Autodesk.Civil.DatabaseServices.Point = s.Points.Single(Function(p) p.Codes.Contains("RW_Edge_OUT"))
         AssertPoint(edge, 11.5, -7.15)
         AssertPoint(s.Points(1), 9.0, -5, "Bench_In_Fill")
         Assert.Equal({"Concret", "Cobbel"}, s.Shapes.Select(Function(x) x.Codes(0)).ToArray())

@@ -1,10 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-Imports AcadHost
-Imports Autodesk.AutoCAD.DatabaseServices
-Imports Autodesk.Gis.Map.Platform
-Imports OSGeo.MapGuide
-
 Public Class GBoringConvTests
 
     Private Shared ReadOnly Delivery As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "delivery")
