@@ -14,34 +14,22 @@ namespace Autodesk.AutoCAD.GraphicsInterface
     {
         public virtual ObjectId Id => ObjectId.Null;
         public virtual bool IsPersistent => false;
-        public virtual DrawableType DrawableType => DrawableType.Geometry;
         /// <summary>Draws through the registered overrules, then the object's own graphics.</summary>
         public bool WorldDraw(WorldDraw wd) => Overrule.DrawThrough(this, wd, null);
-        public void ViewportDraw(ViewportDraw vd) { }
         internal bool OwnWorldDraw(WorldDraw wd) => SubWorldDraw(wd);
         protected virtual bool SubWorldDraw(WorldDraw wd) => true;
-        public virtual int SetAttributes(DrawableTraits traits) => 0;
     }
-    public enum DrawableType { Geometry = 0, DistantLight = 1, PointLight = 2, SpotLight = 3, AmbientLight = 4, SolidBackground = 5 }
     public enum ArcType { ArcSimple = 0, ArcSector = 1, ArcChord = 2 }
-    public enum RegenType { StandardDisplay = 2, HideOrShadeCommand = 3, RenderCommand = 4, ForExplode = 5, SaveWorldDrawForProxy = 6 }
-    public enum FillType { FillAlways = 1, FillNever = 2 }
 
     public class DrawableTraits : RXObject
     {
         public short Color { get; set; }
         public ObjectId Layer { get; set; }
-        public LineWeight LineWeight { get; set; }
-        public FillType FillType { get; set; }
     }
 
     /// <summary>Traits of what is drawn next. LayerName is the stand-in's own, kept for printing.</summary>
     public class SubEntityTraits : DrawableTraits
     {
-        public Colors.EntityColor TrueColor { get; set; }
-        public ObjectId LineType { get; set; }
-        public double LineTypeScale { get; set; } = 1;
-        public Transparency Transparency { get; set; }
         public string LayerName { get; set; } = "0";
     }
 
@@ -64,9 +52,6 @@ namespace Autodesk.AutoCAD.GraphicsInterface
         public double XScale { get; set; } = 1.0;
         public double ObliquingAngle { get; set; }
         public string StyleName { get; set; } = "Standard";
-        public bool IsVertical { get; set; }
-        public FontDescriptor Font { get; set; }
-        public void LoadStyleRec() { }
         public void FromTextStyleTableRecord(ObjectId id)
         {
             var r = (TextStyleTableRecord)id.GetObject(OpenMode.ForRead);
@@ -103,16 +88,7 @@ namespace Autodesk.AutoCAD.GraphicsInterface
     {
         public abstract WorldGeometry Geometry { get; }
         public abstract SubEntityTraits SubEntityTraits { get; }
-        public virtual WorldGeometry RawGeometry => Geometry;
-        public virtual RegenType RegenType => RegenType.StandardDisplay;
-        public virtual bool RegenAbort => false;
-        public virtual bool IsDragging => false;
-        public virtual int NumberOfIsolines => 4;
-        public virtual double Deviation(int type, Point3d p) => 0.01;
-        public virtual Context Context => null;
     }
-    public class Context : RXObject { public virtual Database Database => HostApplicationServices.WorkingDatabase; public virtual bool IsPlotGeneration => false; }
-    public abstract class ViewportDraw : WorldDraw { }
 
     /// <summary>One thing drawn: kind, the traits in force, points in world coordinates, and text.</summary>
     public class Primitive
@@ -152,8 +128,6 @@ namespace Autodesk.AutoCAD.GraphicsInterface
         public abstract bool PushModelTransform(Matrix3d matrix);
         public abstract bool PushModelTransform(Vector3d normal);
         public abstract bool PopModelTransform();
-        public virtual Matrix3d ModelToWorldTransform => Matrix3d.Identity;
-        public virtual Matrix3d WorldToModelTransform => Matrix3d.Identity;
     }
 
     /// <summary>The stand-in's WorldDraw: records every primitive in world coordinates.</summary>
@@ -165,8 +139,6 @@ namespace Autodesk.AutoCAD.GraphicsInterface
         public List<Primitive> Primitives { get; } = new List<Primitive>();
         public override WorldGeometry Geometry => geometry;
         public override SubEntityTraits SubEntityTraits => traits;
-        public RegenType Regen { get; set; } = RegenType.StandardDisplay;
-        public override RegenType RegenType => Regen;
 
         class RecordingGeometry : WorldGeometry
         {
@@ -174,8 +146,6 @@ namespace Autodesk.AutoCAD.GraphicsInterface
             readonly Stack<Matrix3d> transforms = new Stack<Matrix3d>();
             public RecordingGeometry(RecordingWorldDraw wd) { this.wd = wd; }
             Matrix3d M => transforms.Count == 0 ? Matrix3d.Identity : transforms.Peek();
-            public override Matrix3d ModelToWorldTransform => M;
-            public override Matrix3d WorldToModelTransform => M.Inverse();
             Primitive Add(string kind, params Point3d[] pts)
             {
                 var p = new Primitive { Kind = kind, Layer = wd.traits.LayerName, Color = wd.traits.Color };
@@ -240,12 +210,7 @@ namespace Autodesk.AutoCAD.Runtime
         {
             lock (registered) registered.RemoveAll(t => t.Item1 == targetClass && t.Item2 == overrule);
         }
-        public static bool HasOverrule(RXObject subject, RXClass overruleClass) => registered.Any(t => subject.GetRXClass().IsDerivedFrom(t.Item1));
         public virtual bool IsApplicable(RXObject overruledSubject) => true;
-        public void SetIdFilter(ObjectId[] ids) { }
-        public void SetCustomFilter() { }
-        public void SetXDataFilter(string appName) { }
-        public void SetExtensionDictionaryEntryFilter(string entryName) { }
 
         /// <summary>Calls the next applicable drawable overrule after <paramref name="after"/>, else the object's own drawing.</summary>
         internal static bool DrawThrough(Drawable d, WorldDraw wd, Overrule after)
@@ -280,8 +245,5 @@ namespace Autodesk.AutoCAD.GraphicsInterface
     public class DrawableOverrule : Overrule
     {
         public virtual bool WorldDraw(Drawable drawable, WorldDraw wd) => DrawThrough(drawable, wd, this);
-        public virtual void ViewportDraw(Drawable drawable, ViewportDraw vd) { }
-        public virtual int SetAttributes(Drawable drawable, DrawableTraits traits) => drawable.SetAttributes(traits);
-        public virtual int ViewportDrawLogicalFlags(Drawable drawable, ViewportDraw vd) => 0;
     }
 }

@@ -22,7 +22,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public bool Associative { get; set; }
         /// <summary>The boundary points of each loop, taken from the boundary objects when the loop is appended.</summary>
         [JsonProperty] public List<List<Point3d>> Loops { get; set; } = new List<List<Point3d>>();
-        public int NumberOfLoops => Loops.Count;
         public void SetHatchPattern(HatchPatternType type, string name) { PatternType = type; PatternName = name; }
         public void AppendLoop(HatchLoopTypes loopType, ObjectIdCollection ids)
         {

@@ -282,12 +282,8 @@ namespace Autodesk.Civil.DatabaseServices
         public int Count => items.Count;
         public AlignmentEntity this[int index] => items[index];
         public AlignmentEntity EntityAtId(int id) => items.First(e => e.EntityId == id);
-        public AlignmentEntity GetEntityByOrder(int order) => items[order];
         public IEnumerator GetEnumerator() => items.GetEnumerator();
 
-        /// <summary>Appends a line between two points.</summary>
-        public AlignmentLine AddFixedLine(Point3d startPoint, Point3d endPoint) =>
-            (AlignmentLine)Add(new AlignmentEntityDefinition { Type = AlignmentEntityType.Line, Start = new[] { startPoint.X, startPoint.Y }, End = new[] { endPoint.X, endPoint.Y } });
         /// <summary>Appends an element or group given in the stand-in's own shape (see AlignmentEntityDefinition).</summary>
         public AlignmentEntity Add(AlignmentEntityDefinition definition)
         {
@@ -301,7 +297,6 @@ namespace Autodesk.Civil.DatabaseServices
         internal List<AlignmentPiece> pieces;
         public int EntityId { get; internal set; }
         public AlignmentEntityType EntityType { get; internal set; }
-        public int SubEntityCount => pieces.Count;
         public AlignmentSubEntity this[int index] => AlignmentSubEntity.Make(pieces[index]);
 
         internal static AlignmentEntity Make(AlignmentEntityDefinition def, List<AlignmentPiece> pieces, int id)
@@ -405,7 +400,6 @@ namespace Autodesk.Civil.DatabaseServices
     public abstract class AlignmentSubEntity
     {
         internal AlignmentPiece piece;
-        public AlignmentSubEntityType SubEntityType => piece.Kind;
         public double StartStation => piece.StartStation;
         public double EndStation => piece.EndStation;
         public Point2d StartPoint => piece.Start;

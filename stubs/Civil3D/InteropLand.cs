@@ -208,7 +208,7 @@ namespace Autodesk.AECC.Interop.Land
     }
     public interface IAeccProfilePVICurveParabolic : IAeccProfilePVICurve { double Radius { get; } }
     public interface IAeccProfilePVICurveCircular : IAeccProfilePVICurve { double Radius { get; } }
-    public interface IAeccProfilePVICurveAsymmetric : IAeccProfilePVICurve { double VerticalLength1 { get; } double VerticalLength2 { get; } }
+    public interface IAeccProfilePVICurveAsymmetric : IAeccProfilePVICurve { double VerticalLength1 { get; } }
     public interface IAeccProfilePVIs : IEnumerable { int Count { get; } IAeccProfilePVI Item(int index); }
     public interface IAeccProfileStyle
     {

@@ -143,7 +143,6 @@ namespace Autodesk.Civil.DatabaseServices
             /// <summary>Circular: the radius; parabola: the radius of curvature L/|g2−g1|.</summary>
             public double Radius => Data.Curve == VerticalCurveType.Circular ? Data.Radius : (EndStation - BeginStation) / Math.Abs(GradeOut - GradeIn);
             public double VerticalLength1 => Data.Length1;
-            public double VerticalLength2 => Data.Length2;
         }
     }
 }
