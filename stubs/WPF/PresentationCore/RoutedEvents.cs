@@ -6,11 +6,7 @@ using System.Reflection;
 
 namespace System.Windows
 {
-    public class RoutedEventArgs : EventArgs
-    {
-        public RoutedEventArgs() { }
-        public object Source { get; set; }
-    }
+    public class RoutedEventArgs : EventArgs { }
 
     public delegate void RoutedEventHandler(object sender, RoutedEventArgs e);
 }

@@ -4,8 +4,6 @@ namespace System.Windows.Data
 {
     public class Binding
     {
-        public Binding() { }
-        public Binding(string path) { Path = path; }
         public string Path { get; set; }
     }
 }

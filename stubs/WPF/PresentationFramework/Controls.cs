@@ -30,7 +30,7 @@ namespace System.Windows.Controls.Primitives
                 selectedIndex = value >= 0 && value < items.Count ? value : -1;
                 SelectedItem = selectedIndex < 0 ? null : items[selectedIndex];
                 if (!Equals(old, SelectedItem))
-                    SelectionChanged?.Invoke(this, new SelectionChangedEventArgs(old == null ? new object[0] : new[] { old }, SelectedItem == null ? new object[0] : new[] { SelectedItem }));
+                    SelectionChanged?.Invoke(this, new SelectionChangedEventArgs());
             }
         }
 
@@ -53,12 +53,7 @@ namespace System.Windows.Controls
     public class ComboBox : Primitives.Selector { }
     public class Button : Primitives.ButtonBase { }
 
-    public class SelectionChangedEventArgs : RoutedEventArgs
-    {
-        public SelectionChangedEventArgs(IList removedItems, IList addedItems) { RemovedItems = removedItems; AddedItems = addedItems; }
-        public IList RemovedItems { get; }
-        public IList AddedItems { get; }
-    }
+    public class SelectionChangedEventArgs : RoutedEventArgs { }
 
     public delegate void SelectionChangedEventHandler(object sender, SelectionChangedEventArgs e);
 }

@@ -24,7 +24,7 @@ namespace System.Windows
 
         internal void RaiseLoaded()
         {
-            Loaded?.Invoke(this, new RoutedEventArgs { Source = this });
+            Loaded?.Invoke(this, new RoutedEventArgs());
             foreach (var child in Children) child.RaiseLoaded();
         }
 
