@@ -19,7 +19,6 @@ namespace Autodesk.Civil.DatabaseServices
         readonly List<DesignSpeed> items;
         internal DesignSpeedCollection(List<DesignSpeed> items) { this.items = items; }
         public int Count => items.Count;
-        public DesignSpeed this[int i] => items.OrderBy(d => d.Station).ElementAt(i);
         public DesignSpeed Add(double station, double value)
         {
             var d = new DesignSpeed { Station = station, Value = value };
@@ -27,8 +26,6 @@ namespace Autodesk.Civil.DatabaseServices
             items.Add(d);
             return d;
         }
-        /// <summary>The speed that applies at a station: the last one at or before it.</summary>
-        public DesignSpeed GetDesignSpeed(double station) => items.Where(d => d.Station <= station).OrderBy(d => d.Station).LastOrDefault();
         public IEnumerator<DesignSpeed> GetEnumerator() => items.OrderBy(d => d.Station).GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }

@@ -29,7 +29,6 @@ namespace Autodesk.Civil.DatabaseServices
         public double Northing { get => Location.Y; set => Location = new Point3d(Location.X, value, Location.Z); }
         /// <summary>NaN when the point has no elevation.</summary>
         public double Elevation { get => Location.Z; set => Location = new Point3d(Location.X, Location.Y, value); }
-        public string FullDescription => RawDescription;
         public override string DisplayName => "Point";
 
         public double GetUDPValue(UDPDouble udp) => UdpValues.TryGetValue(udp.Name, out var s) ? double.Parse(s, CultureInfo.InvariantCulture) : udp.DefaultValue;

@@ -127,7 +127,7 @@ namespace Autodesk.Civil.Runtime
             Messages.Add(new CorridorMessage { Level = level, Number = number, Description = description, Source = source });
 
         /// <summary>Plan XY of a station and offset on an alignment (Null: x = station, y = -offset).</summary>
-        public void SoeToXyz(ObjectId alignmentId, double station, double offset, double elevation, out double x, out double y, out double z)
+        void SoeToXyz(ObjectId alignmentId, double station, double offset, double elevation, out double x, out double y, out double z)
         {
             z = elevation;
             if (alignmentId.IsNull) { x = station; y = -offset; return; }
@@ -137,7 +137,7 @@ namespace Autodesk.Civil.Runtime
         }
 
         /// <summary>Elevation of a surface at a station and offset of the alignment; NaN outside the surface.</summary>
-        public double SurfaceElevationAt(ObjectId surfaceId, ObjectId alignmentId, double station, double offset)
+        double SurfaceElevationAt(ObjectId surfaceId, ObjectId alignmentId, double station, double offset)
         {
             SoeToXyz(alignmentId, station, offset, 0, out var x, out var y, out _);
             var s = (Surface)surfaceId.GetObject(OpenMode.ForRead);

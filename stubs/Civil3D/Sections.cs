@@ -154,7 +154,6 @@ namespace Autodesk.Civil.DatabaseServices
         [JsonProperty] public string Name { get; set; } = "";
         [JsonProperty] public ObjectId SampleLineGroupId { get; set; }
         [JsonProperty] public List<ObjectId> SectionViewIds { get; set; } = new List<ObjectId>();
-        public ObjectIdCollection GetSectionViewIds() => new ObjectIdCollection(SectionViewIds.ToArray());
         public override string Describe() => "\"" + Name + "\" sample line group=" + SampleLineGroupId.Handle + " views=" + SectionViewIds.Count;
     }
 
