@@ -865,7 +865,7 @@ Public Class CdmlUtil
             Finally
                 ' record now holds the record built above, so this disposes it together with the
                 ' fetched collection.
-                If record IsNot Nothing Then record.Dispose()
+                record.Dispose()
                 records.Dispose()
             End Try
         End If

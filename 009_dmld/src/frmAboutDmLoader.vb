@@ -8,8 +8,4 @@ Public Class frmAboutDmLoader
         lblVersion.Text = "バージョン " & asm.GetName().Version.ToString()
     End Sub
 
-    Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
-        Me.Close()
-    End Sub
-
 End Class

@@ -63,7 +63,7 @@ namespace DMOut.Tests
         public void OkWritesFrameHeaderAndOneRecordPerEntity()
         {
             var output = NewDrawing();
-            string file = Path.Combine(Path.GetTempPath(), "dmout_test_ok.dm");
+            string file = Path.GetTempFileName();
             File.Delete(file);
             var form = OpenForm(file);
             Assert.Equal("例示町", Box(form, "txtFrmName").Text);
@@ -117,7 +117,7 @@ namespace DMOut.Tests
                 new Polyline { Layer = "3001020", Closed = true },  // 300100 in SrfLinTbl: face E1
                 new BlockReference(new Point3d(-15890, -45192.75, 0), ObjectId.Null) { Layer = "3503000" },  // 350300 in PDTbl: point E5
                 new Arc(new Point3d(-15700, -45230, 0), 20, 0, 1.5 * Math.PI) { Layer = "2101020" });  // 270 degrees
-            var recs = Export(Path.Combine(Path.GetTempPath(), "dmout_test_types.dm"));
+            var recs = Export(Path.GetTempFileName());
             var elems = recs.Where(r => r[0] == (byte)'E').Select(r => Cut(r, 1, 2) + Cut(r, 28, 8)).ToList();
             Assert.Equal(new[] { "E4   6   1", "E1   0   0", "E5   1   0" }, elems);
             var sym = recs.Single(r => Cut(r, 1, 2) == "E5");
@@ -133,7 +133,7 @@ namespace DMOut.Tests
         public void FieldOverItsByteWidthIsRefused()
         {
             NewDrawing();
-            string file = Path.Combine(Path.GetTempPath(), "dmout_test_refused.dm");
+            string file = Path.GetTempFileName();
             File.Delete(file);
             var form = OpenForm(file);
             var name = Box(form, "txtFrmName");
