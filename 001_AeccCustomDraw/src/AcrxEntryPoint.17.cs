@@ -15,11 +15,7 @@ namespace AeccCustomDraw
         /// </summary>
         private double GetBandStyleHeight(Transaction tr, ProfileViewBandItem item)
         {
-            BandStyle style = tr.GetObject(item.BandStyleId, OpenMode.ForRead) as BandStyle;
-            if (style == null)
-            {
-                return 0.0;
-            }
+            BandStyle style = (BandStyle)tr.GetObject(item.BandStyleId, OpenMode.ForRead);
             return processunits(style.Height);
         }
 

@@ -58,12 +58,12 @@ namespace Autodesk.AutoCAD.GraphicsInterface
             FileName = r.FileName; BigFontFileName = r.BigFontFileName; XScale = r.XScale; ObliquingAngle = r.ObliquingAngle; StyleName = r.Name;
             if (r.TextSize > 0) TextSize = r.TextSize;
         }
-        /// <summary>Box of a text: each character is as wide as the height times the width factor
+        /// <summary>Box of a text: each character is half the height wide times the width factor
         /// (double-byte characters twice that), from the base line to the cap height.</summary>
         public Extents2d ExtentsBox(string text, bool bPenups, bool bRaw, WorldDraw wd)
         {
             double w = 0;
-            foreach (char ch in text ?? "") w += (ch > 0xFF ? 1.0 : 0.5) * TextSize * XScale * 2 * 0.5;
+            foreach (char ch in text ?? "") w += (ch > 0xFF ? 1.0 : 0.5) * TextSize * XScale;
             return new Extents2d(0, 0, w, TextSize);
         }
     }

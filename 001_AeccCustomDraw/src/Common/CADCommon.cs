@@ -39,7 +39,7 @@ namespace AeccCustomDraw.Common
             using (Transaction tr = db.TransactionManager.StartTransaction())
             {
                 TextStyleTable table = (TextStyleTable)tr.GetObject(db.TextStyleTableId, OpenMode.ForRead);
-                if (table.Has(StyleNameStandard)) style.FromTextStyleTableRecord(table[StyleNameStandard]);
+                style.FromTextStyleTableRecord(table[StyleNameStandard]);
                 tr.Commit();
             }
             style.TextSize = textHeight;
