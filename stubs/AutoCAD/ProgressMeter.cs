@@ -8,7 +8,6 @@ namespace Autodesk.AutoCAD.Runtime
         public int Limit { get; private set; }
         public int Position { get; private set; }
         public bool Running { get; private set; }
-        public void Start() => Start("");
         public void Start(string message) { Message = message ?? ""; Position = 0; Running = true; }
         public void SetLimit(int max) => Limit = max;
         public void MeterProgress() { if (Position < Limit) Position++; }

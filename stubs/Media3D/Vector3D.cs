@@ -24,6 +24,5 @@ namespace System.Windows.Media.Media3D
         public static bool operator !=(Vector3D a, Vector3D b) => !(a == b);
         public override bool Equals(object o) => o is Vector3D v && v == this;
         public override int GetHashCode() => X.GetHashCode() ^ Y.GetHashCode() ^ Z.GetHashCode();
-        public override string ToString() => X + "," + Y + "," + Z;
     }
 }
