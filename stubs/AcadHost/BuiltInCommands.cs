@@ -1,4 +1,4 @@
-// Commands of the host stand-in itself: LIST, REGEN, SAVE, NETLOAD.
+// Commands of the host stand-in itself: LIST, REGEN, SAVE.
 using System.Collections.Generic;
 using System.Linq;
 using Autodesk.AutoCAD.ApplicationServices;
@@ -56,13 +56,6 @@ namespace AcadHost
             var name = string.IsNullOrWhiteSpace(r.StringResult) ? Doc.Name : r.StringResult.Trim();
             Doc.Database.SaveAs(name, DwgVersion.Current);
             Say("Saved " + name);
-        }
-
-        [CommandMethod("NETLOAD")]
-        public static void NetLoad()
-        {
-            var r = Doc.Editor.GetString(new Autodesk.AutoCAD.EditorInput.PromptStringOptions("Assembly file name: ") { AllowSpaces = true });
-            if (r.Status == Autodesk.AutoCAD.EditorInput.PromptStatus.OK) Host.Current.Load(r.StringResult.Trim());
         }
     }
 }
