@@ -1,6 +1,6 @@
 // Stand-in for Civil 3D's ActiveX application objects (Autodesk.AECC.Interop.UiLand: AeccApplication,
-// AeccDocument), reached through AcadApplication.GetInterfaceObject("AeccXUiLand.AeccApplication.*") and
-// implemented over the managed stand-in's active document.
+// AeccDocument), reached through AcadApplication.GetInterfaceObject("AeccXUiLand.AeccApplication.13.5",
+// the 2023 release's ProgID only) and implemented over the managed stand-in's active document.
 using System.Runtime.InteropServices;
 using Autodesk.AECC.Interop.Land;
 
