@@ -458,16 +458,6 @@ namespace Autodesk.AutoCAD.EditorInput
             }).ToList();
             return ids.Count == 0 ? new PromptSelectionResult(PromptStatus.Error, null) : new PromptSelectionResult(PromptStatus.OK, new SelectionSet(ids));
         }
-        public PromptSelectionResult SelectCrossingPolygon(Point3dCollection polygon, SelectionFilter filter = null)
-        {
-            var pts = polygon.Cast<Point3d>().ToList();
-            return SelectCrossingWindow(new Point3d(pts.Min(p => p.X), pts.Min(p => p.Y), 0), new Point3d(pts.Max(p => p.X), pts.Max(p => p.Y), 0), filter);
-        }
-        public PromptSelectionResult SelectWindowPolygon(Point3dCollection polygon, SelectionFilter filter = null)
-        {
-            var pts = polygon.Cast<Point3d>().ToList();
-            return SelectWindow(new Point3d(pts.Min(p => p.X), pts.Min(p => p.Y), 0), new Point3d(pts.Max(p => p.X), pts.Max(p => p.Y), 0), filter);
-        }
     }
     public class PromptNestedEntityResult : PromptEntityResult { internal PromptNestedEntityResult(PromptStatus s, string t, ObjectId id, Point3d p) : base(s, t, id, p) { } }
 }

@@ -201,7 +201,6 @@ namespace Autodesk.AutoCAD.Geometry
         public static Matrix3d Identity => new Matrix3d(identity);
         public double this[int row, int col] => M[row * 4 + col];
         public double[] ToArray() => (double[])M.Clone();
-        public bool IsUniscaledOrtho() => true;
         internal Point3d Apply(Point3d p)
         {
             var a = M;

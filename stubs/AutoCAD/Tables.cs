@@ -67,7 +67,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId LinetypeObjectId { get; set; }
         public LineWeight LineWeight { get; set; } = LineWeight.ByLineWeightDefault;
         public bool IsHidden { get; set; }
-        public bool IsUsed => true;
         public Transparency Transparency { get; set; }
         public override string Describe() => base.Describe() + " color=" + Color;
     }
