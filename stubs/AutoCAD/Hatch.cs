@@ -1,7 +1,6 @@
 // Stand-in for AutoCAD's Hatch (Autodesk.AutoCAD.DatabaseServices.Hatch, HatchPatternType, HatchLoopTypes):
 // a hatch keeps its pattern and the boundary objects of its loops, and draws the filled area as a polygon
 // through the boundary curves' points.
-using System;
 using System.Collections.Generic;
 using System.Linq;
 using Autodesk.AutoCAD.Geometry;
@@ -10,8 +9,8 @@ using Newtonsoft.Json;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public enum HatchPatternType { UserDefined = 0, PreDefined = 1, CustomDefined = 2 }
-    [Flags] public enum HatchLoopTypes { Default = 0, External = 1, Polyline = 2, Derived = 4, Textbox = 8, Outermost = 16, NotClosed = 32, SelfIntersecting = 64, TextIsland = 128, Duplicate = 256 }
+    public enum HatchPatternType { PreDefined = 1 }
+    public enum HatchLoopTypes { SelfIntersecting = 64 }
 
     public class Hatch : Entity
     {
