@@ -12,10 +12,10 @@ using Newtonsoft.Json;
 
 namespace Autodesk.Civil
 {
-    public enum AreaUnitType { SquareFoot = 1, SquareMeters = 2, Acre = 3, Hectare = 4, SquareYard = 5, SquareMile = 6, SquareKilometer = 7 }
-    public enum LinearUnitType { Foot = 1, Meters = 2, Inch = 3, Mile = 4, Millimeter = 5, Centimeter = 6, Kilometer = 7 }
-    public enum VolumeUnitType { CubicFoot = 1, CubicYard = 2, CubicMeters = 3 }
-    public enum PressureUnitType { PSI = 1, HPA = 2, Millibar = 3, InchesMercury = 4 }
+    public enum AreaUnitType { SquareMeters = 2 }
+    public enum LinearUnitType { Meters = 2 }
+    public enum VolumeUnitType { CubicMeters = 3 }
+    public enum PressureUnitType { HPA = 2 }
     public enum AngleUnitType { Radian = 1, DecimalDegree = 2, Gradian = 3 }
     public enum AngleFormatType { DecimalDegrees = 1, DegreesMinutesSeconds = 2, DegreesMinutesSeconds00 = 3, DegreesMinutesSeconds00Suffix = 4, Gradians = 5 }
     public enum LandXMLAngularUnits { DegreesDecimal = 1, DegreesDmsSeconds = 2, Radians = 3, Gradians = 4 }
