@@ -356,7 +356,7 @@ Partial Public Class frmSetting
         BasePt = Nothing
     End Sub
 
-    Private Sub イメージ出力ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles イメージ出力ToolStripMenuItem.Click
+    Private Sub イメージ出力ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles イメージ出力ToolStripMenuItem.Click, btn_MakeImage.Click
         Call OutputHeatMap()
     End Sub
 

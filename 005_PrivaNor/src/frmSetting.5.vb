@@ -134,11 +134,6 @@ Partial Public Class frmSetting
         DKanri.CreateElevationRanges2(GVSurfaceName)
     End Sub
 
-    'イメージ出力
-    Private Sub btn_MakeImage_Click(sender As Object, e As EventArgs) Handles btn_MakeImage.Click
-        Call OutputHeatMap()
-    End Sub
-
     '出来形合否判定表出力：テンプレートを出力フォルダにコピーし、標高較差の算出結果を書き込む
     Private Sub btn_OutputGouhi_Click(sender As Object, e As EventArgs) Handles btn_OutputGouhi.Click
         If surGridVolSurf Is Nothing OrElse surGridVolSurf.surfDataNo = 0 Then

@@ -1,5 +1,5 @@
 // The host's view of the current Map's layers (Map 3D's Display Manager): MAPLAYERS prints each layer of
-// the current Map with its group, feature class and feature source, and the feature entities it drew.
+// the current Map with its group, feature class and feature source.
 using Autodesk.AutoCAD.Runtime;
 using Autodesk.Gis.Map.Platform;
 using OSGeo.MapGuide;

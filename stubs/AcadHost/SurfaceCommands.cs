@@ -1,7 +1,7 @@
-// The host's commands that 005 sends and whose results it reads: -AeccLandXMLIn (TIN surfaces of a LandXML
-// file), -POINTCLOUDATTACH (attach an "x y z" text file as a point cloud), AeccSurfaceFromPointCloud (a TIN
-// surface from the attached point clouds), -CreatePointOnGrid (COGO points on a grid over the selected
-// surface, where it has an elevation), ISOLATEOBJECTS / HIDEOBJECTS (show only / hide the selected objects),
+// The host's commands that 005 sends and whose results it reads: -POINTCLOUDATTACH (attach an "x y z" text
+// file as a point cloud), AeccSurfaceFromPointCloud (a TIN surface from the attached point clouds),
+// -CreatePointOnGrid (COGO points on a grid over the selected surface, where it has an elevation),
+// ISOLATEOBJECTS (show only the selected objects),
 // 3DPOLY, CIRCLE and -VISUALSTYLES (its answers are read and nothing else is done).
 using System;
 using System.Collections.Generic;
@@ -41,20 +41,6 @@ namespace AcadHost
         static double Number(string s, double dflt) => string.IsNullOrEmpty(s) ? dflt : double.Parse(s, CultureInfo.InvariantCulture);
         static BlockTableRecord ModelSpace(Database db) => (BlockTableRecord)((BlockTable)db.BlockTableId.GetObject(OpenMode.ForRead))[BlockTableRecord.ModelSpace].GetObject(OpenMode.ForWrite);
         static List<ObjectId> Implied() { var r = Doc.Editor.SelectImplied(); return r.Status == PromptStatus.OK ? r.Value.GetObjectIds().ToList() : new List<ObjectId>(); }
-
-        [CommandMethod("-AECCLANDXMLIN")]
-        public static void AeccLandXmlIn()
-        {
-            var path = Ask("\nLandXML file name: ");
-            if (path == null) return;
-            path = path.Trim('"');
-            if (!File.Exists(path)) { Say("LandXML file not found: " + path); return; }
-            foreach (var id in TinSurface.CreateFromLandXml(Doc.Database, path))
-            {
-                var s = (TinSurface)id.GetObject(OpenMode.ForRead);
-                Say("TIN surface \"" + s.Name + "\": " + s.Points.Count + " points, " + s.Triangles.Count + " triangles");
-            }
-        }
 
         [CommandMethod("-POINTCLOUDATTACH")]
         public static void PointCloudAttach()
@@ -131,14 +117,6 @@ namespace AcadHost
             if (keep.Count == 0) { Say("Nothing selected."); return; }
             foreach (ObjectId id in ModelSpace(Doc.Database)) ((Entity)id.GetObject(OpenMode.ForWrite)).Visible = keep.Contains(id);
             Say(keep.Count + " object(s) isolated");
-        }
-
-        [CommandMethod("HIDEOBJECTS")]
-        public static void HideObjects()
-        {
-            var ids = Implied();
-            foreach (var id in ids) ((Entity)id.GetObject(OpenMode.ForWrite)).Visible = false;
-            Say(ids.Count + " object(s) hidden");
         }
 
         [CommandMethod("3DPOLY")]

@@ -11,12 +11,9 @@ namespace Autodesk.AutoCAD.Windows
     public class MenuItem
     {
         public MenuItem(string text) { Text = text; }
-        public MenuItem(string text, System.Drawing.Icon icon) { Text = text; Icon = icon; }
         public string Text { get; set; }
-        public System.Drawing.Icon Icon { get; set; }
         public bool Enabled { get; set; } = true;
         public bool Visible { get; set; } = true;
-        public bool Checked { get; set; }
         public MenuItemCollection MenuItems { get; } = new MenuItemCollection();
         public event EventHandler Click;
         /// <summary>The host clicks the item.</summary>
@@ -30,7 +27,6 @@ namespace Autodesk.AutoCAD.Windows
 
     public class ContextMenuExtension
     {
-        public string Title { get; set; } = "";
         public MenuItemCollection MenuItems { get; } = new MenuItemCollection();
         public event EventHandler Popup;
         /// <summary>The host raises Popup before showing the menu.</summary>

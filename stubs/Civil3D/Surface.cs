@@ -48,7 +48,6 @@ namespace Autodesk.Civil.DatabaseServices
     {
         public double UnadjustedCutVolume { get; internal set; }
         public double UnadjustedFillVolume { get; internal set; }
-        public double UnadjustedNetVolume => UnadjustedFillVolume - UnadjustedCutVolume;
     }
 
     [JsonObject(MemberSerialization.OptIn)]
@@ -66,7 +65,6 @@ namespace Autodesk.Civil.DatabaseServices
         readonly Surface s;
         internal SurfaceAnalysis(Surface s) { this.s = s; }
         public void SetElevationData(SurfaceAnalysisElevationData[] data) { s.ElevationRanges = (data ?? new SurfaceAnalysisElevationData[0]).ToList(); }
-        public SurfaceAnalysisElevationData[] GetElevationData() => s.ElevationRanges.ToArray();
     }
 
     /// <summary>A boundary of a surface: its type and its outline in plan.</summary>
@@ -94,7 +92,6 @@ namespace Autodesk.Civil.DatabaseServices
         {
             foreach (ObjectId id in entities)
                 s.Boundaries.Add(new SurfaceBoundary { BoundaryType = type, Outline = Surface.OutlineOf((Autodesk.AutoCAD.DatabaseServices.Entity)id.GetObject(OpenMode.ForRead)) });
-            s.OutOfDate = true;
         }
         public IEnumerator GetEnumerator() => s.Boundaries.GetEnumerator();
     }
@@ -103,14 +100,12 @@ namespace Autodesk.Civil.DatabaseServices
     {
         [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] internal List<SurfaceBoundary> Boundaries { get; set; } = new List<SurfaceBoundary>();
         [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] internal List<SurfaceAnalysisElevationData> ElevationRanges { get; set; } = new List<SurfaceAnalysisElevationData>();
-        public bool IsOutOfDate => OutOfDate;
-        internal bool OutOfDate;
         public SurfaceAnalysis Analysis => new SurfaceAnalysis(this);
         public SurfaceDefinitionBoundaries BoundariesDefinition => new SurfaceDefinitionBoundaries(this);
         /// <summary>Elevation at (x,y); InvalidOperationException when (x,y) is off the surface.</summary>
         public abstract double FindElevationAtXY(double x, double y);
         public abstract GeneralSurfaceProperties GetGeneralProperties();
-        public virtual void Rebuild() { OutOfDate = false; }
+        public virtual void Rebuild() { }
         /// <summary>Slope (rise over run) at (x,y), from elevations a centimetre around it.</summary>
         public double FindSlopeAtXY(double x, double y)
         {
@@ -200,7 +195,6 @@ namespace Autodesk.Civil.DatabaseServices
             ((TinSurface)id.GetObject(OpenMode.ForWrite)).StyleId = styleId;
             return id;
         }
-        public void AddVertex(Point3d p) => AddVertices(new Point3dCollection { p });
         /// <summary>Adds points and triangulates all points again (Delaunay).</summary>
         public void AddVertices(Point3dCollection points)
         {

@@ -43,11 +43,8 @@ namespace OSGeo.FDO.Common
 
 namespace OSGeo.FDO.Connections.Capabilities
 {
-    /// <summary>The connection's capabilities (only what an SDF file offers that the code asks).</summary>
-    public class ConnectionCapabilities
-    {
-        public bool SupportsLocking() => false;
-    }
+    /// <summary>Marks the namespace (the files import it; they call nothing in it).</summary>
+    internal static class NamespaceDoc { }
 }
 
 namespace OSGeo.FDO.Connections
@@ -58,7 +55,6 @@ namespace OSGeo.FDO.Connections
     {
         IConnectionInfo ConnectionInfo { get; }
         ConnectionState ConnectionState { get; }
-        string ConnectionString { get; set; }
         ConnectionState Open();
         void Close();
         ICommand CreateCommand(CommandType type);
@@ -340,11 +336,6 @@ namespace OSGeo.FDO.Sdf
         internal SdfStore Store;
         public IConnectionInfo ConnectionInfo => info;
         public ConnectionState ConnectionState { get; private set; } = ConnectionState.ConnectionState_Closed;
-        public string ConnectionString
-        {
-            get => "File=" + info.GetProperty("File");
-            set { foreach (var kv in value.Split(';').Select(s => s.Split(new[] { '=' }, 2)).Where(a => a.Length == 2)) info.SetProperty(kv[0].Trim(), kv[1].Trim()); }
-        }
         internal string File => info.GetProperty("File");
         public ConnectionState Open()
         {

@@ -110,8 +110,6 @@ namespace Autodesk.Gis.Map.Platform
                 }
             return sel;
         }
-        public static MgSelectionBase GetFeatures(ObjectIdCollection ids) =>
-            GetFeatures(ids.Cast<ObjectId>().Select(i => new SelectedSubObject(new FullSubentityPath(new[] { i }, new SubentityId(SubentityType.Null, IntPtr.Zero)))).ToArray());
     }
 }
 

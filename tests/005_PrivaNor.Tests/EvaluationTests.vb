@@ -15,8 +15,7 @@ Public Class EvaluationTests
     ''' <summary>Surfaces, design areas (area 1 marked 天端), grid-volume surfaces and 標高較差の算出; the
     ''' export folder is returned.</summary>
     Private Shared Function Evaluate(ByRef frm As frmSetting) As String
-        Dim outDir As String = Path.Combine(Path.GetTempPath(), "h6_privanor_eval")
-        If Directory.Exists(outDir) Then Directory.Delete(outDir, True)
+        Dim outDir As String = Path.Combine(Path.GetTempPath(), "privanor_eval_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(outDir)
         File.Delete(Path.Combine(Path.GetTempPath(), "Degigata.tmp"))
         INITIALFILENAME.CsvOutput = False

@@ -42,7 +42,7 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub BadKanriKijunLinesAreNotTaken()
-        Dim file1 As String = Path.Combine(Path.GetTempPath(), "h6_kanri_bad.txt")
+        Dim file1 As String = Path.Combine(Path.GetTempPath(), "kanri_bad_" & Guid.NewGuid().ToString("N") & ".txt")
         File.WriteAllLines(file1, {"# test",
                                    "01,道路土工(掘削工),掘削工,平場,標高較差,0.050,-0.150,0.150",
                                    "01,道路土工(掘削工),掘削工,法面,標高較差,0.070,-0.160",
@@ -62,10 +62,9 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub SavedSettingsAreRestoredByLoad()
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "h6_privanor_out")
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "privanor_out_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
-        Dim settings As String = Path.Combine(Path.GetTempPath(), "h6_privanor_settings.txt")
-        File.Delete(settings)
+        Dim settings As String = Path.Combine(dir, "settings.txt")
         Dim host As New Host(New PeekableReader({"@file " & Kanri, "@file " & Path.Combine(dir, "フォルダ選択"), "@file " & settings, "@file " & settings}), New StringWriter())
         Dim frm As frmSetting = OpenDialog(host)
         Handler(frm, "btnKanriKijunFile_Click")

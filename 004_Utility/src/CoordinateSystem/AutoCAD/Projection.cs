@@ -5,8 +5,8 @@ using Utility.CMath;
 namespace CoordinateSystem.AutoCAD
 {
     /// <summary>
-    /// Transforms points between the coordinate systems named by Map codes: geographic systems
-    /// ("LL-JGD2K", "LL-JPNGSI-Grid", X = longitude, Y = latitude in degrees) and the Japanese plane
+    /// Transforms points from the geographic systems named by Map codes ("LL-JGD2K", "LL-JPNGSI-Grid",
+    /// X = longitude, Y = latitude in degrees) to a geographic system or to the Japanese plane
     /// rectangular zones I to XIX ("JGD2K-02-7P" is zone II on JGD2000; X = easting, Y = northing in
     /// metres). Zones are Gauss-Krüger on the datum's ellipsoid with scale 0.9999 at the zone origin.
     /// JGD2000 and JGD2011 share GRS80 and are taken as one frame; the old Tokyo datum (JPNGSI,
@@ -49,9 +49,7 @@ namespace CoordinateSystem.AutoCAD
         {
             CS from = Parse(_srcCSCode);
             CS to = Parse(_destCSCode);
-            double lat, lon;
-            if (from.Zone == 0) { lon = src.X; lat = src.Y; }
-            else PlaneToGeographic(from, src.X, src.Y, out lat, out lon);
+            double lon = src.X, lat = src.Y;
             if (from.Tokyo != to.Tokyo) ShiftDatum(from.Tokyo, ref lat, ref lon);
             if (to.Zone == 0) return new Vector3D(lon, lat, src.Z);
             double e, n;
@@ -119,35 +117,6 @@ namespace CoordinateSystem.AutoCAD
             };
         }
 
-        private static double[] Beta(double n)
-        {
-            double n2 = n * n, n3 = n2 * n, n4 = n3 * n, n5 = n4 * n;
-            return new double[]
-            {
-                0,
-                n / 2 - 2 * n2 / 3 + 37 * n3 / 96 - n4 / 360 - 81 * n5 / 512,
-                n2 / 48 + n3 / 15 - 437 * n4 / 1440 + 46 * n5 / 105,
-                17 * n3 / 480 - 37 * n4 / 840 - 209 * n5 / 4480,
-                4397 * n4 / 161280 - 11 * n5 / 504,
-                4583 * n5 / 161280,
-            };
-        }
-
-        private static double[] Delta(double n)
-        {
-            double n2 = n * n, n3 = n2 * n, n4 = n3 * n, n5 = n4 * n, n6 = n5 * n;
-            return new double[]
-            {
-                0,
-                2 * n - 2 * n2 / 3 - 2 * n3 + 116 * n4 / 45 + 26 * n5 / 45 - 2854 * n6 / 675,
-                7 * n2 / 3 - 8 * n3 / 5 - 227 * n4 / 45 + 2704 * n5 / 315 + 2323 * n6 / 945,
-                56 * n3 / 15 - 136 * n4 / 35 - 1262 * n5 / 105 + 73814 * n6 / 2835,
-                4279 * n4 / 630 - 332 * n5 / 35 - 399572 * n6 / 14175,
-                4174 * n5 / 315 - 144838 * n6 / 6237,
-                601676 * n6 / 22275,
-            };
-        }
-
         /// <summary>Scaled rectifying radius: the meridian's length per radian of ξ, times m0.</summary>
         private static double Abar(double a, double n)
         {
@@ -191,37 +160,6 @@ namespace CoordinateSystem.AutoCAD
             }
             north = ab * x - s0;
             east = ab * y;
-        }
-
-        private static void PlaneToGeographic(CS cs, double east, double north, out double latDeg, out double lonDeg)
-        {
-            double a, f;
-            Ellipsoid(cs.Tokyo, out a, out f);
-            double n = f / (2 - f);
-            double e = 2 * Math.Sqrt(n) / (1 + n);
-            double lat0 = (Origins[cs.Zone - 1, 0] + Origins[cs.Zone - 1, 1] / 60) * Deg;
-            double lon0 = (Origins[cs.Zone - 1, 2] + Origins[cs.Zone - 1, 3] / 60) * Deg;
-            double[] al = Alpha(n), be = Beta(n), de = Delta(n);
-            double ab = Abar(a, n);
-
-            double xi0, eta0;
-            XiEta(lat0, 0, e, out xi0, out eta0);
-            double s0 = xi0;
-            for (int j = 1; j <= 5; j++) s0 += al[j] * Math.Sin(2 * j * xi0);
-            s0 *= ab;
-
-            double xi = (north + s0) / ab, eta = east / ab;
-            double xp = xi, ep = eta;
-            for (int j = 1; j <= 5; j++)
-            {
-                xp -= be[j] * Math.Sin(2 * j * xi) * Math.Cosh(2 * j * eta);
-                ep -= be[j] * Math.Cos(2 * j * xi) * Math.Sinh(2 * j * eta);
-            }
-            double chi = Math.Asin(Math.Sin(xp) / Math.Cosh(ep));
-            double lat = chi;
-            for (int j = 1; j <= 6; j++) lat += de[j] * Math.Sin(2 * j * chi);
-            latDeg = lat / Deg;
-            lonDeg = (lon0 + Math.Atan2(Math.Sinh(ep), Math.Cos(xp))) / Deg;
         }
 
         // ---- datum shift Tokyo <-> JGD2000 through geocentric coordinates ----
