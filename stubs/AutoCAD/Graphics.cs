@@ -19,7 +19,7 @@ namespace Autodesk.AutoCAD.GraphicsInterface
         internal bool OwnWorldDraw(WorldDraw wd) => SubWorldDraw(wd);
         protected virtual bool SubWorldDraw(WorldDraw wd) => true;
     }
-    public enum ArcType { ArcSimple = 0, ArcSector = 1, ArcChord = 2 }
+    public enum ArcType { ArcSimple = 0 }
 
     public class DrawableTraits : RXObject
     {
@@ -33,15 +33,8 @@ namespace Autodesk.AutoCAD.GraphicsInterface
         public string LayerName { get; set; } = "0";
     }
 
-    public class FontDescriptor
-    {
-        public FontDescriptor(string typeFace, bool bold, bool italic, int characterSet, int pitchAndFamily) { TypeFace = typeFace; Bold = bold; Italic = italic; CharacterSet = characterSet; PitchAndFamily = pitchAndFamily; }
-        public string TypeFace { get; }
-        public bool Bold { get; }
-        public bool Italic { get; }
-        public int CharacterSet { get; }
-        public int PitchAndFamily { get; }
-    }
+    /// <summary>The font of a text style record (TextStyleTableRecord.Font); no code reads its parts.</summary>
+    public class FontDescriptor { }
 
     /// <summary>Text style for drawing. Extents are worked out from the height, width factor and length.</summary>
     public class TextStyle : RXObject
