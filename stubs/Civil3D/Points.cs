@@ -161,7 +161,7 @@ namespace Autodesk.Civil.DatabaseServices
 
     // ---- user-defined properties ----
 
-    public enum AttributeTypeInfoDoubleDataType { Normal = 0, Distance = 1, Elevation = 2, Angle = 3, Percent = 4 }
+    public enum AttributeTypeInfoDoubleDataType { Normal = 0 }
 
     public abstract class AttributeTypeInfo
     {

@@ -21,7 +21,7 @@ namespace Autodesk.Civil
 
 namespace Autodesk.Civil.DatabaseServices
 {
-    public enum SectionSourceType { TinSurface = 1, Corridor = 2, CorridorSurface = 3, Material = 4, GridSurface = 5, Pipe = 6 }
+    public enum SectionSourceType { TinSurface = 1, GridSurface = 5 }
 
     /// <summary>A group of sample lines along one alignment, and the surfaces it samples.</summary>
     public class SampleLineGroup : Entity
