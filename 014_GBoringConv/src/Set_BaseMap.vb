@@ -8,10 +8,7 @@ Public Class Set_BaseMap
     ''' <summary>Which value of RegistryTool GetGboringreg returns.</summary>
     Public Enum enumRegMode
         CurVer1
-        CurVer2
-        Location
         ProductName
-        Profile
     End Enum
 
     ''' <summary>AutoCAD's registry values (CurVer1 is the release key, e.g. "R24.2"); "" when unreadable.</summary>
@@ -20,14 +17,8 @@ Public Class Set_BaseMap
         Select Case mode
             Case enumRegMode.CurVer1
                 Return Utility.RegistryTool.ACADregCurVer1
-            Case enumRegMode.CurVer2
-                Return Utility.RegistryTool.ACADregCurVer2
-            Case enumRegMode.Location
-                Return Utility.RegistryTool.ACADregLocation
-            Case enumRegMode.ProductName
-                Return Utility.RegistryTool.ACADregProductName
             Case Else
-                Return Utility.RegistryTool.ACADCurrentProfileName
+                Return Utility.RegistryTool.ACADregProductName
         End Select
     End Function
 
