@@ -592,7 +592,7 @@ namespace AeccCustomDraw
                                 else
                                 {
                                     // 스케일 객체
-                                    drawscaleobj(denpt, 15, val_vertscale, 0, 2, iaxiscolor, strlayer, drawable, wd);
+                                    drawscaleobj(denpt, 15, val_vertscale, 1, 2, iaxiscolor, strlayer, drawable, wd);
                                 }
                             }
                         }
