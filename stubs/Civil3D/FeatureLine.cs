@@ -12,8 +12,6 @@ using Newtonsoft.Json;
 
 namespace Autodesk.Civil.DatabaseServices
 {
-    public enum FeatureLinePointType { AllPoints = 0, PIPoint = 1, ElevationPoint = 2 }
-
     public class Site : Entity
     {
         public static ObjectId Create(CivilDocument doc, string name) => doc.Database.AddObject(new Site { Name = name }, doc.Database.NamedObjectsDictionaryId);
@@ -42,8 +40,7 @@ namespace Autodesk.Civil.DatabaseServices
             return ms.AppendEntity(f);
         }
         /// <summary>The points of the line; a closed line ends where it began.</summary>
-        public Point3dCollection GetPoints() => GetPoints(FeatureLinePointType.AllPoints);
-        public Point3dCollection GetPoints(FeatureLinePointType type)
+        public Point3dCollection GetPoints()
         {
             var r = new Point3dCollection(Points.ToArray());
             if (Closed && Points.Count > 0) r.Add(Points[0]);

@@ -11,7 +11,6 @@ namespace Autodesk.AECC.Interop.Land
 
     public interface IAeccSurface
     {
-        string Name { get; set; }
         AeccSurfaceType Type { get; }
     }
     public interface AeccSurface : IAeccSurface { }
@@ -19,7 +18,6 @@ namespace Autodesk.AECC.Interop.Land
 
     public interface IAeccSurfaces
     {
-        int Count { get; }
         /// <summary>Reads the LandXML file's surfaces; returns the first.</summary>
         AeccSurface ImportXML(string fileName);
     }
@@ -29,7 +27,6 @@ namespace Autodesk.AECC.Interop.Land
     {
         readonly Database db;
         public AeccSurfacesStandIn(Database db) { this.db = db; }
-        public int Count => db.AllObjects.OfType<Surface>().Count(s => !s.IsErased);
         public AeccSurface ImportXML(string fileName)
         {
             var ids = TinSurface.CreateFromLandXml(db, fileName);
@@ -41,7 +38,6 @@ namespace Autodesk.AECC.Interop.Land
     {
         public AeccSurfaceStandIn(Surface s) { Surface = s; }
         public Surface Surface { get; }
-        public string Name { get => Surface.Name; set => Surface.Name = value; }
         public AeccSurfaceType Type => Surface is TinSurface ? AeccSurfaceType.aeccTinSurface : Surface is GridVolumeSurface ? AeccSurfaceType.aeccGridVolumeSurface
             : Surface is TinVolumeSurface ? AeccSurfaceType.aeccTinVolumeSurface : AeccSurfaceType.aeccGridSurface;
     }
