@@ -1,8 +1,8 @@
 // The host's commands that 005 sends and whose results it reads: -POINTCLOUDATTACH (attach an "x y z" text
 // file as a point cloud), AeccSurfaceFromPointCloud (a TIN surface from the attached point clouds),
 // -CreatePointOnGrid (COGO points on a grid over the selected surface, where it has an elevation),
-// ISOLATEOBJECTS (show only the selected objects),
-// 3DPOLY, CIRCLE and -VISUALSTYLES (its answers are read and nothing else is done).
+// ISOLATEOBJECTS (show only the selected objects), 3DPOLY and CIRCLE (draw them), and -VISUALSTYLES (its
+// answers are read and nothing else is done).
 using System;
 using System.Collections.Generic;
 using System.Globalization;
