@@ -48,6 +48,13 @@ namespace AcadHost
             }
         }
 
+        /// <summary>ZOOM and PLAN change only the view, which the stand-in does not show: each takes its option and ends.</summary>
+        [CommandMethod("ZOOM")]
+        public static void Zoom() => Doc.Editor.GetString("Specify corner of window, enter a scale factor (nX or nXP), or [All/Center/Dynamic/Extents/Previous/Scale/Window/Object] <real time>: ");
+
+        [CommandMethod("PLAN")]
+        public static void Plan() => Doc.Editor.GetString("Enter an option [Current ucs/Ucs/World] <Current>: ");
+
         [CommandMethod("SAVE")]
         public static void Save()
         {
