@@ -43,7 +43,6 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public static void RemoveObjectContextMenuExtension(Runtime.RXClass rxClass, Windows.ContextMenuExtension menu) => Windows.ObjectContextMenus.Remove(rxClass, menu);
         public static void UpdateScreen() { }
         public static event EventHandler Idle { add => Core.Application.Idle += value; remove => Core.Application.Idle -= value; }
-        public static event EventHandler QuitWillStart;
         public static event SystemVariableChangedEventHandler SystemVariableChanged { add => Core.Application.SystemVariableChanged += value; remove => Core.Application.SystemVariableChanged -= value; }
     }
 
@@ -57,7 +56,6 @@ namespace Autodesk.AutoCAD.ApplicationServices
     {
         public SystemVariableChangedEventArgs(string name) { Name = name; }
         public string Name { get; }
-        public bool Changed => true;
     }
     public delegate void SystemVariableChangedEventHandler(object sender, SystemVariableChangedEventArgs e);
 
@@ -65,12 +63,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
     {
         readonly List<Document> docs = new List<Document>();
         public Document MdiActiveDocument { get; set; }
-        public Document CurrentDocument => MdiActiveDocument;
         public int Count => docs.Count;
-        public bool IsApplicationContext => false;
         public IEnumerator GetEnumerator() => docs.ToList().GetEnumerator();
-        public Document GetDocument(Database db) => docs.FirstOrDefault(d => d.Database == db);
-        public DocumentLock MdiActiveDocumentLock() => MdiActiveDocument.LockDocument();
         /// <summary>Adds a document for the database and makes it current (the host's open and new).</summary>
         public Document Add(Database db, string name)
         {
@@ -101,10 +95,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public event DocumentCollectionEventHandler DocumentCreated;
         public event DocumentCollectionEventHandler DocumentActivated;
         public event DocumentCollectionEventHandler DocumentToBeActivated;
-        public event DocumentCollectionEventHandler DocumentBecameCurrent;
         public event DocumentCollectionEventHandler DocumentToBeDestroyed;
         public event DocumentDestroyedEventHandler DocumentDestroyed;
-        public event DocumentLockModeChangedEventHandler DocumentLockModeChanged;
     }
 
     public class DocumentCollectionEventArgs : EventArgs
@@ -154,28 +146,21 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public Editor Editor { get; }
         public string Name { get; set; }
         public string CommandInProgress { get; internal set; } = "";
-        public bool IsActive => Application.DocumentManager.MdiActiveDocument == this;
         public bool IsReadOnly => false;
-        public bool IsNamedDrawing => System.IO.File.Exists(Name);
         public Hashtable UserData { get; }
         public Autodesk.AutoCAD.Windows.Window Window { get; } = new Autodesk.AutoCAD.Windows.Window();
         public object AcadDocument => Interop.AcadStandIn.DocumentOf(this);
         public int LockCount { get; internal set; }
-        public DocumentLockMode LockMode(bool b = false) => LockCount > 0 ? DocumentLockMode.Write : DocumentLockMode.NotLocked;
         public DocumentLock LockDocument() => new DocumentLock(this);
         public DocumentLock LockDocument(DocumentLockMode mode, string globalCommandName, string localCommandName, bool promptIfFails) => new DocumentLock(this);
         public TransactionManager TransactionManager => Database.TransactionManager;
         public void SendStringToExecute(string command, bool activate, bool wrapUpInactiveDoc, bool echoCommand) => HostHooks.Execute(this, command);
-        public void CloseAndDiscard() => Application.DocumentManager.Remove(this);
-        public void CloseAndSave(string fileName) { Database.SaveAs(fileName, DwgVersion.Current); Application.DocumentManager.Remove(this); }
 
         public event CommandEventHandler CommandWillStart;
         public event CommandEventHandler CommandEnded;
         public event CommandEventHandler CommandCancelled;
         public event CommandEventHandler CommandFailed;
         public event CommandEventHandler UnknownCommand;
-        public event EventHandler BeginDocumentClose;
-        public event EventHandler ImpliedSelectionChanged;
 
         /// <summary>The host raises the command events through these.</summary>
         public void RaiseCommandWillStart(string name) { CommandInProgress = name; CommandWillStart?.Invoke(this, new CommandEventArgs(name)); }

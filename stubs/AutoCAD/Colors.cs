@@ -12,8 +12,6 @@ namespace Autodesk.AutoCAD.Colors
         public byte Red { get; private set; }
         public byte Green { get; private set; }
         public byte Blue { get; private set; }
-        public string ColorName { get; set; } = "";
-        public string BookName { get; set; } = "";
 
         public static Color FromColorIndex(ColorMethod method, short index)
         {
@@ -23,12 +21,8 @@ namespace Autodesk.AutoCAD.Colors
             return c;
         }
         public static Color FromRgb(byte r, byte g, byte b) => new Color { ColorMethod = ColorMethod.ByColor, ColorIndex = -1, Red = r, Green = g, Blue = b };
-        public static Color FromColor(System.Drawing.Color c) => FromRgb(c.R, c.G, c.B);
         public bool IsByLayer => ColorMethod == ColorMethod.ByLayer;
-        public bool IsByBlock => ColorMethod == ColorMethod.ByBlock;
-        public bool IsByAci => ColorMethod == ColorMethod.ByAci;
         public bool IsByColor => ColorMethod == ColorMethod.ByColor;
-        public System.Drawing.Color ColorValue => IsByColor ? System.Drawing.Color.FromArgb(Red, Green, Blue) : System.Drawing.Color.White;
         public EntityColor EntityColor => new EntityColor(ColorMethod, ColorIndex);
         /// <summary>"256" by layer, "0" by block, the ACI number, or "r,g,b".</summary>
         public override string ToString() => IsByColor ? $"{Red},{Green},{Blue}" : ColorIndex.ToString();

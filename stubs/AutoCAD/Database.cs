@@ -54,14 +54,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId Textstyle { get; set; }
         public ObjectId Celtype { get; set; }
         public string Filename { get; set; } = "";
-        public string OriginalFileName => Filename;
         public double Dimscale { get; set; } = 1.0;
-        public double Ltscale { get; set; } = 1.0;
         public double Textsize { get; set; } = 2.5;
         public UnitsValue Insunits { get; set; } = UnitsValue.Meters;
-        public int Lunits { get; set; } = 2;
         public int Luprec { get; set; } = 4;
-        public int Aunits { get; set; } = 0;
         public Point3d Extmin => Extents().MinPoint;
         public Point3d Extmax => Extents().MaxPoint;
         public Point3d Pextmin => SpaceExtents(0x1E).MinPoint;
@@ -101,7 +97,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal void SetLoading(bool b) => loading = b;
 
         internal void OnErased(DBObject o, bool erased) { if (!loading) ObjectErased?.Invoke(this, new ObjectErasedEventArgs(o, erased)); }
-        public void NotifyModified(DBObject o) { o.IsModified = true; o.RaiseModified(); ObjectModified?.Invoke(this, new ObjectEventArgs(o)); }
 
         public event ObjectEventHandler ObjectAppended;
         public event ObjectEventHandler ObjectModified;
@@ -132,7 +127,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             }
             return ext;
         }
-        public void UpdateExt(bool b) { }
 
         public void SaveAs(string fileName, DwgVersion version) { BeginSave?.Invoke(this, EventArgs.Empty); DrawingFile.Save(this, fileName); Filename = fileName; SaveComplete?.Invoke(this, EventArgs.Empty); }
         public void SaveAs(string fileName, bool bBakAndRename, DwgVersion version, object security) => SaveAs(fileName, version);
@@ -142,7 +136,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             DrawingFile.LoadInto(this, fileName);
             Filename = fileName;
         }
-        public void CloseInput(bool b) { }
 
         internal void BeginLoad() => loading = true;
         internal void EndLoad() => loading = false;
@@ -170,8 +163,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 return d.GetEnumerator();
             }
         }
-        [Newtonsoft.Json.JsonIgnore]
-        public int CustomPropertyCount => Custom.Count;
     }
 
     public class DatabaseSummaryInfoBuilder

@@ -34,10 +34,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public bool IsNull => handle_ == 0;
         public bool IsValid => Database != null && Database.Contains(handle_);
         public bool IsErased => IsValid && Database.Find(handle_).IsErased;
-        public bool IsEffectivelyErased => IsErased;
-        public bool IsResident => IsValid;
-        public IntPtr OldIdPtr => new IntPtr(handle_);
-        public long OldId => handle_;
         public RXClass ObjectClass => IsValid ? RXClass.GetClass(Database.Find(handle_).GetType()) : null;
         public DBObject GetObject(OpenMode mode) => GetObject(mode, false);
         public DBObject GetObject(OpenMode mode, bool openErased) => GetObject(mode, openErased, false);
@@ -107,10 +103,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         [JsonProperty("owner", Order = -8)]
         public ObjectId OwnerId { get; set; }
         public bool IsErased { get; private set; }
-        public bool IsNewObject => Database == null;
         public override bool IsPersistent => Database != null;
-        public bool IsWriteEnabled => true;
-        public bool IsReadEnabled => true;
         public bool IsModified { get; internal set; }
         public void Erase() => Erase(true);
         public virtual void Erase(bool erasing)
@@ -119,30 +112,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (Database != null) Database.OnErased(this, erasing);
         }
         public void UpgradeOpen() { }
-        public void DowngradeOpen() { }
-        public void UpgradeFromNotify() { }
-        public void DowngradeToNotify(bool b) { }
         public void Close() { }
         public void Cancel() { }
-        [JsonProperty("xdata", Order = 90, NullValueHandling = NullValueHandling.Ignore)]
-        public ResultBuffer XData { get; set; }
-        public ResultBuffer GetXDataForApplication(string appName)
-        {
-            if (XData == null) return null;
-            var list = XData.AsArray();
-            int start = Array.FindIndex(list, t => t.TypeCode == (int)DxfCode.ExtendedDataRegAppName && (string)t.Value == appName);
-            if (start < 0) return null;
-            int end = Array.FindIndex(list, start + 1, t => t.TypeCode == (int)DxfCode.ExtendedDataRegAppName);
-            return new ResultBuffer(list.Skip(start).Take((end < 0 ? list.Length : end) - start).ToArray());
-        }
-        [JsonProperty("extdict", Order = 91, NullValueHandling = NullValueHandling.Ignore)]
-        public ObjectId ExtensionDictionary { get; internal set; }
-        public void CreateExtensionDictionary()
-        {
-            if (!ExtensionDictionary.IsNull || Database == null) return;
-            var d = new DBDictionary();
-            ExtensionDictionary = Database.AddObject(d, ObjectId);
-        }
         /// <summary>Called after the object was read from the drawing file.</summary>
         protected internal virtual void OnLoaded() { }
         public virtual DBObject Clone() => (DBObject)MemberwiseClone();
@@ -159,16 +130,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal readonly List<Transaction> open = new List<Transaction>();
         internal TransactionManager(Database db) { this.db = db; }
         public Transaction StartTransaction() { var t = new Transaction(db, this); open.Add(t); return t; }
-        public OpenCloseTransaction StartOpenCloseTransaction() { var t = new OpenCloseTransaction(db, this); open.Add(t); return t; }
         public Transaction TopTransaction => open.LastOrDefault();
-        public int NumberOfActiveTransactions => open.Count;
         public DBObject GetObject(ObjectId id, OpenMode mode) => id.GetObject(mode);
         public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased) => id.GetObject(mode, openErased);
         public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased, bool forceOpenOnLockedLayer) => id.GetObject(mode, openErased);
         public void AddNewlyCreatedDBObject(DBObject obj, bool add) => TopTransaction?.AddNewlyCreatedDBObject(obj, add);
         public void QueueForGraphicsFlush() { }
         public void FlushGraphics() { }
-        public void EnableGraphicsFlush(bool b) { }
     }
 
     /// <summary>Objects are the database's own (no copies); Abort, or Dispose without Commit, erases the
@@ -236,8 +204,5 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         /// <summary>The product's machine registry key (AutoCAD Civil 3D 2023, Japanese: R24.2, ACAD-6100:411).</summary>
         public string MachineRegistryProductRootKey => @"SOFTWARE\Autodesk\AutoCAD\R24.2\ACAD-6100:411";
-        public string FindFile(string fileName, Database db, FindFileHint hint) =>
-            System.IO.File.Exists(fileName) ? fileName : throw new Runtime.Exception(ErrorStatus.KeyNotFound, fileName);
     }
-    public enum FindFileHint { Default = 0, FontFile = 1, CompiledShapeFile = 2, TrueTypeFontFile = 3, EmbeddedImageFile = 4, XRefDrawing = 5, PatternFile = 6, ArxApplication = 7, FontMapFile = 8, UnderlayFile = 9 }
 }

@@ -73,7 +73,6 @@ namespace Autodesk.AutoCAD.EditorInput
         public Point3d BasePoint { get; set; }
         public bool UseBasePoint { get; set; }
         public bool UseDashedLine { get; set; }
-        public bool LimitsChecked { get; set; }
     }
     public class PromptNumericalOptions : PromptOptions
     {
@@ -99,7 +98,6 @@ namespace Autodesk.AutoCAD.EditorInput
         public PromptSaveFileOptions(string m) : base(m) { }
         public string Filter { get; set; } = "";
         public string InitialDirectory { get; set; } = "";
-        public string InitialFileName { get; set; } = "";
     }
     public class PromptStringOptions : PromptOptions
     {
@@ -122,23 +120,15 @@ namespace Autodesk.AutoCAD.EditorInput
         internal readonly List<Tuple<Type, bool>> allowed = new List<Tuple<Type, bool>>();
         internal string reject = "";
         public bool AllowNone { get; set; }
-        public bool AllowObjectOnLockedLayer { get; set; }
         public void SetRejectMessage(string message) => reject = message;
         public void AddAllowedClass(Type type, bool exactMatch) => allowed.Add(Tuple.Create(type, exactMatch));
-        public void RemoveAllowedClass(Type type) => allowed.RemoveAll(t => t.Item1 == type);
     }
     public class PromptNestedEntityOptions : PromptEntityOptions { public PromptNestedEntityOptions(string m) : base(m) { } }
     public class PromptSelectionOptions
     {
         public string MessageForAdding { get; set; } = "Select objects: ";
-        public string MessageForRemoval { get; set; } = "Remove objects: ";
         public bool SingleOnly { get; set; }
-        public bool SinglePickInSpace { get; set; }
-        public bool AllowDuplicates { get; set; }
-        public bool RejectObjectsOnLockedLayers { get; set; }
-        public bool AllowSubSelections { get; set; }
         public KeywordCollection Keywords { get; } = new KeywordCollection();
-        public event SelectionTextInputEventHandler KeywordInput;
     }
     public class SelectionTextInputEventArgs : EventArgs { public string Input { get; set; } }
     public delegate void SelectionTextInputEventHandler(object sender, SelectionTextInputEventArgs e);
@@ -214,7 +204,6 @@ namespace Autodesk.AutoCAD.EditorInput
     {
         readonly List<ObjectId> ids;
         internal SelectionSet(IEnumerable<ObjectId> ids) { this.ids = ids.ToList(); }
-        public static SelectionSet FromObjectIds(ObjectId[] ids) => new SelectionSet(ids);
         public int Count => ids.Count;
         public SelectedObject this[int i] => new SelectedObject(ids[i]);
         public ObjectId[] GetObjectIds() => ids.ToArray();
@@ -226,9 +215,6 @@ namespace Autodesk.AutoCAD.EditorInput
         readonly Document doc;
         internal Editor(Document d) { doc = d; }
         public Document Document => doc;
-        public bool IsQuiescent => string.IsNullOrEmpty(doc.CommandInProgress);
-        public bool IsDragging => false;
-        public Matrix3d CurrentUserCoordinateSystem { get; set; } = Matrix3d.Identity;
         ViewTableRecord view = new ViewTableRecord { CenterPoint = new Point2d(0, 0), Height = 100, Width = 150 };
         public ViewTableRecord GetCurrentView() => new ViewTableRecord { CenterPoint = view.CenterPoint, Height = view.Height, Width = view.Width, ViewDirection = view.ViewDirection, Target = view.Target, ViewTwist = view.ViewTwist };
         public void SetCurrentView(ViewTableRecord v) => view = v;
@@ -236,10 +222,7 @@ namespace Autodesk.AutoCAD.EditorInput
         public void WriteMessage(string format, params object[] args) => HostHooks.Write(args == null || args.Length == 0 ? format : string.Format(format, args));
         public void Regen() => HostHooks.RunNow(doc, new[] { "REGEN" });
         public void UpdateScreen() { }
-        public void UpdateTiledViewportsFromDatabase() { }
-        public void UpdateTiledViewportsInDatabase() { }
         public void Command(params object[] args) => HostHooks.RunNow(doc, args.Select(Arg).ToArray());
-        public void PostCommandPrompt() { }
         public void SetImpliedSelection(ObjectId[] ids) => implied = ids?.ToList() ?? new List<ObjectId>();
         public void SetImpliedSelection(SelectionSet s) => implied = s?.GetObjectIds().ToList() ?? new List<ObjectId>();
         List<ObjectId> implied = new List<ObjectId>();
@@ -319,7 +302,6 @@ namespace Autodesk.AutoCAD.EditorInput
         public PromptDoubleResult GetDouble(PromptDoubleOptions o) => GetNumber(o, d => true);
         public PromptDoubleResult GetDistance(string message) => GetDouble(new PromptDistanceOptions(message));
         public PromptDoubleResult GetDistance(PromptDistanceOptions o) => GetNumber(o, d => true);
-        public PromptDoubleResult GetAngle(PromptAngleOptions o) { var r = GetNumber(o, d => true); return r.Status == PromptStatus.OK ? new PromptDoubleResult(PromptStatus.OK, null, r.Value * Math.PI / 180) : r; }
         public PromptIntegerResult GetInteger(string message) => GetInteger(new PromptIntegerOptions(message));
         public PromptIntegerResult GetInteger(PromptIntegerOptions o)
         {
@@ -405,7 +387,6 @@ namespace Autodesk.AutoCAD.EditorInput
                 return new PromptEntityResult(PromptStatus.OK, null, id, picked);
             }
         }
-        public PromptNestedEntityResult GetNestedEntity(PromptNestedEntityOptions o) { var r = GetEntity(o); return new PromptNestedEntityResult(r.Status, r.StringResult, r.ObjectId, r.PickedPoint); }
 
         ObjectId FindHandle(string h)
         {
@@ -444,8 +425,6 @@ namespace Autodesk.AutoCAD.EditorInput
             HostHooks.Write(ids.Count + " found" + Environment.NewLine);
             return ids.Count == 0 ? new PromptSelectionResult(PromptStatus.Error, null) : new PromptSelectionResult(PromptStatus.OK, new SelectionSet(ids));
         }
-        public PromptSelectionResult SelectWindow(Point3d p1, Point3d p2, SelectionFilter filter = null) => SelectInside(p1, p2, filter, false);
-        public PromptSelectionResult SelectCrossingWindow(Point3d p1, Point3d p2, SelectionFilter filter = null) => SelectInside(p1, p2, filter, true);
         PromptSelectionResult SelectInside(Point3d p1, Point3d p2, SelectionFilter filter, bool crossing)
         {
             double x0 = Math.Min(p1.X, p2.X), x1 = Math.Max(p1.X, p2.X), y0 = Math.Min(p1.Y, p2.Y), y1 = Math.Max(p1.Y, p2.Y);

@@ -69,20 +69,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public EntityColor EntityColor => Color.EntityColor;
         [JsonProperty(Order = -4, DefaultValueHandling = DefaultValueHandling.Ignore)]
         public string Linetype { get; set; } = "ByLayer";
-        public ObjectId LinetypeId { get; set; }
-        public double LinetypeScale { get; set; } = 1.0;
         public LineWeight LineWeight { get; set; } = LineWeight.ByLayer;
         public Transparency Transparency { get; set; }
         [JsonProperty(Order = -3, DefaultValueHandling = DefaultValueHandling.Ignore)]
         public bool Invisible { get => !Visible; set => Visible = !value; }
         public bool Visible { get; set; } = true;
-        public ObjectId BlockId => OwnerId;
         public string BlockName => OwnerId.IsValid ? ((BlockTableRecord)OwnerId.GetObject(OpenMode.ForRead)).Name : "";
         public void SetDatabaseDefaults() { }
         public void SetDatabaseDefaults(Database db) { }
-        public void SetPropertiesFrom(Entity e) { Layer = e.Layer; Color = e.Color; Linetype = e.Linetype; LineWeight = e.LineWeight; }
         public void Highlight() { }
-        public void Unhighlight() { }
         public void Draw() { }
         public void RecordGraphicsModified(bool b) { }
         /// <summary>The colour the entity is drawn with: its own, or its layer's when by layer.</summary>
@@ -130,7 +125,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public virtual double StartParam => 0;
         public abstract double EndParam { get; }
         public virtual bool Closed { get; set; }
-        public virtual bool IsPeriodic => false;
         public virtual bool IsPlanar => true;
         public virtual double Area => 0;
         public virtual Vector3d Normal { get; set; } = Vector3d.ZAxis;
@@ -140,7 +134,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public abstract double GetDistanceAtParameter(double param);
         public abstract double GetParameterAtDistance(double dist);
         public Point3d GetPointAtDist(double dist) => GetPointAtParameter(GetParameterAtDistance(dist));
-        public double GetDistAtPoint(Point3d p) => GetDistanceAtParameter(GetParameterAtPoint(p));
         public virtual double GetParameterAtPoint(Point3d p) => ClosestParam(p);
         public Point3d GetClosestPointTo(Point3d p, bool extend) => GetPointAtParameter(ClosestParam(p));
         public Point3d GetClosestPointTo(Point3d p, Vector3d direction, bool extend) => GetClosestPointTo(p, extend);
@@ -200,8 +193,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Circle(Point3d center, Vector3d normal, double radius) { Center = center; Normal = normal; Radius = radius; }
         [JsonProperty] public Point3d Center { get; set; }
         [JsonProperty] public double Radius { get; set; }
-        public double Diameter { get => 2 * Radius; set => Radius = value / 2; }
-        public double Circumference => 2 * Math.PI * Radius;
         public override double Area => Math.PI * Radius * Radius;
         public override bool Closed { get => true; set { } }
         public override double EndParam => 2 * Math.PI;

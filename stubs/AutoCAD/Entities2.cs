@@ -19,20 +19,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
         [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public double Elevation { get; set; }
         public override bool Closed { get => closed; set => closed = value; }
         public int NumberOfVertices => Vertices.Count;
-        public double ConstantWidth { get => Vertices.Count > 0 ? Vertices[0].StartWidth : 0; set => Vertices.ForEach(v => { v.StartWidth = value; v.EndWidth = value; }); }
         public bool HasBulges => Vertices.Any(v => v.Bulge != 0);
         public bool IsOnlyLines => !HasBulges;
         public void AddVertexAt(int index, Point2d pt, double bulge, double startWidth, double endWidth) => Vertices.Insert(index, new Vertex { Point = pt, Bulge = bulge, StartWidth = startWidth, EndWidth = endWidth });
-        public void RemoveVertexAt(int index) => Vertices.RemoveAt(index);
         public Point2d GetPoint2dAt(int i) => Vertices[i].Point;
         public Point3d GetPoint3dAt(int i) => new Point3d(Vertices[i].Point.X, Vertices[i].Point.Y, Elevation);
-        public void SetPointAt(int i, Point2d p) => Vertices[i].Point = p;
-        public double GetBulgeAt(int i) => Vertices[i].Bulge;
-        public void SetBulgeAt(int i, double b) => Vertices[i].Bulge = b;
-        public double GetStartWidthAt(int i) => Vertices[i].StartWidth;
-        public double GetEndWidthAt(int i) => Vertices[i].EndWidth;
-        public void SetStartWidthAt(int i, double w) => Vertices[i].StartWidth = w;
-        public void SetEndWidthAt(int i, double w) => Vertices[i].EndWidth = w;
         int Segments => Vertices.Count < 2 ? 0 : closed ? Vertices.Count : Vertices.Count - 1;
         public override double EndParam => Segments;
         public double Length => GetDistanceAtParameter(EndParam);
@@ -133,7 +124,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 return Math.Abs(area);
             }
         }
-        public SegmentType GetSegmentType(int i) => i >= Segments ? SegmentType.Empty : Vertices[i].Bulge == 0 ? SegmentType.Line : SegmentType.Arc;
         protected override IEnumerable<Point3d> ExtentPoints()
         {
             if (!HasBulges) return Vertices.Select((v, i) => GetPoint3dAt(i));
@@ -175,7 +165,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public override string Describe() => base.Describe() + (closed ? " closed" : "") + " vertices " + string.Join(" ", Vertices.Select((v, i) => F(GetPoint3dAt(i)) + (v.Bulge != 0 ? "b" + F(v.Bulge) : "")));
     }
 
-    public enum SegmentType { Line = 0, Arc = 1, Coincident = 2, Point = 3, Empty = 4 }
     public enum Poly3dType { SimplePoly = 0, QuadSplinePoly = 1, CubicSplinePoly = 2 }
 
     public class Polyline3d : Curve, IEnumerable
@@ -185,15 +174,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         [JsonProperty] internal List<Point3d> Points = new List<Point3d>();
         [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] bool closed;
         public override bool Closed { get => closed; set => closed = value; }
-        public Poly3dType PolyType { get; set; }
         readonly List<long> vertexHandles = new List<long>();
-        public ObjectId AppendVertex(PolylineVertex3d v)
-        {
-            Points.Add(v.Position);
-            if (Database == null) return ObjectId.Null;
-            SyncVertices();
-            return new ObjectId(Database, vertexHandles.Last());
-        }
         void SyncVertices()
         {
             if (Database == null) return;
@@ -247,10 +228,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         Point3d position_;
         internal int Index; internal Polyline3d Owner3d;
         public Point3d Position { get => position_; set { position_ = value; Owner3d?.VertexMoved(this); } }
-        public Vertex3dType VertexType => Vertex3dType.SimpleVertex;
         protected override IEnumerable<Point3d> ExtentPoints() { yield return position_; }
     }
-    public enum Vertex3dType { SimpleVertex = 0, ControlVertex = 1, FitVertex = 2 }
 
     public enum TextHorizontalMode { TextLeft = 0, TextCenter = 1, TextRight = 2, TextAlign = 3, TextMid = 4, TextFit = 5 }
     public enum TextVerticalMode { TextBase = 0, TextBottom = 1, TextVerticalMid = 2, TextTop = 3 }
@@ -269,10 +248,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public TextHorizontalMode HorizontalMode { get; set; }
         [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public TextVerticalMode VerticalMode { get; set; }
         [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public Point3d AlignmentPoint { get; set; }
-        public AttachmentPoint Justify { get; set; } = AttachmentPoint.BaseLeft;
         public bool IsDefaultAlignment => HorizontalMode == TextHorizontalMode.TextLeft && VerticalMode == TextVerticalMode.TextBase;
-        public bool IsMirroredInX { get; set; }
-        public bool IsMirroredInY { get; set; }
         public Vector3d Normal { get; set; } = Vector3d.ZAxis;
         public double Thickness { get; set; }
         public ObjectId TextStyleId
@@ -280,7 +256,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             get { var db = Database ?? HostApplicationServices.WorkingDatabase; var t = (TextStyleTable)db.TextStyleTableId.GetObject(OpenMode.ForRead); return t.Has(TextStyleName ?? "Standard") ? t[TextStyleName ?? "Standard"] : db.Textstyle; }
             set => TextStyleName = ((TextStyleTableRecord)value.GetObject(OpenMode.ForRead)).Name;
         }
-        public void AdjustAlignment(Database db) { }
         protected override IEnumerable<Point3d> ExtentPoints()
         {
             double w = Height * WidthFactor * Math.Max(1, TextString.Length); var d = new Vector3d(Math.Cos(Rotation), Math.Sin(Rotation), 0); var u = new Vector3d(-Math.Sin(Rotation), Math.Cos(Rotation), 0);
@@ -306,7 +281,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string TextStyleName { get; set; }
         public double Height { get; set; }
         public FlowDirection FlowDirection { get; set; } = FlowDirection.LeftToRight;
-        public double LineSpacingFactor { get; set; } = 1;
         public Vector3d Normal { get; set; } = Vector3d.ZAxis;
         public Vector3d Direction { get => new Vector3d(Math.Cos(Rotation), Math.Sin(Rotation), 0); set => Rotation = Math.Atan2(value.Y, value.X); }
         public ObjectId TextStyleId
@@ -318,7 +292,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public string Text => System.Text.RegularExpressions.Regex.Replace(Contents.Replace("\\P", "\n"), @"\\[A-Za-z][^;\\]*;|[{}]", "");
         public double ActualWidth => TextHeight * Text.Split('\n').Max(l => l.Length) * 0.8;
         public double ActualHeight => TextHeight * Text.Split('\n').Length * 1.6667;
-        public void SetAttachmentMovingLocation(AttachmentPoint a) => Attachment = a;
         protected override IEnumerable<Point3d> ExtentPoints() { yield return Location; yield return Location + Direction * ActualWidth - new Vector3d(-Direction.Y, Direction.X, 0) * ActualHeight; }
         public override void TransformBy(Matrix3d m) { var d = Direction.TransformBy(m); TextHeight *= d.Length; Location = Location.TransformBy(m); Direction = d; }
         public override void Explode(DBObjectCollection set) { foreach (var (line, i) in Text.Split('\n').Select((l, i) => (l, i))) set.Add(new DBText { Position = Location - new Vector3d(-Direction.Y, Direction.X, 0) * (TextHeight * (1 + 1.6667 * i)), TextString = line, Height = TextHeight, Rotation = Rotation, Layer = Layer, Color = Color }); }
@@ -335,8 +308,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public double Rotation { get; set; }
         [JsonProperty] public Scale3d ScaleFactors { get; set; } = new Scale3d(1);
         public Vector3d Normal { get; set; } = Vector3d.ZAxis;
-        public ObjectId DynamicBlockTableRecord => BlockTableRecord;
-        public bool IsDynamicBlock => false;
         public string Name => BlockTableRecord.IsValid ? ((BlockTableRecord)BlockTableRecord.GetObject(OpenMode.ForRead)).Name : "";
         [JsonProperty] readonly List<long> attributes = new List<long>();
         public AttributeCollection AttributeCollection => new AttributeCollection(this, attributes);
@@ -366,11 +337,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal AttributeCollection(BlockReference owner, List<long> handles) { this.owner = owner; this.handles = handles; }
         public int Count => handles.Count;
         public ObjectId this[int i] => new ObjectId(owner.Database, handles[i]);
-        public ObjectId AppendAttribute(AttributeReference a)
-        {
-            if (owner.Database == null) throw new Runtime.Exception(ErrorStatus.NotInDatabase);
-            var id = owner.Database.AddObject(a, owner.ObjectId); handles.Add(a.handle); return id;
-        }
         public IEnumerator GetEnumerator() => handles.Select(h => new ObjectId(owner.Database, h)).ToList().GetEnumerator();
     }
 
@@ -378,17 +344,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         [JsonProperty] public string Tag { get; set; } = "";
         [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string Prompt { get; set; } = "";
-        public bool Constant { get; set; }
-        public bool Invisible2 { get; set; }
     }
 
     public class AttributeReference : DBText
     {
         [JsonProperty] public string Tag { get; set; } = "";
-        public void SetAttributeFromBlock(AttributeDefinition def, Matrix3d transform)
-        {
-            Tag = def.Tag; TextString = def.TextString; Height = def.Height; Position = def.Position.TransformBy(transform); Layer = def.Layer; TextStyleName = def.TextStyleName;
-        }
     }
 
     /// <summary>Intersections of two curves: exact for lines, through fine chords for other curves.</summary>

@@ -121,7 +121,6 @@ namespace Autodesk.AutoCAD.Geometry
         public static Vector3d ZAxis => new Vector3d(0, 0, 1);
         public double this[int i] => i == 0 ? X : i == 1 ? Y : Z;
         public double Length => Math.Sqrt(X * X + Y * Y + Z * Z);
-        public bool IsZeroLength() => Length <= Tolerance.Global.EqualVector;
         public Vector3d GetNormal() { double l = Length; return l == 0 ? this : new Vector3d(X / l, Y / l, Z / l); }
         public Vector3d Negate() => new Vector3d(-X, -Y, -Z);
         public Vector3d MultiplyBy(double f) => new Vector3d(X * f, Y * f, Z * f);
@@ -143,8 +142,6 @@ namespace Autodesk.AutoCAD.Geometry
         /// <summary>Angle of the vector's projection on the plane from the plane's X axis, counter-clockwise, in [0, 2π).</summary>
         public double AngleOnPlane(Plane plane) { var v = Convert2d(plane); double a = Math.Atan2(v.Y, v.X); return a < 0 ? a + 2 * Math.PI : a; }
         public bool IsParallelTo(Vector3d v) => CrossProduct(v).Length <= 1e-10 * Math.Max(1, Length * v.Length);
-        public bool IsPerpendicularTo(Vector3d v) => Math.Abs(DotProduct(v)) <= 1e-10 * Math.Max(1, Length * v.Length);
-        public bool IsCodirectionalTo(Vector3d v) => IsParallelTo(v) && DotProduct(v) > 0;
         public bool IsEqualTo(Vector3d v) => (this - v).Length <= Tolerance.Global.EqualVector;
         public double[] ToArray() => new[] { X, Y, Z };
         public static Vector3d operator +(Vector3d a, Vector3d b) => new Vector3d(a.X + b.X, a.Y + b.Y, a.Z + b.Z);
@@ -176,7 +173,6 @@ namespace Autodesk.AutoCAD.Geometry
         public Point3d Origin { get; }
         public Vector3d Xaxis { get; }
         public Vector3d Yaxis { get; }
-        public Vector3d Zaxis => Xaxis.CrossProduct(Yaxis);
     }
 
     /// <summary>Affine 2D transform (3x3, row-major).</summary>
@@ -211,8 +207,6 @@ namespace Autodesk.AutoCAD.Geometry
             var a = M;
             return new Vector3d(a[0] * p.X + a[1] * p.Y + a[2] * p.Z, a[4] * p.X + a[5] * p.Y + a[6] * p.Z, a[8] * p.X + a[9] * p.Y + a[10] * p.Z);
         }
-        public Matrix3d PreMultiplyBy(Matrix3d left) => left * this;
-        public Matrix3d PostMultiplyBy(Matrix3d right) => this * right;
         public static Matrix3d operator *(Matrix3d a, Matrix3d b)
         {
             var r = new double[16];
@@ -258,20 +252,6 @@ namespace Autodesk.AutoCAD.Geometry
                 t*u.X*u.Z - s*u.Y, t*u.Y*u.Z + s*u.X, t*u.Z*u.Z + c,     0,
                 0, 0, 0, 1 });
             return Displacement(center.GetAsVector()) * r * Displacement(-center.GetAsVector());
-        }
-        public static Matrix3d Mirroring(Plane plane)
-        {
-            var n = plane.N; var p = plane.PointOnPlane.GetAsVector(); double d = n.DotProduct(p);
-            return new Matrix3d(new[] {
-                1 - 2*n.X*n.X, -2*n.X*n.Y, -2*n.X*n.Z, 2*d*n.X,
-                -2*n.X*n.Y, 1 - 2*n.Y*n.Y, -2*n.Y*n.Z, 2*d*n.Y,
-                -2*n.X*n.Z, -2*n.Y*n.Z, 1 - 2*n.Z*n.Z, 2*d*n.Z,
-                0, 0, 0, 1 });
-        }
-        public static Matrix3d AlignCoordinateSystem(Point3d fromOrigin, Vector3d fromX, Vector3d fromY, Vector3d fromZ, Point3d toOrigin, Vector3d toX, Vector3d toY, Vector3d toZ)
-        {
-            var from = Basis(fromOrigin, fromX, fromY, fromZ); var to = Basis(toOrigin, toX, toY, toZ);
-            return to * from.Inverse();
         }
         static Matrix3d Basis(Point3d o, Vector3d x, Vector3d y, Vector3d z) =>
             new Matrix3d(new[] { x.X, y.X, z.X, o.X, x.Y, y.Y, z.Y, o.Y, x.Z, y.Z, z.Z, o.Z, 0, 0, 0, 1 });

@@ -66,7 +66,6 @@ namespace Autodesk.AutoCAD.Runtime
         public Type Type { get; }
         public string Name => "AcDb" + Type.Name;
         public string DxfName => DxfNames.TryGetValue(Type.Name, out var n) ? n : Type.Name.ToUpperInvariant();
-        public RXClass MyParent => Type.BaseType == null || Type.BaseType == typeof(object) ? null : GetClass(Type.BaseType);
         public static RXClass GetClass(Type t)
         {
             lock (classes)
@@ -92,8 +91,6 @@ namespace Autodesk.AutoCAD.Runtime
     public class DisposableWrapper : MarshalByRefObject, IDisposable
     {
         public bool IsDisposed { get; private set; }
-        public IntPtr UnmanagedObject => IntPtr.Zero;
-        public bool AutoDelete { get; set; }
         public void Dispose() { IsDisposed = true; DeleteUnmanagedObject(); }
         protected virtual void DeleteUnmanagedObject() { }
         public static bool operator ==(DisposableWrapper a, DisposableWrapper b) => ReferenceEquals(a, b);

@@ -50,8 +50,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         [JsonProperty(Order = -7)]
         public string Name { get; set; } = "";
-        public bool IsDependent => Name.Contains("|");
-        public bool IsResolved => true;
         public override string Describe() => "\"" + Name + "\"";
     }
 
@@ -64,9 +62,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public bool IsLocked { get; set; }
         [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public bool IsPlottable { get; set; } = true;
         [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string Description { get; set; }
-        public ObjectId LinetypeObjectId { get; set; }
         public LineWeight LineWeight { get; set; } = LineWeight.ByLineWeightDefault;
-        public bool IsHidden { get; set; }
         public Transparency Transparency { get; set; }
         public override string Describe() => base.Describe() + " color=" + Color;
     }
@@ -80,10 +76,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         [JsonProperty] public Point3d Origin { get; set; }
         [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string Comments { get; set; }
         public bool IsLayout => Name.StartsWith("*Model_Space") || Name.StartsWith("*Paper_Space");
-        public bool IsAnonymous => Name.StartsWith("*") && !IsLayout;
-        public bool IsFromExternalReference => false;
-        public bool HasAttributeDefinitions => this.Cast<ObjectId>().Any(id => id.GetObject(OpenMode.ForRead) is AttributeDefinition);
-        public ObjectId LayoutId => ObjectId.Null;
         public ObjectId AppendEntity(Entity entity)
         {
             // A block not in a database keeps the entity until the block is added to one.
@@ -98,8 +90,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public BlockTableRecordEnumerator GetEnumerator() => new BlockTableRecordEnumerator(entities.Where(h => !Database.Find(h).IsErased).Select(h => new ObjectId(Database, h)).ToList());
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
         public IEnumerable IncludingErased => entities.Select(h => new ObjectId(Database, h)).ToList();
-        public ObjectIdCollection GetBlockReferenceIds(bool directOnly, bool forceValidity) =>
-            new ObjectIdCollection(Database.AllObjects.OfType<BlockReference>().Where(b => !b.IsErased && b.BlockTableRecord == ObjectId).Select(b => b.ObjectId).ToArray());
     }
 
     /// <summary>Enumerates a block's entities as ObjectIds (so foreach with var yields ObjectId, as in AutoCAD).</summary>
@@ -121,18 +111,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
         [JsonProperty] public double TextSize { get; set; }
         [JsonProperty] public double XScale { get; set; } = 1.0;
         [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public double ObliquingAngle { get; set; }
-        public double PriorSize { get; set; } = 2.5;
         [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public bool IsVertical { get; set; }
-        public bool IsShapeFile { get; set; }
         public GraphicsInterface.FontDescriptor Font { get; set; }
-        public bool Annotative { get; set; }
     }
 
     public class LinetypeTable : SymbolTable { internal override Type RecordType => typeof(LinetypeTableRecord); }
     public class LinetypeTableRecord : SymbolTableRecord
     {
         [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string AsciiDescription { get; set; }
-        public double PatternLength { get; set; }
     }
     public class RegAppTable : SymbolTable { internal override Type RecordType => typeof(RegAppTableRecord); }
     public class RegAppTableRecord : SymbolTableRecord { }
@@ -189,7 +175,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId Remove(string key) { var id = GetAt(key); entries.Remove(key); return id; }
         public void Remove(ObjectId id) { foreach (var k in entries.Where(kv => kv.Value == id).Select(kv => kv.Key).ToList()) entries.Remove(k); }
         public int Count => entries.Count(kv => !kv.Value.IsErased);
-        public string NameAt(ObjectId id) => entries.FirstOrDefault(kv => kv.Value == id).Key;
         public IEnumerator GetEnumerator() => entries.Where(kv => !kv.Value.IsErased).Select(kv => new DBDictionaryEntry(kv.Key, kv.Value)).ToList().GetEnumerator();
         public override string Describe() => string.Join(", ", entries.Keys);
     }
@@ -199,12 +184,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public DBDictionaryEntry(string key, ObjectId value) { Key = key; Value = value; }
         public string Key { get; }
         public ObjectId Value { get; }
-        public ObjectId m_value => Value;
-    }
-
-    public class Xrecord : DBObject
-    {
-        [JsonProperty] public ResultBuffer Data { get; set; }
     }
 
     public enum DxfCode
@@ -226,15 +205,4 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public override string ToString() => "(" + TypeCode + "," + Value + ")";
     }
 
-    public class ResultBuffer : IEnumerable, IDisposable
-    {
-        [JsonProperty] readonly List<TypedValue> values = new List<TypedValue>();
-        public ResultBuffer() { }
-        public ResultBuffer(params TypedValue[] values) { this.values.AddRange(values); }
-        public void Add(TypedValue v) => values.Add(v);
-        public void Add(object v) => values.Add((TypedValue)v);
-        public TypedValue[] AsArray() => values.ToArray();
-        public IEnumerator GetEnumerator() => values.GetEnumerator();
-        public void Dispose() { }
-    }
 }
