@@ -194,6 +194,7 @@ Public Class BenchJP
     ''' </summary>
     Protected Overrides Sub DrawImplement(ByVal corridorState As CorridorState)
         MyBase.DrawImplement(corridorState)
+        BenchJPData.Withdraw()
         Dim data As New BenchJPData
         Try
             data.oRwyState = corridorState

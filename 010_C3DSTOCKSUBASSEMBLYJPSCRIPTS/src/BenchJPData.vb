@@ -1,9 +1,10 @@
 ''' <summary>
 ''' The state BenchJP works in at one station: its parameters and per-bench tables, the targets, the origin,
 ''' fill or cut, the right-of-way point (Xrow: offset of the right-of-way line from the baseline; Yrow: ground
-''' height there above the origin) and whether a retaining wall is needed. BenchJP publishes it when it has
-''' drawn; a new BenchJPData starts as a copy of the last one published, so the retaining walls applied after
-''' BenchJP read its results, in the corridor state they are being drawn in.
+''' height there above the origin) and whether a retaining wall is needed. Each BenchJP call withdraws the one
+''' published before and publishes its own when it has drawn; a new BenchJPData starts as a copy of the last
+''' one published, so the retaining walls applied after BenchJP read its results, in the corridor state they are
+''' being drawn in.
 ''' </summary>
 Public Class BenchJPData
     Private Shared s_Published As BenchJPData
@@ -96,6 +97,13 @@ Public Class BenchJPData
     ''' </summary>
     Public Sub Publish()
         s_Published = Me
+    End Sub
+
+    ''' <summary>
+    ''' Withdraws the data published last, so the next BenchJPData starts empty.
+    ''' </summary>
+    Public Shared Sub Withdraw()
+        s_Published = Nothing
     End Sub
 
     Private Shared Function CopyPoint(ByVal p As PointInMem) As PointInMem

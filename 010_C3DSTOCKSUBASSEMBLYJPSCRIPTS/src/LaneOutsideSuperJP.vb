@@ -211,7 +211,7 @@ epa:
                     If (v12 = 1) Then
                         v4 = Utilities.SuperelevationAtStation(oPointMem.Station, alignmentId, CType(1, Autodesk.AECC.Interop.Land.AeccSuperElevCrossSegType))
                     Else
-                        v4 = Utilities.SuperelevationAtStation(oPointMem.Station, alignmentId, CType(1, Autodesk.AECC.Interop.Land.AeccSuperElevCrossSegType))
+                        v4 = Utilities.SuperelevationAtStation(oPointMem.Station, alignmentId, CType(6, Autodesk.AECC.Interop.Land.AeccSuperElevCrossSegType))
                     End If
                 End If
 

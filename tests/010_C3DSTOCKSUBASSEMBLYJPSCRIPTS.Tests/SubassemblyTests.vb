@@ -75,13 +75,21 @@ Public Class SubassemblyTests
     End Sub
 
     <Fact>
+    Public Sub WallAfterBenchJPWithoutSurfaceDrawsNothing()
+        Dim s As CorridorState = Draw({"BenchJP", "96", "TargetDTM=現況地盤", "TargetHA=用地境界", "UseRetainWall=1"},
+                                      {"BenchJP", "96", "TargetHA=用地境界", "UseRetainWall=1"},
+                                      {"GravityType", "96"})
+        Assert.Equal(0, s.Points.Count)
+    End Sub
+
+    <Fact>
     Public Sub LaneFollowsTheSuperelevationAndANegativeWidthIsRecorded()
-        ' Superelevation -0.02 at station 0 to 0.06 at 200: 0.02 at 100.
+        ' Right outer lane superelevation -0.02 at station 0 to -0.06 at 200 (left 0.06): -0.04 at 100.
         Dim s As CorridorState = Draw({"LaneOutsideSuperJP", "100", "Width=-1"})
-        Assert.Equal(0.02, s.ParamsDouble.Value("Lane Slope"), 9)
+        Assert.Equal(-0.04, s.ParamsDouble.Value("Lane Slope"), 9)
         AssertPoint(s.Points(0), 0, 0, "Crown")
-        AssertPoint(s.Points(1), 3.5, 0.07, "ETW")
-        AssertPoint(s.Points.Single(Function(p) p.Codes.Contains("SH_In")), 0.5, 0.01)
+        AssertPoint(s.Points(1), 3.5, -0.14, "ETW")
+        AssertPoint(s.Points.Single(Function(p) p.Codes.Contains("SH_In")), 0.5, -0.02)
         Dim e As CorridorMessage = s.Messages.Single()
         Assert.Equal({"Error", "-2147221484", "Width", "LaneOutsideSuperJP"}, {e.Level, CStr(e.Number), e.Description, e.Source})
     End Sub
