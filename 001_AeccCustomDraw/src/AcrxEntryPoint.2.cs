@@ -112,11 +112,11 @@ namespace AeccCustomDraw
                 string backstxt = string.Empty;
 
                 // The first station has nothing before it, so its label is the format applied to
-                // 0.0, and it is never drawn. backsta only starts tracking from the second entry.
+                // 0.0, and it is never drawn. backsta starts from it.
                 if (i == 0)
                 {
                     backstxt = string.Format(acrxEntryPoint.dbstrForm, (0.0));
-
+                    backsta = sta;
                 }
                 else
                 {

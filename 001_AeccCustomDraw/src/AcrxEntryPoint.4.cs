@@ -617,8 +617,8 @@ namespace AeccCustomDraw {
                                 else
                                 {
                                     // The curve runs past the view end, so the line goes to the
-                                    // view end. No later point can fall in view, so the loop
-                                    // stops.
+                                    // view end. No later point can fall in view and the band is
+                                    // closed, so the method returns without the closing line.
                                     Autodesk.AutoCAD.Geometry.Point3d var25 = new Autodesk.AutoCAD.Geometry.Point3d((sta + g_varTextHeight * (9.0 / 20.0) - Staa1 + varOriginBandf.X), (g_varTextHeight / 2) + varOriginBandf.Y, 0);
                                     Autodesk.AutoCAD.Geometry.Point3d var26 = new Autodesk.AutoCAD.Geometry.Point3d((Stab - Staa1 + varOriginBandf.X), (g_varTextHeight / 2) + varOriginBandf.Y, 0);
                                     Autodesk.AutoCAD.DatabaseServices.Line line25 = new Autodesk.AutoCAD.DatabaseServices.Line(var25, var26);
@@ -626,7 +626,7 @@ namespace AeccCustomDraw {
                                     line25.ColorIndex = (ushort)keyColor;
                                     wd.Geometry.Draw(line25);
 
-                                    break;
+                                    return;
                                 }
                             }
                             else

@@ -686,15 +686,15 @@ namespace AeccCustomDraw
                                     if (iRadflg == 0)
                                     {
                                         ptStartStation = new AcGeo.Point3d(ptStartStation.X, dbBandinitHeight / 2 + varOriginBand.Y, ptStartStation.Z);
-                                        // A spiral clipped at dbStationEnd gets its end height
+                                        // A spiral clipped at dbStationEnd gets its end offset
                                         // scaled by the visible fraction. Example: a 100-long
-                                        // spiral with 60 visible uses 0.6 of the full height term.
-                                        ptEndStation = new AcGeo.Point3d(ptEndStation.X, (dbBandinitHeight / 2 + 1000.0 * rate / rc) * (dbStationEnd - dbStationMin) / (dbStationMax - dbStationMin) + varOriginBand.Y, ptEndStation.Z);
+                                        // spiral with 60 visible uses 0.6 of the 1000 * rate / rc term.
+                                        ptEndStation = new AcGeo.Point3d(ptEndStation.X, dbBandinitHeight / 2 + 1000.0 * rate / rc * (dbStationEnd - dbStationMin) / (dbStationMax - dbStationMin) + varOriginBand.Y, ptEndStation.Z);
                                     }
                                     else
                                     {
-                                        ptEndStation = new AcGeo.Point3d(ptEndStation.X, dbBandinitHeight / 2 + varOriginBand.Y, ptEndStation.Z);
-                                        ptStartStation = new AcGeo.Point3d(ptStartStation.X, (dbBandinitHeight / 2 + 1000.0 * rate / rc) * (dbStationMax - dbStationEnd) / (dbStationMax - dbStationMin) + varOriginBand.Y, ptStartStation.Z);
+                                        ptEndStation = new AcGeo.Point3d(ptEndStation.X, dbBandinitHeight / 2 + 1000.0 * rate / rc * (dbStationMax - dbStationEnd) / (dbStationMax - dbStationMin) + varOriginBand.Y, ptEndStation.Z);
+                                        ptStartStation = new AcGeo.Point3d(ptStartStation.X, dbBandinitHeight / 2 + 1000.0 * rate / rc + varOriginBand.Y, ptStartStation.Z);
                                     }
                                 }
                                 adddownlineflag2 = true;
@@ -749,13 +749,13 @@ namespace AeccCustomDraw
                                 ptEndStation = new AcGeo.Point3d(ptStartStation.X + dbStationMax - dbStationStart, ptEndStation.Y, ptEndStation.Z);
                                 if (iRadflg == 0)
                                 {
-                                    ptStartStation = new AcGeo.Point3d(ptStartStation.X, (dbBandinitHeight / 2 + 1000.0 * rate / rc) * (dbStationStart - dbStationMin) / (dbStationMax - dbStationMin) + varOriginBand.Y, ptStartStation.Z);
+                                    ptStartStation = new AcGeo.Point3d(ptStartStation.X, dbBandinitHeight / 2 + 1000.0 * rate / rc * (dbStationStart - dbStationMin) / (dbStationMax - dbStationMin) + varOriginBand.Y, ptStartStation.Z);
                                     ptEndStation = new AcGeo.Point3d(ptEndStation.X, dbBandinitHeight / 2 + 1000.0 * rate / rc + varOriginBand.Y, ptEndStation.Z);
                                 }
                                 else
                                 {
                                     ptEndStation = new AcGeo.Point3d(ptEndStation.X, dbBandinitHeight / 2 + varOriginBand.Y, ptEndStation.Z);
-                                    ptStartStation = new AcGeo.Point3d(ptStartStation.X, (dbBandinitHeight / 2 + 1000.0 * rate / rc) * (dbStationMax - dbStationStart) / (dbStationMax - dbStationMin) + varOriginBand.Y, ptStartStation.Z);
+                                    ptStartStation = new AcGeo.Point3d(ptStartStation.X, dbBandinitHeight / 2 + 1000.0 * rate / rc * (dbStationMax - dbStationStart) / (dbStationMax - dbStationMin) + varOriginBand.Y, ptStartStation.Z);
                                 }
                             }
 
@@ -766,13 +766,13 @@ namespace AeccCustomDraw
                                 ptEndStation = new AcGeo.Point3d(ptStartStation.X + dbStationEnd - dbStationStart, ptEndStation.Y, ptEndStation.Z);
                                 if (iRadflg == 0)
                                 {
-                                    ptStartStation = new AcGeo.Point3d(ptStartStation.X, (dbBandinitHeight / 2 + 1000.0 * rate / rc) * (dbStationStart - dbStationMin) / (dbStationMax - dbStationMin) + varOriginBand.Y, ptStartStation.Z);
-                                    ptEndStation = new AcGeo.Point3d(ptEndStation.X, (dbBandinitHeight / 2 + 1000.0 * rate / rc) * (dbStationEnd - dbStationMin) / (dbStationMax - dbStationMin) + varOriginBand.Y, ptEndStation.Z);
+                                    ptStartStation = new AcGeo.Point3d(ptStartStation.X, dbBandinitHeight / 2 + 1000.0 * rate / rc * (dbStationStart - dbStationMin) / (dbStationMax - dbStationMin) + varOriginBand.Y, ptStartStation.Z);
+                                    ptEndStation = new AcGeo.Point3d(ptEndStation.X, dbBandinitHeight / 2 + 1000.0 * rate / rc * (dbStationEnd - dbStationMin) / (dbStationMax - dbStationMin) + varOriginBand.Y, ptEndStation.Z);
                                 }
                                 else
                                 {
-                                    ptEndStation = new AcGeo.Point3d(ptEndStation.X, (dbBandinitHeight / 2 + 1000.0 * rate / rc) * (dbStationMax - dbStationEnd) / (dbStationMax - dbStationMin) + varOriginBand.Y, ptEndStation.Z);
-                                    ptStartStation = new AcGeo.Point3d(ptStartStation.X, (dbBandinitHeight / 2 + 1000.0 * rate / rc) * (dbStationMax - dbStationStart) / (dbStationMax - dbStationMin) + varOriginBand.Y, ptStartStation.Z);
+                                    ptEndStation = new AcGeo.Point3d(ptEndStation.X, dbBandinitHeight / 2 + 1000.0 * rate / rc * (dbStationMax - dbStationEnd) / (dbStationMax - dbStationMin) + varOriginBand.Y, ptEndStation.Z);
+                                    ptStartStation = new AcGeo.Point3d(ptStartStation.X, dbBandinitHeight / 2 + 1000.0 * rate / rc * (dbStationMax - dbStationStart) / (dbStationMax - dbStationMin) + varOriginBand.Y, ptStartStation.Z);
                                 }
                             }
                             else

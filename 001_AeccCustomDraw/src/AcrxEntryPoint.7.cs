@@ -514,20 +514,20 @@ namespace AeccCustomDraw
                             }
                             else
                             {
-                                // The spiral runs past the right edge. The clipped end's height is
+                                // The spiral runs past the right edge. The clipped end's offset is
                                 // scaled by the fraction of the spiral's length inside the view,
                                 // (endStat - tanStat) / (endTanStat - tanStat). Example: stations
-                                // 100–200 with endStat 150 give half the height.
+                                // 100–200 with endStat 150 give half the offset.
                                 tanpoint2 = new Point3d(tanpoint1.X + endStat - tanStat, tanpoint2.Y, tanpoint2.Z);
                                 if (InOrOut == 0)
                                 {
                                     tanpoint1 = new Point3d(tanpoint1.X, dfbandHeight / 2.0 + originBand.Y, tanpoint1.Z);
-                                    tanpoint2 = new Point3d(tanpoint2.X, (dfbandHeight / 2.0 + 1000.0 * heightGap / spiradius) * (endStat - tanStat) / (endTanStat - tanStat) + originBand.Y, tanpoint2.Z);
+                                    tanpoint2 = new Point3d(tanpoint2.X, dfbandHeight / 2.0 + 1000.0 * heightGap / spiradius * (endStat - tanStat) / (endTanStat - tanStat) + originBand.Y, tanpoint2.Z);
                                 }
                                 else
                                 {
-                                    tanpoint2 = new Point3d(tanpoint2.X, dfbandHeight / 2.0 + originBand.Y, tanpoint2.Z);
-                                    tanpoint1 = new Point3d(tanpoint1.X, (dfbandHeight / 2.0 + 1000.0 * heightGap / spiradius) * (endTanStat - endStat) / (endTanStat - tanStat) + originBand.Y, tanpoint1.Z);
+                                    tanpoint2 = new Point3d(tanpoint2.X, dfbandHeight / 2.0 + 1000.0 * heightGap / spiradius * (endTanStat - endStat) / (endTanStat - tanStat) + originBand.Y, tanpoint2.Z);
+                                    tanpoint1 = new Point3d(tanpoint1.X, dfbandHeight / 2.0 + 1000.0 * heightGap / spiradius + originBand.Y, tanpoint1.Z);
                                 }
                             }
                             bIsIn = true;
@@ -539,16 +539,16 @@ namespace AeccCustomDraw
                             tanpoint2 = new Point3d(tanpoint1.X + endTanStat - startStat, tanpoint2.Y, tanpoint2.Z);
                             if (InOrOut == 0)
                             {
-                                // The spiral enters from the left. The clipped start's height is
+                                // The spiral enters from the left. The clipped start's offset is
                                 // scaled by the fraction of the spiral already passed at
                                 // startStat.
-                                tanpoint1 = new Point3d(tanpoint1.X, (dfbandHeight / 2.0 + 1000.0 * heightGap / spiradius) * (startStat - tanStat) / (endTanStat - tanStat) + originBand.Y, tanpoint1.Z);
+                                tanpoint1 = new Point3d(tanpoint1.X, dfbandHeight / 2.0 + 1000.0 * heightGap / spiradius * (startStat - tanStat) / (endTanStat - tanStat) + originBand.Y, tanpoint1.Z);
                                 tanpoint2 = new Point3d(tanpoint2.X, dfbandHeight / 2.0 + 1000.0 * heightGap / spiradius + originBand.Y, tanpoint2.Z);
                             }
                             else
                             {
                                 tanpoint2 = new Point3d(tanpoint2.X, dfbandHeight / 2.0 + originBand.Y, tanpoint2.Z);
-                                tanpoint1 = new Point3d(tanpoint1.X, (dfbandHeight / 2.0 + 1000.0 * heightGap / spiradius) * (endTanStat - startStat) / (endTanStat - tanStat) + originBand.Y, tanpoint1.Z);
+                                tanpoint1 = new Point3d(tanpoint1.X, dfbandHeight / 2.0 + 1000.0 * heightGap / spiradius * (endTanStat - startStat) / (endTanStat - tanStat) + originBand.Y, tanpoint1.Z);
                             }
                         }//out in this band leftside
                         else if (startStat > tanStat && startStat < endTanStat)
@@ -559,14 +559,14 @@ namespace AeccCustomDraw
                             if (InOrOut == 0)
                             {
                                 // The spiral spans the whole view. Both ends are clipped, and each
-                                // height is scaled by its own fraction of the spiral length.
-                                tanpoint1 = new Point3d(tanpoint1.X, (dfbandHeight / 2.0 + 1000.0 * heightGap / spiradius) * (startStat - tanStat) / (endTanStat - tanStat) + originBand.Y, tanpoint1.Z);
-                                tanpoint2 = new Point3d(tanpoint2.X, (dfbandHeight / 2.0 + 1000.0 * heightGap / spiradius) * (endStat - tanStat) / (endTanStat - tanStat) + originBand.Y, tanpoint2.Z);
+                                // offset is scaled by its own fraction of the spiral length.
+                                tanpoint1 = new Point3d(tanpoint1.X, dfbandHeight / 2.0 + 1000.0 * heightGap / spiradius * (startStat - tanStat) / (endTanStat - tanStat) + originBand.Y, tanpoint1.Z);
+                                tanpoint2 = new Point3d(tanpoint2.X, dfbandHeight / 2.0 + 1000.0 * heightGap / spiradius * (endStat - tanStat) / (endTanStat - tanStat) + originBand.Y, tanpoint2.Z);
                             }
                             else
                             {
-                                tanpoint2 = new Point3d(tanpoint2.X, (dfbandHeight / 2.0 + 1000.0 * heightGap / spiradius) * (endTanStat - endStat) / (endTanStat - tanStat) + originBand.Y, tanpoint2.Z);
-                                tanpoint1 = new Point3d(tanpoint1.X, (dfbandHeight / 2.0 + 1000.0 * heightGap / spiradius) * (endTanStat - startStat) / (endTanStat - tanStat) + originBand.Y, tanpoint1.Z);
+                                tanpoint2 = new Point3d(tanpoint2.X, dfbandHeight / 2.0 + 1000.0 * heightGap / spiradius * (endTanStat - endStat) / (endTanStat - tanStat) + originBand.Y, tanpoint2.Z);
+                                tanpoint1 = new Point3d(tanpoint1.X, dfbandHeight / 2.0 + 1000.0 * heightGap / spiradius * (endTanStat - startStat) / (endTanStat - tanStat) + originBand.Y, tanpoint1.Z);
                             }
                         }//out
                         else

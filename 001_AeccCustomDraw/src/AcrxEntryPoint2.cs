@@ -651,15 +651,15 @@ namespace AeccCustomDraw
                                 if (spiralIfOut == 0)
                                 {
                                     pts1 = new Point3d(pts1.X, travno / 2 + varOriginBand2.Y, pts1.Z);
-                                    // When the spiral is clipped at se, its Y is interpolated by
+                                    // When the spiral is clipped at se, its offset is scaled by
                                     // the fraction of the spiral inside the view. For example, a
                                     // spiral from 100 to 200 cut at se = 150 keeps half the ramp.
-                                    pts2 = new Point3d(pts2.X, (travno / 2 + cw_flag * 1000 / spiralH) * (se - startingsta) / (endingsta - startingsta) + varOriginBand2.Y, pts2.Z);
+                                    pts2 = new Point3d(pts2.X, travno / 2 + cw_flag * 1000 / spiralH * (se - startingsta) / (endingsta - startingsta) + varOriginBand2.Y, pts2.Z);
                                 }
                                 else
                                 {
-                                    pts2 = new Point3d(pts2.X, travno / 2 + varOriginBand2.Y, pts2.Z);
-                                    pts1 = new Point3d(pts1.X, (travno / 2 + cw_flag * 1000 / spiralH) * (endingsta - se) / (endingsta - startingsta) + varOriginBand2.Y, pts1.Z);
+                                    pts2 = new Point3d(pts2.X, travno / 2 + cw_flag * 1000 / spiralH * (endingsta - se) / (endingsta - startingsta) + varOriginBand2.Y, pts2.Z);
+                                    pts1 = new Point3d(pts1.X, travno / 2 + cw_flag * 1000 / spiralH + varOriginBand2.Y, pts1.Z);
                                 }
                             }
                             realdraw = true;
@@ -672,15 +672,15 @@ namespace AeccCustomDraw
                             pts2 = new Point3d(pts1.X + endingsta - ss, pts2.Y, pts2.Z);
                             if (spiralIfOut == 0)
                             {
-                                // When the spiral is clipped at ss, the Y at the left edge is
+                                // When the spiral is clipped at ss, the offset at the left edge is
                                 // scaled by how far ss lies into the spiral.
-                                pts1 = new Point3d(pts1.X, (travno / 2 + cw_flag * 1000 / spiralH) * (ss - startingsta) / (endingsta - startingsta) + varOriginBand2.Y, pts1.Z);
+                                pts1 = new Point3d(pts1.X, travno / 2 + cw_flag * 1000 / spiralH * (ss - startingsta) / (endingsta - startingsta) + varOriginBand2.Y, pts1.Z);
                                 pts2 = new Point3d(pts2.X, travno / 2 + cw_flag * 1000 / spiralH + varOriginBand2.Y, pts2.Z);
                             }
                             else
                             {
                                 pts2 = new Point3d(pts2.X, travno / 2 + varOriginBand2.Y, pts2.Z);
-                                pts1 = new Point3d(pts1.X, (travno / 2 + cw_flag * 1000 / spiralH) * (endingsta - ss) / (endingsta - startingsta) + varOriginBand2.Y, pts1.Z);
+                                pts1 = new Point3d(pts1.X, travno / 2 + cw_flag * 1000 / spiralH * (endingsta - ss) / (endingsta - startingsta) + varOriginBand2.Y, pts1.Z);
                             }
                         }
                         else if ((ss > startingsta) && (ss < endingsta))
@@ -690,13 +690,13 @@ namespace AeccCustomDraw
                             pts2 = new Point3d(pts1.X + se - ss, pts2.Y, pts2.Z);
                             if (spiralIfOut == 0)
                             {
-                                pts1 = new Point3d(pts1.X, (travno / 2 + cw_flag * 1000 / spiralH) * (ss - startingsta) / (endingsta - startingsta) + varOriginBand2.Y, pts1.Z);
-                                pts2 = new Point3d(pts2.X, (travno / 2 + cw_flag * 1000 / spiralH) * (se - startingsta) / (endingsta - startingsta) + varOriginBand2.Y, pts2.Z);
+                                pts1 = new Point3d(pts1.X, travno / 2 + cw_flag * 1000 / spiralH * (ss - startingsta) / (endingsta - startingsta) + varOriginBand2.Y, pts1.Z);
+                                pts2 = new Point3d(pts2.X, travno / 2 + cw_flag * 1000 / spiralH * (se - startingsta) / (endingsta - startingsta) + varOriginBand2.Y, pts2.Z);
                             }
                             else
                             {
-                                pts2 = new Point3d(pts2.X, (travno / 2 + cw_flag * 1000 / spiralH) * (endingsta - se) / (endingsta - startingsta) + varOriginBand2.Y, pts2.Z);
-                                pts1 = new Point3d(pts1.X, (travno / 2 + cw_flag * 1000 / spiralH) * (endingsta - ss) / (endingsta - startingsta) + varOriginBand2.Y, pts1.Z);
+                                pts2 = new Point3d(pts2.X, travno / 2 + cw_flag * 1000 / spiralH * (endingsta - se) / (endingsta - startingsta) + varOriginBand2.Y, pts2.Z);
+                                pts1 = new Point3d(pts1.X, travno / 2 + cw_flag * 1000 / spiralH * (endingsta - ss) / (endingsta - startingsta) + varOriginBand2.Y, pts1.Z);
                             }
                         }
                         else

@@ -68,6 +68,14 @@ namespace AeccCustomDraw.Tests
         }
 
         [Fact]
+        public void DistanceBandCountsTheSecondStationFromTheFirst()
+        {
+            var db = Open();
+            ((Alignment)View(db, "D0").AlignmentId.GetObject(OpenMode.ForWrite)).StartingStation = -10; // profiles still start at 0
+            Assert.Equal("10.000", Texts(Draw(View(db, "D0")), -300, 0)[0]);    // issue 17: not 0 - 0 (an empty label)
+        }
+
+        [Fact]
         public void HrdbBandsShowCorrectionsProvisionalLevelsAndCurveSections()
         {
             var ps = Draw(View(Open(), "D1"));
