@@ -733,8 +733,8 @@ Public Class Dialog1
                     ' ignored.
                     If Trim(DataGridView2.Rows(SheetNo).Cells(3).Value) = "" Then Exit For
 
-                    ' Column 3 holds a folder ending in "\" (see Button_Add), which the plain
-                    ' concatenation relies on.
+                    ' Column 3 holds the delivery's folder (see Button_Add); Set_BaseMap.LocalPath
+                    ' joins it with the file's relative path in the file system's own form.
                     If System.IO.File.Exists(Set_BaseMap.LocalPath(DataGridView2.Rows(SheetNo).Cells(3).Value, XmlBoringFile)) Then
 
                         reader = XnlCreate(Set_BaseMap.LocalPath(DataGridView2.Rows(SheetNo).Cells(3).Value, XmlBoringFile))

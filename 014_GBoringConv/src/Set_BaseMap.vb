@@ -65,7 +65,7 @@ Public Class Set_BaseMap
     ''' "日本測地系2000 平面直角座標系 第II系"; "" for another code.
     ''' </summary>
     Public Shared Function GetCoordinateDescription(ByVal code As String) As String
-        Dim m As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(If(code, "").ToUpper(), "^(LL-)?(JGD2K|JGD2000|JGD2011|JGD|JPNGSI|TOKYO)(-(\d{1,2}))?(-[A-Z0-9]+)*$")
+        Dim m As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(If(code, "").ToUpper(), "^(LL-)?(JGD2K|JGD2000|JGD2011|JGD|JPNGSI|TOKYO)(-?(\d{1,2}))?(-[A-Z0-9]+)*$")
         If Not m.Success Then Return ""
         Dim datum As String
         Select Case m.Groups(2).Value
@@ -126,31 +126,28 @@ Public Class Set_BaseMap
     End Function
 
     ''' <summary>
-    ''' The plane rectangular zone of a place. Zones are assigned by prefecture; from the area's
-    ''' centre this takes Hokkaido (north of 41.5°) among XI–XIII, northern Tohoku (north of 37.8°,
-    ''' east of 139.5°) as X, the islands south of 27° among XIV–XIX, Shikoku as IV, and otherwise the
-    ''' zone among I–IX whose central meridian is nearest.
+    ''' The plane rectangular zone of a place. Zones are assigned by prefecture (Hokkaido, Tokyo,
+    ''' Okinawa and Kagoshima's islands by area): this takes the zone of the nearest place of the
+    ''' table, so near a border it may take the neighbour's. The table (latitude, longitude, zone)
+    ''' holds the 47 prefectural offices, Hokkaido to Okinawa, then Hakodate and Otaru (XI),
+    ''' Asahikawa (XII), Kushiro and Obihiro (XIII), Hachijō-jima (IX), Chichi-jima (XIV),
+    ''' Okinotori-shima (XVIII), Minamitori-shima (XIX), Ishigaki (XVI), Minamidaitō (XVII), and
+    ''' Naze, Wadomari and Iki (I).
     ''' </summary>
     Private Shared Function ZoneOf(ByVal lat As Double, ByVal lon As Double) As Integer
-        Dim meridians() As Double = {129.5, 131, 132 + 1 / 6, 133.5, 134 + 1 / 3, 136, 137 + 1 / 6, 138.5, 139 + 5 / 6, 140 + 5 / 6, 140.25, 142.25, 144.25, 142, 127.5, 124, 131, 136, 154}
-        Dim candidates() As Integer
-        If lat >= 41.5 Then
-            candidates = {11, 12, 13}
-        ElseIf lat < 27 Then
-            If lat < 23 And lon > 134 And lon < 138 Then Return 18
-            candidates = {14, 15, 16, 17, 19}
-        ElseIf lat >= 37.8 And lon >= 139.5 Then
-            Return 10
-        ElseIf lat < 34.4 And lon > 132.4 And lon < 134.8 Then
-            Return 4
-        Else
-            candidates = {1, 2, 3, 5, 6, 7, 8, 9}
-        End If
-        Dim best As Integer = candidates(0)
-        For Each z As Integer In candidates
-            If Math.Abs(meridians(z - 1) - lon) < Math.Abs(meridians(best - 1) - lon) Then best = z
+        Dim places(,) As Double = {{43.06, 141.35, 12}, {40.82, 140.74, 10}, {39.7, 141.15, 10}, {38.27, 140.87, 10}, {39.72, 140.1, 10}, {38.24, 140.36, 10},
+            {37.75, 140.47, 9}, {36.34, 140.45, 9}, {36.57, 139.88, 9}, {36.39, 139.06, 9}, {35.86, 139.65, 9}, {35.61, 140.12, 9}, {35.69, 139.69, 9}, {35.45, 139.64, 9},
+            {37.9, 139.02, 8}, {36.7, 137.21, 7}, {36.59, 136.63, 7}, {36.07, 136.22, 6}, {35.66, 138.57, 8}, {36.65, 138.18, 8}, {35.39, 136.72, 7}, {34.98, 138.38, 8}, {35.18, 136.91, 7},
+            {34.73, 136.51, 6}, {35.0, 135.87, 6}, {35.02, 135.76, 6}, {34.69, 135.52, 6}, {34.69, 135.18, 5}, {34.69, 135.83, 6}, {34.23, 135.17, 6},
+            {35.5, 134.24, 5}, {35.47, 133.05, 3}, {34.66, 133.93, 5}, {34.4, 132.46, 3}, {34.19, 131.47, 3}, {34.07, 134.56, 4}, {34.34, 134.04, 4}, {33.84, 132.77, 4}, {33.56, 133.53, 4},
+            {33.61, 130.42, 2}, {33.25, 130.3, 2}, {32.74, 129.87, 1}, {32.79, 130.74, 2}, {33.24, 131.61, 2}, {31.91, 131.42, 2}, {31.56, 130.56, 2}, {26.21, 127.68, 15},
+            {41.77, 140.73, 11}, {43.19, 140.99, 11}, {43.77, 142.37, 12}, {42.98, 144.38, 13}, {42.92, 143.2, 13}, {33.11, 139.79, 9}, {27.09, 142.19, 14}, {20.43, 136.08, 18},
+            {24.29, 153.98, 19}, {24.34, 124.16, 16}, {25.83, 131.23, 17}, {28.38, 129.49, 1}, {27.39, 128.66, 1}, {33.75, 129.69, 1}}
+        Dim best As Integer = 0
+        For i As Integer = 1 To places.GetLength(0) - 1
+            If (places(i, 0) - lat) ^ 2 + (places(i, 1) - lon) ^ 2 < (places(best, 0) - lat) ^ 2 + (places(best, 1) - lon) ^ 2 Then best = i
         Next
-        Return best
+        Return CInt(places(best, 2))
     End Function
 
     ''' <summary>

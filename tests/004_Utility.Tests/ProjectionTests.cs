@@ -43,6 +43,15 @@ namespace Utility.Tests
         }
 
         [Fact]
+        public void TokyoDatumZoneCodesWrittenBy019AreRead()
+        {
+            // Zone origins IX (36°N 139°50'E) and XVIII (20°N 136°E) on the Tokyo datum are (0, 0) there.
+            var ix = new Projection { SrcCSCode = "LL-JPNGSI-Grid", DestCSCode = "JPNGSI09-7" }.TransformsPointToDest(new Vector3D(139 + 50 / 60.0, 36, 0));
+            var xviii = new Projection { SrcCSCode = "LL-JPNGSI-Grid", DestCSCode = "JPNGSI18-7-C" }.TransformsPointToDest(new Vector3D(136, 20, 0));
+            foreach (double v in new[] { ix.X, ix.Y, xviii.X, xviii.Y }) Assert.Equal(0, v, 4);
+        }
+
+        [Fact]
         public void UnknownCodeThrowsProjectionException()
         {
             Assert.Throws<ProjectionException>(() => new Projection { DestCSCode = "UTM-54N" });

@@ -124,6 +124,32 @@ Public Class GBoringConvTests
     End Sub
 
     <Fact>
+    Public Sub AutoSettingTakesTheZoneOfThePrefectureOfTheAreasCentre()
+        ' ベースマップ設定 → 自動設定 on a delivery in Hiroshima city and one in Yamaguchi city: both
+        ' prefectures are zone III (the nearest central meridians are IV's and II's).
+        For Each area As String() In {New String() {"1322600", "1322900", "0342400", "0342200"}, New String() {"1312700", "1312900", "0341100", "0340900"}}
+            Dim dir As String = Path.Combine(Path.GetTempPath(), "gboring-zone-" & Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(dir)
+            Dim latin1 As System.Text.Encoding = System.Text.Encoding.GetEncoding(28591)
+            Dim xml As String = File.ReadAllText(Path.Combine(Delivery, "INDEX_D.XML"), latin1)
+            File.WriteAllText(Path.Combine(dir, "INDEX_D.XML"), xml.Replace("1302420", area(0)).Replace("1302520", area(1)).Replace("0333540", area(2)).Replace("0333510", area(3)), latin1)
+            Dim h As New Host(New PeekableReader(New List(Of String) From {"@file " & NewSdf(), "@file " & Path.Combine(dir, "INDEX_D.XML")}), New StringWriter())
+            h.NewDocument()
+            h.Load(GetType(GBoringConv.Com).Assembly)
+            h.RunLine("GBoringConv")
+            Dim frm As GBoringConv.Dialog1 = Application.OpenForms.OfType(Of GBoringConv.Dialog1)().Last()
+            Invoke(frm, "Button_Create_Click", frm, EventArgs.Empty)
+            Invoke(frm, "Button_Add_Click", frm, EventArgs.Empty)
+            Invoke(frm, "Btn_BMP_Click", frm, EventArgs.Empty)
+            Dim wizard As GBoringConv.WizardForm = Application.OpenForms.OfType(Of GBoringConv.WizardForm)().Last()
+            Invoke(wizard, "Btn_1_Click", wizard, EventArgs.Empty)
+            wizard.Hide()
+            frm.Hide()
+            Assert.Equal("JGD2K-03-7P", Autodesk.Gis.Map.HostMapApplicationServices.Application.ActiveProject.Projection)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub WatcherReportsACancelledCommand()
         Dim h As New Host(New PeekableReader(New String() {}), New StringWriter())
         Dim doc As Autodesk.AutoCAD.ApplicationServices.Document = h.NewDocument()

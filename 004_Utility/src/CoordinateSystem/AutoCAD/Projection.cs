@@ -66,7 +66,7 @@ namespace CoordinateSystem.AutoCAD
         }
 
         private static readonly Regex Code = new Regex(
-            @"^(?<ll>LL-)?(?<datum>JGD2K|JGD2000|JGD2011|JGD|JPNGSI|TOKYO)(-(?<zone>\d{1,2}))?(-[A-Z0-9]+)*$",
+            @"^(?<ll>LL-)?(?<datum>JGD2K|JGD2000|JGD2011|JGD|JPNGSI|TOKYO)(-?(?<zone>\d{1,2}))?(-[A-Z0-9]+)*$",
             RegexOptions.IgnoreCase);
 
         private static CS Parse(string code)
