@@ -430,6 +430,21 @@ namespace DMOut
 				for (int i = 0; i < pl.NumberOfVertices; i++)
 				{
 					pts.Add(pl.GetPoint3dAt(i));
+					if (i + 1 < pl.NumberOfVertices || pl.Closed)
+					{
+						// 弧の区間は弧を等分した点を加える(弦の誤差を座標値の単位の半分以内にし、丸めと合わせて単位以内)
+						Point3d a = pl.GetPoint3dAt(i), b = pl.GetPoint3dAt((i + 1) % pl.NumberOfVertices);
+						double c = a.DistanceTo(b) / 2, h = pl.GetPointAtParameter(i + 0.5).DistanceTo(a + (b - a) / 2), u = dmFrameB.CorUnit / 2000.0;
+						if (h > u)
+						{
+							double r = (c * c + h * h) / (2 * h);
+							int n = (int)Math.Ceiling(2 * Math.Atan(h / c) / Math.Acos(1 - u / r));
+							for (int k = 1; k < n; k++)
+							{
+								pts.Add(pl.GetPointAtParameter(i + (double)k / n));
+							}
+						}
+					}
 				}
 				if (pl.Closed && pts.Count > 0)
 				{

@@ -130,6 +130,23 @@ namespace DMOut.Tests
         }
 
         [Fact]
+        public void PolylineArcSegmentIsWrittenAsPointsAlongTheArc()
+        {
+            var pl = new Polyline { Layer = "2101020" };  // a half circle of radius 10 from (-15800,-45200) bulging south
+            pl.AddVertexAt(0, new Point2d(-15800, -45200), 1, 0, 0);
+            pl.AddVertexAt(1, new Point2d(-15780, -45200), 0, 0, 0);
+            NewDrawing(pl);
+            var recs = Export(Path.GetTempFileName());
+            int e = recs.FindIndex(r => Cut(r, 1, 2) == "E2");
+            int n = int.Parse(Cut(recs[e], 28, 4));
+            var pts = Enumerable.Range(0, n).Select(i => recs[e + 1 + i / 6]).Select((r, i) => new Point2d(int.Parse(Cut(r, 8 + 14 * (i % 6), 7)) / 1000.0 - 15999.75, int.Parse(Cut(r, 1 + 14 * (i % 6), 7)) / 1000.0 - 45299.5)).ToList();
+            Assert.Equal(new Point2d(-15780, -45200), pts[n - 1]);
+            // 009 joins the points with straight lines: each chord's middle stays within the unit (1 mm) of the circle.
+            Assert.All(pts.Skip(1).Select((p, i) => new Point2d((p.X + pts[i].X) / 2, (p.Y + pts[i].Y) / 2)), m => Assert.Equal(10, m.GetDistanceTo(new Point2d(-15790, -45200)), 0.001));
+            Assert.True(pts.All(p => p.Y <= -45200));
+        }
+
+        [Fact]
         public void FieldOverItsByteWidthIsRefused()
         {
             NewDrawing();
