@@ -21,5 +21,9 @@ Public Class INITIALFILENAME
 
     Public Shared Property CsvOutput As Boolean
 
+    Public Shared Property TaisyouKoushuCode As String
+
+    Public Shared Property GridInterval As String
+
     Private Shared _MeasureCSVFileName As String
 End Class

@@ -28,7 +28,8 @@ Public Class TabPageManager
         _tabPageInfos(index).Visible = v
         _tabControl.SuspendLayout()
         ' Pages are re-added in construction order, so a page shown again returns to its old
-        ' position.
+        ' position; the page that was selected is selected again.
+        Dim SelectedPage As TabPage = _tabControl.SelectedTab
         _tabControl.TabPages.Clear()
         Dim i As Integer
         For i = 0 To _tabPageInfos.Length - 1
@@ -36,6 +37,7 @@ Public Class TabPageManager
                 _tabControl.TabPages.Add(_tabPageInfos(i).TabPage)
             End If
         Next
+        _tabControl.SelectedTab = SelectedPage
         _tabControl.ResumeLayout()
     End Sub
 

@@ -493,8 +493,8 @@ Partial Public Class frmSetting
     Private Sub OutputHeatMap()
         Dim FolderAndFile As String
         Dim IsSetPreviewImage As Boolean
-        ' A fixed file name inside the export folder. An empty folder box gives "\ヒートマップ.jpg".
-        FolderAndFile = txtExportFolder.Text & "\ヒートマップ.jpg"
+        ' A fixed file name inside the export folder. An empty folder box puts it at the root.
+        FolderAndFile = txtExportFolder.Text & Path.DirectorySeparatorChar & "ヒートマップ.jpg"
 
         IsSetPreviewImage = DKanri.CreatePreviewImage(FolderAndFile)
         If IsSetPreviewImage Then

@@ -21,7 +21,7 @@ Partial Public Class frmSetting
         GridInterval = GetGridIntervalFromView()
         DKanri.SetGridInterval(GridInterval)
 
-        '一時保管した設定があれば読み込む。なければこのセッションで設定済みのファイル・フォルダを引き継ぐ
+        '一時保管した設定があれば読み込む。なければこのセッションで設定済みのファイル・フォルダと土工区分・Grid間隔を引き継ぐ
         If File.Exists(Path.GetTempPath() & SettingTmpFileName) Then
             Call ReadSettingFile(Path.GetTempPath() & SettingTmpFileName)
         ElseIf INITIALFILENAME.TemplateFolder <> "" OrElse INITIALFILENAME.KanrichiINIFileName <> "" OrElse INITIALFILENAME.ImportFolder <> "" OrElse
@@ -29,7 +29,8 @@ Partial Public Class frmSetting
             Call ApplySettings(New Dictionary(Of String, String) From {
                 {"TemplateFolder", INITIALFILENAME.TemplateFolder}, {"KanrichiINIFileName", INITIALFILENAME.KanrichiINIFileName},
                 {"ImportFolder", INITIALFILENAME.ImportFolder}, {"ExportFolder", INITIALFILENAME.ExportFolder},
-                {"LegendTabalesINIFileName", INITIALFILENAME.LegendTabalesINIFileName}, {"CsvOutput", INITIALFILENAME.CsvOutput.ToString()}})
+                {"LegendTabalesINIFileName", INITIALFILENAME.LegendTabalesINIFileName}, {"CsvOutput", INITIALFILENAME.CsvOutput.ToString()},
+                {"TaisyouKoushuCode", INITIALFILENAME.TaisyouKoushuCode}, {"GridInterval", INITIALFILENAME.GridInterval}})
         End If
     End Sub
 
@@ -235,6 +236,7 @@ Partial Public Class frmSetting
         If rdo_KasenDrilling.Checked Then Code = "11"
         If rdo_KasenEmbankmentLow.Checked Then Code = "12"
         If rdo_KasenEmbankmentHigh.Checked Then Code = "13"
+        INITIALFILENAME.TaisyouKoushuCode = Code
         If Code <> TaisyouKoushuCode Then
             TaisyouKoushuCode = Code
             '管理基準値を選択した土工区分の値に読み直す
@@ -246,6 +248,7 @@ Partial Public Class frmSetting
     Private Sub RbtnGrid_CheckedChanged(sender As Object, e As EventArgs) Handles RbtnGrid10cm.CheckedChanged, RbtnGrid50cm.CheckedChanged, RbtnGrid100cm.CheckedChanged
         GridInterval = GetGridIntervalFromView()
         DKanri.SetGridInterval(GridInterval)
+        INITIALFILENAME.GridInterval = GridInterval.ToString(CultureInfo.InvariantCulture)
     End Sub
 
     '保存
@@ -330,6 +333,7 @@ Partial Public Class frmSetting
             If Setting <> "" Then DataSetFlag = DataSetFlag + 1
         Next
 
+        If V("TaisyouKoushuCode") <> "" Then TaisyouKoushuCode = V("TaisyouKoushuCode")
         Select Case V("TaisyouKoushuCode")
             Case "01" : rdo_DoroDrilling.Checked = True
             Case "02" : rdo_DoroEmbankment.Checked = True
@@ -337,7 +341,6 @@ Partial Public Class frmSetting
             Case "12" : rdo_KasenEmbankmentLow.Checked = True
             Case "13" : rdo_KasenEmbankmentHigh.Checked = True
         End Select
-        If V("TaisyouKoushuCode") <> "" Then TaisyouKoushuCode = V("TaisyouKoushuCode")
 
         Select Case V("GridInterval")
             Case "0.1" : RbtnGrid10cm.Checked = True

@@ -18,7 +18,7 @@ Public Class EvaluationTests
         Dim outDir As String = Path.Combine(Path.GetTempPath(), "privanor_eval_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(outDir)
         File.Delete(Path.Combine(Path.GetTempPath(), "Degigata.tmp"))
-        INITIALFILENAME.CsvOutput = False
+        INITIALFILENAME.CsvOutput = False : INITIALFILENAME.TaisyouKoushuCode = Nothing : INITIALFILENAME.GridInterval = Nothing
         Dim host As New Host(New PeekableReader({"@file " & Path.Combine(Base, "管理基準値.txt"), "", "A1", "A2", "A3"}), New StringWriter())
         host.Open(Path.Combine(Base, "example", "areas.json"))
         host.Load(GetType(frmSetting).Assembly)

@@ -92,6 +92,40 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub SecondDialogTakesOverDokouKubunAndGridInterval()
+        Dim host As New Host(New PeekableReader({"@file " & Kanri}), New StringWriter())
+        Dim frm As frmSetting = OpenDialog(host)
+        Handler(frm, "btnKanriKijunFile_Click")
+        Ctl(Of RadioButton)(frm, "rdo_DoroEmbankment").Checked = True
+        Ctl(Of RadioButton)(frm, "RbtnGrid50cm").Checked = True
+        Handler(frm, "終了ToolStripMenuItem_Click")
+        host.RunLine("PRIVANOR")
+        Dim frm2 As frmSetting = Application.OpenForms.OfType(Of frmSetting)().Last()
+        Assert.Equal("02", frm2.TaisyouKoushuCode)
+        Assert.Equal(-0.19, frm2.DKanri.KanrichiL2)
+        Assert.Equal(0.5, Dekigatakanri.GridInterval)
+        frm2.Close()
+    End Sub
+
+    <Fact>
+    Public Sub LoadReadsTheTolerancesOnceAndKeepsTheSelectedTab()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "privanor_load_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        ' Five settings, so 作成 and 結果 appear; the tolerance file's one line is bad, one alert per reading.
+        File.WriteAllLines(Path.Combine(dir, "kanri.txt"), {"02,道路土工(盛土工),盛土工,天端,標高較差,0.050,-0.150"})
+        File.WriteAllLines(Path.Combine(dir, "settings.txt"), {"TemplateFolder=" & dir, "KanrichiINIFileName=" & Path.Combine(dir, "kanri.txt"),
+                           "ImportFolder=" & dir, "ExportFolder=" & dir, "LegendTabalesINIFileName=" & Kanri, "TaisyouKoushuCode=02"})
+        Dim output As New StringWriter()
+        Dim frm As frmSetting = OpenDialog(New Host(New PeekableReader({"@file " & Path.Combine(dir, "settings.txt")}), output))
+        Dim tabs As TabControl = Ctl(Of TabControl)(frm, "TabControl1")
+        tabs.SelectedIndex = 1
+        Handler(frm, "読込ToolStripMenuItem_Click")
+        Assert.Equal(1, Text.RegularExpressions.Regex.Matches(output.ToString(), "行は読み込みませんでした").Count)
+        Assert.Equal("設定", tabs.SelectedTab.Text)
+        frm.Close()
+    End Sub
+
+    <Fact>
     Public Sub AddLightweightPolylineDrawsTwoSegments()
         Dim host As New Host(New PeekableReader(New String() {}), New StringWriter())
         host.NewDocument()
