@@ -247,6 +247,8 @@ namespace AeccCustomDraw
 
                             wd.Geometry.Draw(lin);
                             wd.Geometry.Draw(lin1);
+                            lin.Dispose();
+                            lin1.Dispose();
 
                             for (int i01 = 0; i01 < ls2.Count; i01++)
                             {
@@ -323,6 +325,9 @@ namespace AeccCustomDraw
                                     wd.Geometry.Draw(lin2);
                                     wd.Geometry.Draw(lin3);
                                     wd.Geometry.Draw(mtext);
+                                    lin2.Dispose();
+                                    lin3.Dispose();
+                                    mtext.Dispose();
 
                                 }
                             }
@@ -344,6 +349,8 @@ namespace AeccCustomDraw
                             lin1.Layer = layername;
                             wd.Geometry.Draw(lin);
                             wd.Geometry.Draw(lin1);
+                            lin.Dispose();
+                            lin1.Dispose();
                             for (int i1 = 0; i1 < ls2.Count; i1++)
                             {
                                 // Ticks start at the clamped view start, because the part of the
@@ -403,6 +410,9 @@ namespace AeccCustomDraw
                                     wd.Geometry.Draw(lin2);
                                     wd.Geometry.Draw(lin3);
                                     wd.Geometry.Draw(mtext);
+                                    lin2.Dispose();
+                                    lin3.Dispose();
+                                    mtext.Dispose();
                                 }
                             }
                         }
