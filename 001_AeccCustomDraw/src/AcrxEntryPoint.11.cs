@@ -554,6 +554,13 @@ namespace AeccCustomDraw
                     wd.Geometry.Draw(Cline3);
                     wd.Geometry.Draw(mtext1);
                     wd.Geometry.Draw(mtext11);
+                    Cline.Dispose();
+                    Cline2.Dispose();
+                    Cline1.Dispose();
+                    Cline0.Dispose();
+                    Cline3.Dispose();
+                    mtext1.Dispose();
+                    mtext11.Dispose();
 
                     #endregion
                 }
@@ -640,6 +647,13 @@ namespace AeccCustomDraw
                     wd.Geometry.Draw(Cline3);
                     wd.Geometry.Draw(mtext1);
                     wd.Geometry.Draw(mtext11);
+                    Cline.Dispose();
+                    Cline2.Dispose();
+                    Cline1.Dispose();
+                    Cline0.Dispose();
+                    Cline3.Dispose();
+                    mtext1.Dispose();
+                    mtext11.Dispose();
 
                     #endregion
                 }
