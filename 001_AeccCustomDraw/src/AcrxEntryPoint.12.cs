@@ -85,10 +85,10 @@ namespace AeccCustomDraw
 
                 AeccProfileViews aeccProfileViews = pAeccAlignment.ProfileViews;
 
-                // When the chosen alignment has no profile views, the first site's first alignment
-                // is tried instead. The pProfileView field is set from whichever alignment has
-                // one.
-                if (aeccProfileViews.Count <= 0)
+                // When the chosen alignment has no profile views and the drawing has sites, the
+                // first site's first alignment is tried instead. The pProfileView field is set
+                // from whichever alignment has one.
+                if (aeccProfileViews.Count <= 0 && aeccSites.Count > 0)
                 {
                     var tmpPsite = aeccSites.Item(0);
                     var tmpPAlign = tmpPsite.Alignments.Item(0);
@@ -100,7 +100,7 @@ namespace AeccCustomDraw
                     }
                     pProfileView = tmpProfileViews.Item(0);
                 }
-                else
+                else if (aeccProfileViews.Count > 0)
                 {
                     pProfileView = aeccProfileViews.Item(0);
                 }
