@@ -177,6 +177,7 @@ namespace AeccCustomDraw
             num = getBackSta1(num, ref stationequations);
             num2 = getBackSta(num2, ref stationequations);
             xx = num;
+            double numEnd = num2;
             // In this mode the origin X comes from the view's own mapping of the start station,
             // and only Y and Z are taken from Apa.
             if (Is2009)
@@ -260,8 +261,10 @@ namespace AeccCustomDraw
 
 
                 // num0 and num_0 hold the current profile's station range, and num and num2 are
-                // clamped into it below. The clamping is never undone, so a later profile sees a
-                // window that is already narrowed by earlier ones.
+                // clamped into it below. The window is reset to the view's range for each
+                // profile, so earlier profiles do not narrow it.
+                num = xx;
+                num2 = numEnd;
                 num0 = pf.StartingStation;
                 num_0 = pf.EndingStation;
                 int item = -1;
