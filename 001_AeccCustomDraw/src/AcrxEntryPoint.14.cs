@@ -49,7 +49,7 @@ namespace AeccCustomDraw
             // which has no such early return.
             sStaBack = getBackSta1(sStaBack, ref GdnStations);
             eStaBack = getBackSta(eStaBack, ref GdnStations);
-            // orgSta is fixed here before the clamping further down can change sStaBack. Every x
+            // orgSta is fixed here from the view's converted start station. Every x
             // coordinate is measured from it, so a curve at station bSta is drawn at bSta - orgSta
             // + workPoint.X.
             double orgSta = sStaBack;
@@ -243,16 +243,18 @@ namespace AeccCustomDraw
                             }
 
                             // This narrows the view range to the profile's own extent. The
-                            // narrowing persists across later profiles and PVIs, because sStaBack
-                            // and eStaBack are never reset inside the loops.
-                            if (sStaBack < bnSta)
+                            // narrowing is held in locals, so sStaBack and eStaBack keep the
+                            // view range for later profiles and PVIs.
+                            double lStaBack = sStaBack;
+                            double lEndBack = eStaBack;
+                            if (lStaBack < bnSta)
                             {
-                                sStaBack = bnSta;
+                                lStaBack = bnSta;
                             }
 
-                            if (eStaBack > enSta)
+                            if (lEndBack > enSta)
                             {
-                                eStaBack = enSta;
+                                lEndBack = enSta;
                             }
 
                             double curEle = thePVI.Elevation;
@@ -261,8 +263,8 @@ namespace AeccCustomDraw
                             // range. The begin station must be strictly below the end of the
                             // range, while the end station may equal it. A curve that crosses
                             // either edge of the view is left out completely.
-                            if (bSta >= sStaBack & bSta < eStaBack
-                                & eSta >= sStaBack && eSta <= eStaBack)
+                            if (bSta >= lStaBack & bSta < lEndBack
+                                & eSta >= lStaBack && eSta <= lEndBack)
                             {
                                 double elevMin = 0;
                                 double elevMax = 0;
