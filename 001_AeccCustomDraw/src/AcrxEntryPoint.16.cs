@@ -998,7 +998,7 @@ namespace AeccCustomDraw
         {
             string retstr;
             retstr = string.Empty;
-            string tmpp1 = "                      ";
+            string tmpp1 = new string("                      ".ToCharArray());
             CADCommon.AcdbAngToS(val, 1, -1, tmpp1);
             retstr = string.Format("{0}", tmpp1).Trim(new char[] { ' ' }).Trim(new char[] { '\0' });
             return retstr;
