@@ -167,8 +167,8 @@ namespace AeccCustomDraw
             double lastSlopeTo = 0.0;
             double firstSlopeTo = 0.0;
 
-            // isReversed counts the elevation markers drawn. If it stays at zero, the
-            // single-segment case at the end is drawn instead.
+            // isReversed counts the elevation markers drawn at curve PVIs within the view. If it
+            // stays at zero, the single-segment case at the end is drawn instead.
             int isReversed = 0;
 
             // Only curve PVIs (parabola, arc, asymmetric) are used. Tangent-only PVIs and other
@@ -330,7 +330,10 @@ namespace AeccCustomDraw
                         lineLen = chj.Length;
                     }
                     chj.Create(wd);
-                    isReversed++;
+                    if (ximin >= curStart && ximin <= curEnd)
+                    {
+                        isReversed++;
+                    }
 
                     // The next grade segment starts after this marker: half the radius without a
                     // leader, or the leader length with one.
@@ -649,8 +652,8 @@ namespace AeccCustomDraw
 
             }
 
-            // A closing segment and end marker are drawn only if some marker was drawn and its
-            // space ends before the view end.
+            // A closing segment and end marker are drawn only if a marker was drawn at a curve PVI
+            // within the view and its space ends before the view end.
             if (isReversed > 0 && iStart < curEnd)
             {
                 CGPObjEx gEx = new CGPObjEx();
