@@ -275,9 +275,9 @@ namespace AeccCustomDraw
                         _aselev = var_grade2;
                     }
 
-                    // The first counted point always puts a start circle at the clamped range
-                    // start, wherever that point itself lies.
-                    if (_index == 0)
+                    // The first counted point on or inside the range puts a start circle at the
+                    // clamped range start.
+                    if (_drawCount == 0 && sta >= var_dbsta && sta <= var_dbEnd)
                     {
                         new AeccCustomDraw.Logic.CGPObjectHKEx
                         {
