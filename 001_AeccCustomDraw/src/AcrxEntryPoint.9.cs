@@ -338,11 +338,12 @@ namespace AeccCustomDraw
                         }
                     }
                 }
-                else if (sta2 > dStationStart && sta2 <= dStationEnd)
+                else if (sta2 > dStationStart && sta1 < dStationEnd)
                 {
+                    double sta2w = Math.Min(sta2, dStationEnd);
                     demsp1 = new Point3d(dStationStart - dOldStartSta + p.X, p.Y + 0, 0);//DemLyЊЇ
                     demep1 = new Point3d(demep1.X, p.Y + 0, 0);
-                    demep1 = new Point3d(sta2 - dOldStartSta + p.X, demep1.Y, demep1.Z);
+                    demep1 = new Point3d(sta2w - dOldStartSta + p.X, demep1.Y, demep1.Z);
                     Line demline2 = new Line(demsp1, demep1);
                     demline2.ColorIndex = intcolor;
 
@@ -360,7 +361,7 @@ namespace AeccCustomDraw
 
                     for (int iempro = 0; iempro < sTAPROsList.Count; iempro++)
                     {
-                        if (sTAPROsList[iempro].oldval >= dStationStart && sTAPROsList[iempro].oldval <= sta2)
+                        if (sTAPROsList[iempro].oldval >= dStationStart && sTAPROsList[iempro].oldval <= sta2w)
                         {
 
                             demsp1 = new Point3d(sTAPROsList[iempro].oldval - dOldStartSta + p.X, p.Y, demsp1.Z);
