@@ -95,6 +95,7 @@ namespace AeccCustomDraw.Logic
             x1 = Outpos.X - aLength / 2 - 0.5;
             y1 = Outpos.Y;
             z = Outpos.Z;
+            pt1 = new Point3d(x1, y1, z);
             acadText = new MText();
             {
                 acadText.ColorIndex = Color;
@@ -118,6 +119,7 @@ namespace AeccCustomDraw.Logic
 
                 x1 = Outpos.X - aLength / 2 - 0.5;
                 y1 = Outpos.Y - (i * Space);
+                pt1 = new Point3d(x1, y1, z);
                 acadText = new MText();
                 acadText.ColorIndex = Color;  
                 acadText.TextHeight = TextHeight;
@@ -135,21 +137,24 @@ namespace AeccCustomDraw.Logic
                 x1 = Outpos.X - aLength / 2;
                 x2 = Outpos.X + aLength / 2;
                 y2 = Outpos.Y - (i * Space);
+                pt1 = new Point3d(x1, y2, z);
+                pt2 = new Point3d(x2, y2, z);
                 pEntity = new Line(pt1, pt2);
                 pEntity.ColorIndex = Color;
                 if (!String.IsNullOrEmpty(LayerName))
                 {
                     pEntity.Layer = LayerName;
-                    BlockTableRecord.AppendEntity(pEntity);
-                    acTrans.AddNewlyCreatedDBObject(pEntity, true);
                 }
+                BlockTableRecord.AppendEntity(pEntity);
+                acTrans.AddNewlyCreatedDBObject(pEntity, true);
             }
             for (i = 1; i <= NumberSpace; i++)
             {
                 textStr = string.Format("{0}", i * 10);
 
                 x1 = Outpos.X - aLength / 2 - 0.5;
-                y1 = Outpos.Y - (i * Space);
+                y1 = Outpos.Y + (i * Space);
+                pt1 = new Point3d(x1, y1, z);
                 acadText = new MText();
                 acadText.ColorIndex = Color;
                 acadText.TextHeight = TextHeight;
@@ -166,15 +171,17 @@ namespace AeccCustomDraw.Logic
 
                 x1 = Outpos.X - aLength / 2;
                 x2 = Outpos.X + aLength / 2;
-                y2 = Outpos.Y - (i * Space);
+                y2 = Outpos.Y + (i * Space);
+                pt1 = new Point3d(x1, y2, z);
+                pt2 = new Point3d(x2, y2, z);
                 pEntity = new Line(pt1, pt2);
                 pEntity.ColorIndex = Color;
                 if (!String.IsNullOrEmpty(LayerName))
                 {
                     pEntity.Layer = LayerName;
-                    BlockTableRecord.AppendEntity(pEntity);
-                    acTrans.AddNewlyCreatedDBObject(pEntity, true);
                 }
+                BlockTableRecord.AppendEntity(pEntity);
+                acTrans.AddNewlyCreatedDBObject(pEntity, true);
             }
 
         }
@@ -210,6 +217,7 @@ namespace AeccCustomDraw.Logic
             x1 = Outpos.X - aLength / 2 - 0.5;
             y1 = Outpos.Y;
             z = Outpos.Z;
+            pt1 = new Point3d(x1, y1, z);
             // This MText is reused for every tick label below. Each Draw call passes it with the
             // contents set just before.
             acadText = new MText();
@@ -232,6 +240,7 @@ namespace AeccCustomDraw.Logic
 
                 x1 = Outpos.X - aLength / 2 - 0.5;
                 y1 = Outpos.Y - (i * Space);
+                pt1 = new Point3d(x1, y1, z);
                 acadText.ColorIndex = Color;
                 acadText.TextHeight = TextHeight;
                 acadText.Width = 0.0;
@@ -247,20 +256,23 @@ namespace AeccCustomDraw.Logic
                 x1 = Outpos.X - aLength / 2;
                 x2 = Outpos.X + aLength / 2;
                 y2 = Outpos.Y - (i * Space);
+                pt1 = new Point3d(x1, y2, z);
+                pt2 = new Point3d(x2, y2, z);
                 pEntity = new Line(pt1, pt2);
                 pEntity.ColorIndex = Color;
                 if (!String.IsNullOrEmpty(LayerName))
                 {
                     pEntity.Layer = LayerName;
-                    wd.Geometry.Draw(pEntity);
                 }
+                wd.Geometry.Draw(pEntity);
             }
             for (i = 1; i <= NumberSpace; i++)
             {
                 textStr = string.Format("{0}", i * 10);
 
                 x1 = Outpos.X - aLength / 2 - 0.5;
-                y1 = Outpos.Y - (i * Space);
+                y1 = Outpos.Y + (i * Space);
+                pt1 = new Point3d(x1, y1, z);
                 acadText.ColorIndex = Color;
                 acadText.TextHeight = TextHeight;
                 acadText.Width = 0.0;
@@ -275,14 +287,16 @@ namespace AeccCustomDraw.Logic
 
                 x1 = Outpos.X - aLength / 2;
                 x2 = Outpos.X + aLength / 2;
-                y2 = Outpos.Y - (i * Space);
+                y2 = Outpos.Y + (i * Space);
+                pt1 = new Point3d(x1, y2, z);
+                pt2 = new Point3d(x2, y2, z);
                 pEntity = new Line(pt1, pt2);
                 pEntity.ColorIndex = Color;
                 if (!String.IsNullOrEmpty(LayerName))
                 {
                     pEntity.Layer = LayerName;
-                    wd.Geometry.Draw(pEntity);
                 }
+                wd.Geometry.Draw(pEntity);
             }
 
         }
