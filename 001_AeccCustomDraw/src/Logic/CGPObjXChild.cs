@@ -146,6 +146,7 @@ namespace AeccCustomDraw.Logic
             if (false == isLevelUp)
             {
                 //文字线
+                dist = point3DTemp;
                 ps0 = Position.X; ps1 = Position.Y; ps2 = zDirection.Z;
                 pe0 = ps0 + spaceDis; pe1 = Position.Y; pe2 = zDirection.Z;
                 arrayLine[0] = new Line(new Point3d(ps0, ps1, ps2), new Point3d(pe0, pe1, pe2));
@@ -184,7 +185,7 @@ namespace AeccCustomDraw.Logic
                 }
                 else
                 {
-                    pe1 = Position.Y + judgeTextSideLength;
+                    pe1 = Position.Y - judgeTextSideLength;
                 }
                 pe2 = zDirection.Z;
                 arrayLine[2] = new Line(new Point3d(ps0, ps1, ps2), new Point3d(pe0, pe1, pe2));
@@ -431,6 +432,7 @@ namespace AeccCustomDraw.Logic
             spaceDis = midLength / 2;
             if (false == isLevelUp)
             {
+                dist = point3DTemp;
                 ps0 = Position.X; ps1 = Position.Y; ps2 = zDirection.Z;
                 pe0 = ps0 + spaceDis; pe1 = Position.Y; pe2 = zDirection.Z;
                 arrayLine[0] = new Line(new Point3d(ps0, ps1, ps2), new Point3d(pe0, pe1, pe2));
@@ -469,7 +471,7 @@ namespace AeccCustomDraw.Logic
                 }
                 else
                 {
-                    pe1 = Position.Y + judgeTextSideLength;
+                    pe1 = Position.Y - judgeTextSideLength;
                 }
                 pe2 = zDirection.Z;
                 arrayLine[2] = new Line(new Point3d(ps0, ps1, ps2), new Point3d(pe0, pe1, pe2));
