@@ -290,25 +290,21 @@ namespace AeccCustomDraw.Logic
             using (Transaction transaction = workingDatabase.TransactionManager.StartTransaction())
             {
                 BlockTable blockTable = transaction.GetObject(workingDatabase.BlockTableId, OpenMode.ForRead) as BlockTable;
-                // The block table record is replaced by model space here and stays that way for
-                // later calls.
-                BlockTableRecord = (transaction.GetObject(blockTable[BlockTableRecord.ModelSpace]
+                // Model space is opened here for this transaction only.
+                BlockTableRecord modelSpace = (transaction.GetObject(blockTable[BlockTableRecord.ModelSpace]
                     , OpenMode.ForWrite) as BlockTableRecord);
                 ObjectIdCollection objectIdCollection = new ObjectIdCollection();
-                BlockTableRecord.AppendEntity(line);
-                transaction.AddNewlyCreatedDBObject(line, true);
-                BlockTableRecord.AppendEntity(line2);
-                transaction.AddNewlyCreatedDBObject(line2, true);
-                BlockTableRecord.AppendEntity(arc2);
-                transaction.AddNewlyCreatedDBObject(arc2, true);
-                // The hatch loop needs database ObjectIds, so the boundary entities must be added
-                // to the transaction before their ids are read.
+                AppendIfNew(modelSpace, transaction, line);
+                AppendIfNew(modelSpace, transaction, line2);
+                AppendIfNew(modelSpace, transaction, arc2);
+                // The hatch loop needs database ObjectIds, so the boundary entities must be in
+                // the database before their ids are read.
                 objectIdCollection.Add(line.ObjectId);
                 objectIdCollection.Add(line2.ObjectId);
                 objectIdCollection.Add(arc2.ObjectId);
                 Hatch hatch = new Hatch();
                 // The hatch is added to the database before its pattern and loop are set.
-                BlockTableRecord.AppendEntity(hatch);
+                modelSpace.AppendEntity(hatch);
                 transaction.AddNewlyCreatedDBObject(hatch, true);
                 hatch.SetHatchPattern(HatchPatternType.PreDefined, "SOLID");
                 hatch.SetDatabaseDefaults();
@@ -335,20 +331,17 @@ namespace AeccCustomDraw.Logic
             using (Transaction transaction = workingDatabase.TransactionManager.StartTransaction())
             {
                 BlockTable blockTable = transaction.GetObject(workingDatabase.BlockTableId, OpenMode.ForRead) as BlockTable;
-                BlockTableRecord = (transaction.GetObject(blockTable[BlockTableRecord.ModelSpace]
+                BlockTableRecord modelSpace = (transaction.GetObject(blockTable[BlockTableRecord.ModelSpace]
                     , OpenMode.ForWrite) as BlockTableRecord);
                 ObjectIdCollection objectIdCollection = new ObjectIdCollection();
-                BlockTableRecord.AppendEntity(arc);
-                transaction.AddNewlyCreatedDBObject(arc, true);
-                BlockTableRecord.AppendEntity(line3);
-                transaction.AddNewlyCreatedDBObject(line3, true);
-                BlockTableRecord.AppendEntity(line4);
-                transaction.AddNewlyCreatedDBObject(line4, true);
+                AppendIfNew(modelSpace, transaction, arc);
+                AppendIfNew(modelSpace, transaction, line3);
+                AppendIfNew(modelSpace, transaction, line4);
                 objectIdCollection.Add(arc.ObjectId);
                 objectIdCollection.Add(line3.ObjectId);
                 objectIdCollection.Add(line4.ObjectId);
                 Hatch hatch = new Hatch();
-                BlockTableRecord.AppendEntity(hatch);
+                modelSpace.AppendEntity(hatch);
                 transaction.AddNewlyCreatedDBObject(hatch, true);
                 hatch.SetHatchPattern(HatchPatternType.PreDefined, "SOLID");
                 hatch.SetDatabaseDefaults();
@@ -404,6 +397,14 @@ namespace AeccCustomDraw.Logic
             // The circles are drawn last, over the fills and lines.
             wd.Geometry.Draw(circles[0]);
             wd.Geometry.Draw(circles[1]);
+        }
+        private static void AppendIfNew(BlockTableRecord record, Transaction transaction, Entity entity)
+        {
+            if (entity.ObjectId.IsNull)
+            {
+                record.AppendEntity(entity);
+                transaction.AddNewlyCreatedDBObject(entity, true);
+            }
         }
     }
 }
