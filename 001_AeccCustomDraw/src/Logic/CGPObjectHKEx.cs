@@ -82,7 +82,7 @@ public class CGPObjectHKEx
         var lineBegin = new Point3d(Position.X, Position.Y + Radius, vNormal.Z);
         // The vertical stroke is drawn for every CircleType, with a total length of 2 * Radius.
         var lineEnd = new Point3d(Position.X, Position.Y - Radius, vNormal.Z);
-        var line = new Line(lineBegin, lineEnd);
+        using var line = new Line(lineBegin, lineEnd);
         // With an empty LayerName the entity keeps its default layer.
         if (!string.IsNullOrEmpty(LayerName))
             line.Layer = LayerName;
@@ -93,11 +93,11 @@ public class CGPObjectHKEx
             //绘制 + 管井焦点
             lineBegin = new Point3d(Position.X - Radius, Position.Y + Radius, vNormal.Z);
             lineEnd = new Point3d(Position.X + Radius, Position.Y - Radius, vNormal.Z);
-            var line1 = new Line(lineBegin, lineEnd);
+            using var line1 = new Line(lineBegin, lineEnd);
 
             lineBegin = new Point3d(Position.X - Radius, Position.Y - Radius, vNormal.Z);
             lineEnd = new Point3d(Position.X + Radius, Position.Y + Radius, vNormal.Z);
-            var line2 = new Line(lineBegin, lineEnd);
+            using var line2 = new Line(lineBegin, lineEnd);
 
             if (!string.IsNullOrEmpty(LayerName))
             {
@@ -116,11 +116,11 @@ public class CGPObjectHKEx
             //绘制从右上角和右下角到中心的线
             lineBegin = new Point3d(Position.X + Radius, Position.Y + Radius, vNormal.Z);
             lineEnd = new Point3d(Position.X, Position.Y, vNormal.Z);
-            var line1 = new Line(lineBegin, lineEnd);
+            using var line1 = new Line(lineBegin, lineEnd);
 
             lineBegin = new Point3d(Position.X + Radius, Position.Y - Radius, vNormal.Z);
             lineEnd = new Point3d(Position.X, Position.Y, vNormal.Z);
-            var line2 = new Line(lineBegin, lineEnd);
+            using var line2 = new Line(lineBegin, lineEnd);
 
             if (!string.IsNullOrEmpty(LayerName))
             {
@@ -139,11 +139,11 @@ public class CGPObjectHKEx
             //绘制从左上角和左下角到中心的线
             lineBegin = new Point3d(Position.X - Radius, Position.Y + Radius, vNormal.Z);
             lineEnd = new Point3d(Position.X, Position.Y, vNormal.Z);
-            var line1 = new Line(lineBegin, lineEnd);
+            using var line1 = new Line(lineBegin, lineEnd);
 
             lineBegin = new Point3d(Position.X - Radius, Position.Y - Radius, vNormal.Z);
             lineEnd = new Point3d(Position.X, Position.Y, vNormal.Z);
-            var line2 = new Line(lineBegin, lineEnd);
+            using var line2 = new Line(lineBegin, lineEnd);
 
             if (!string.IsNullOrEmpty(LayerName))
             {
@@ -171,7 +171,7 @@ public class CGPObjectHKEx
         // Only X and Y of Position1 are used, so a sloped pair of points still gives a line in one
         // plane.
         var lineEnd = new Point3d(Position1.X, Position1.Y, vNormal.Z);
-        var lineRight = new Line(lineBegin, lineEnd);
+        using var lineRight = new Line(lineBegin, lineEnd);
         if (!string.IsNullOrEmpty(LayerName))
             lineRight.Layer = LayerName;
         lineRight.ColorIndex = IneColor;
@@ -184,7 +184,7 @@ public class CGPObjectHKEx
         double textBeginY = Position.Y + dHeight / 3;
         var textPosUp = new Point3d(textBeginX, textBeginY, vNormal.Z);
 
-        var mTextUp = new MText();
+        using var mTextUp = new MText();
         mTextUp.TextHeight = TextHeight;
         mTextUp.Contents = ShowString[0];
         mTextUp.Location = textPosUp;
@@ -194,7 +194,7 @@ public class CGPObjectHKEx
         textBeginY = Position.Y - dHeight / 3;
         var textPosDown = new Point3d(textBeginX, textBeginY, vNormal.Z);
 
-        var mTextDown = new MText();
+        using var mTextDown = new MText();
         mTextDown.TextHeight = TextHeight;
         mTextDown.Contents = ShowString[1];
         mTextDown.Location = textPosDown;
