@@ -227,7 +227,7 @@ namespace AeccCustomDraw.Logic
                         // First straight piece, from the edge of the start circle to the foot of
                         // the break.
                         lineBs[0] = new Line(new Point3d(num8, num9, num10), new Point3d(num11, num12, num13));
-                        pp = new Point3d(point3d.X, point3d.Y, point3d.Z);
+                        pp = new Point3d(num11, num12, num13);
                         num11 = pp.X;
                         // IsLiftUp decides which side of the baseline the break first swings to.
                         // The second break stroke uses the opposite sign, so together they form a
@@ -243,7 +243,7 @@ namespace AeccCustomDraw.Logic
 
                         num13 = vector3d.Z;
                         lineBs[1] = new Line(pp, new Point3d(num11, num12, num13));
-                        pp = new Point3d(point3d.X, point3d.Y, point3d.Z);
+                        pp = new Point3d(num11, num12, num13);
                         num11 = pp.X + num5;
                         if (IsLiftUp)
                         {
@@ -256,12 +256,12 @@ namespace AeccCustomDraw.Logic
 
                         num13 = vector3d.Z;
                         lineBs[2] = new Line(pp, new Point3d(num11, num12, num13));
-                        pp = new Point3d(point3d.X, point3d.Y, point3d.Z);
+                        pp = new Point3d(num11, num12, num13);
                         num11 = pp.X;
                         num12 = Position.Y;
                         num13 = vector3d.Z;
                         lineBs[3] = new Line(pp, new Point3d(num11, num12, num13));
-                        pp = new Point3d(point3d.X, point3d.Y, point3d.Z);
+                        pp = new Point3d(num11, num12, num13);
                         num11 = pp.X + num2;
                         num12 = Position.Y;
                         num13 = vector3d.Z;
@@ -291,7 +291,7 @@ namespace AeccCustomDraw.Logic
                             num9 = num12;
                             num11 += 1.0;
                             lineBs[2] = new Line(new Point3d(num8, num9, num10), new Point3d(num11, num12, num13));
-                            pp = new Point3d(point3d.X, point3d.Y, point3d.Z);
+                            pp = new Point3d(num11, num12, num13);
                             num12 -= num;
                             lineBs[3] = new Line(pp, new Point3d(num11, num12, num13));
                             pp = new Point3d(num11, num12, num13);
@@ -327,7 +327,7 @@ namespace AeccCustomDraw.Logic
                         else
                         {
                             num9 = num12;
-                            num12 = num11 - 1.0;
+                            num11 -= 1.0;
                             lineBs[2] = new Line(new Point3d(num8, num9, num10), new Point3d(num11, num12, num13));
                             pp = new Point3d(num11, num12, num13);
                             num12 -= num;
@@ -517,11 +517,11 @@ namespace AeccCustomDraw.Logic
                         }
                         else if (IsLiftUp)
                         {
-                            num15 = num15 + num - num6 / 3.0 / System.Math.Sqrt(1.0 + System.Math.Tan(HudieJdRad) * System.Math.Tan(HudieJdRad));
+                            num15 = num9 + num - num6 / 3.0 / System.Math.Sqrt(1.0 + System.Math.Tan(HudieJdRad) * System.Math.Tan(HudieJdRad));
                         }
                         else
                         {
-                            num15 = num15 - num - num6 / 3.0 / System.Math.Sqrt(1.0 + System.Math.Tan(HudieJdRad) * System.Math.Tan(HudieJdRad));
+                            num15 = num9 - num - num6 / 3.0 / System.Math.Sqrt(1.0 + System.Math.Tan(HudieJdRad) * System.Math.Tan(HudieJdRad));
                         }
 
                         num16 = vector3d.Z;
@@ -577,7 +577,7 @@ namespace AeccCustomDraw.Logic
                         }
 
                         num9 = Position.Y;
-                        num11 += num17;
+                        num11 = num8 + num17;
                         num12 = Position.Y + num + Radius / 2.0;
                         lineBs[0] = new Line(new Point3d(num8, num9, num10), new Point3d(num11, num12, num13));
                         pp = new Point3d(num11, num12, num13);
@@ -893,9 +893,9 @@ namespace AeccCustomDraw.Logic
             // and Y is Position.Y − 0.966.
             if (!IsLeft && !IsRight && !flag)
             {
-                mText = new MText();
-                mText.TextHeight = TextHeight;
-                mText.Contents = ShowString[1];
+                mText2 = new MText();
+                mText2.TextHeight = TextHeight;
+                mText2.Contents = ShowString[1];
                 num14 = Position.X + Length1y / 2.0 - num6 / 3.0 * System.Math.Tan(HudieJdRad) / System.Math.Sqrt(1.0 + System.Math.Tan(HudieJdRad) * System.Math.Tan(HudieJdRad));
                 num15 = Position.Y - num6 / 3.0 / System.Math.Sqrt(1.0 + System.Math.Tan(HudieJdRad) * System.Math.Tan(HudieJdRad));
                 num16 = vector3d.Z;
@@ -921,6 +921,13 @@ namespace AeccCustomDraw.Logic
                 }
 
                 mText2.Attachment = AttachmentPoint.TopCenter;
+                // The ShowString[0] label mirrors it across the baseline, above the midpoint.
+                mText = new MText();
+                mText.TextHeight = TextHeight;
+                mText.Contents = ShowString[0];
+                mText.Location = new Point3d(num14 + 2.0 * num6 / 3.0 * System.Math.Tan(HudieJdRad) / System.Math.Sqrt(1.0 + System.Math.Tan(HudieJdRad) * System.Math.Tan(HudieJdRad)), 2.0 * Position.Y - num15, num16);
+                mText.Rotation = mText2.Rotation;
+                mText.Attachment = AttachmentPoint.BottomCenter;
             }
 
             if (IsDrawLast)
@@ -1186,7 +1193,7 @@ namespace AeccCustomDraw.Logic
                         num12 = Position.Y;
                         num13 = vector3d.Z;
                         lineBs[0] = new Line(new Point3d(num8, num9, num10), new Point3d(num11, num12, num13));
-                        pp = new Point3d(point3d.X, point3d.Y, point3d.Z);
+                        pp = new Point3d(num11, num12, num13);
                         num11 = pp.X;
                         if (IsLiftUp)
                         {
@@ -1199,7 +1206,7 @@ namespace AeccCustomDraw.Logic
 
                         num13 = vector3d.Z;
                         lineBs[1] = new Line(pp, new Point3d(num11, num12, num13));
-                        pp = new Point3d(point3d.X, point3d.Y, point3d.Z);
+                        pp = new Point3d(num11, num12, num13);
                         num11 = pp.X + num5;
                         if (IsLiftUp)
                         {
@@ -1212,12 +1219,12 @@ namespace AeccCustomDraw.Logic
 
                         num13 = vector3d.Z;
                         lineBs[2] = new Line(pp, new Point3d(num11, num12, num13));
-                        pp = new Point3d(point3d.X, point3d.Y, point3d.Z);
+                        pp = new Point3d(num11, num12, num13);
                         num11 = pp.X;
                         num12 = Position.Y;
                         num13 = vector3d.Z;
                         lineBs[3] = new Line(pp, new Point3d(num11, num12, num13));
-                        pp = new Point3d(point3d.X, point3d.Y, point3d.Z);
+                        pp = new Point3d(num11, num12, num13);
                         num11 = pp.X + num2;
                         num12 = Position.Y;
                         num13 = vector3d.Z;
@@ -1245,7 +1252,7 @@ namespace AeccCustomDraw.Logic
                             num9 = num12;
                             num11 += 1.0;
                             lineBs[2] = new Line(new Point3d(num8, num9, num10), new Point3d(num11, num12, num13));
-                            pp = new Point3d(point3d.X, point3d.Y, point3d.Z);
+                            pp = new Point3d(num11, num12, num13);
                             num12 -= num;
                             lineBs[3] = new Line(pp, new Point3d(num11, num12, num13));
                             pp = new Point3d(num11, num12, num13);
@@ -1274,7 +1281,7 @@ namespace AeccCustomDraw.Logic
                         else
                         {
                             num9 = num12;
-                            num12 = num11 - 1.0;
+                            num11 -= 1.0;
                             lineBs[2] = new Line(new Point3d(num8, num9, num10), new Point3d(num11, num12, num13));
                             pp = new Point3d(num11, num12, num13);
                             num12 -= num;
@@ -1452,11 +1459,11 @@ namespace AeccCustomDraw.Logic
                         }
                         else if (IsLiftUp)
                         {
-                            num15 = num15 + num - num6 / 3.0 / System.Math.Sqrt(1.0 + System.Math.Tan(HudieJdRad) * System.Math.Tan(HudieJdRad));
+                            num15 = num9 + num - num6 / 3.0 / System.Math.Sqrt(1.0 + System.Math.Tan(HudieJdRad) * System.Math.Tan(HudieJdRad));
                         }
                         else
                         {
-                            num15 = num15 - num - num6 / 3.0 / System.Math.Sqrt(1.0 + System.Math.Tan(HudieJdRad) * System.Math.Tan(HudieJdRad));
+                            num15 = num9 - num - num6 / 3.0 / System.Math.Sqrt(1.0 + System.Math.Tan(HudieJdRad) * System.Math.Tan(HudieJdRad));
                         }
 
                         num16 = vector3d.Z;
@@ -1511,7 +1518,7 @@ namespace AeccCustomDraw.Logic
                         }
 
                         num9 = Position.Y;
-                        num11 += num17;
+                        num11 = num8 + num17;
                         num12 = Position.Y + num + Radius / 2.0;
                         lineBs[0] = new Line(new Point3d(num8, num9, num10), new Point3d(num11, num12, num13));
                         pp = new Point3d(num11, num12, num13);
@@ -1822,9 +1829,9 @@ namespace AeccCustomDraw.Logic
             // a third of the text height at 15°.
             if (!IsLeft && !IsRight && !flag)
             {
-                mText = new MText();
-                mText.TextHeight = TextHeight;
-                mText.Contents = ShowString[1];
+                mText2 = new MText();
+                mText2.TextHeight = TextHeight;
+                mText2.Contents = ShowString[1];
                 num14 = Position.X + Length1y / 2.0 - num6 / 3.0 * System.Math.Tan(HudieJdRad) / System.Math.Sqrt(1.0 + System.Math.Tan(HudieJdRad) * System.Math.Tan(HudieJdRad));
                 num15 = Position.Y - num6 / 3.0 / System.Math.Sqrt(1.0 + System.Math.Tan(HudieJdRad) * System.Math.Tan(HudieJdRad));
                 num16 = vector3d.Z;
@@ -1848,6 +1855,13 @@ namespace AeccCustomDraw.Logic
                 }
 
                 mText2.Attachment = AttachmentPoint.TopCenter;
+                // The ShowString[0] label mirrors it across the baseline, above the midpoint.
+                mText = new MText();
+                mText.TextHeight = TextHeight;
+                mText.Contents = ShowString[0];
+                mText.Location = new Point3d(num14 + 2.0 * num6 / 3.0 * System.Math.Tan(HudieJdRad) / System.Math.Sqrt(1.0 + System.Math.Tan(HudieJdRad) * System.Math.Tan(HudieJdRad)), 2.0 * Position.Y - num15, num16);
+                mText.Rotation = mText2.Rotation;
+                mText.Attachment = AttachmentPoint.BottomCenter;
             }
 
             if (IsDrawLast)
