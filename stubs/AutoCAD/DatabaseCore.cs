@@ -130,6 +130,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal readonly List<Transaction> open = new List<Transaction>();
         internal TransactionManager(Database db) { this.db = db; }
         public Transaction StartTransaction() { var t = new Transaction(db, this); open.Add(t); return t; }
+        public Transaction StartOpenCloseTransaction() { var t = new OpenCloseTransaction(db, this); open.Add(t); return t; }
         public Transaction TopTransaction => open.LastOrDefault();
         public DBObject GetObject(ObjectId id, OpenMode mode) => id.GetObject(mode);
         public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased) => id.GetObject(mode, openErased);

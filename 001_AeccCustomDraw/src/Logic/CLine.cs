@@ -66,7 +66,14 @@ namespace AeccCustomDraw.Logic
 
                 if (!string.IsNullOrEmpty(lineTypeName))
                 {
-                    acCurDb.LoadLineTypeFile(lineTypeName, "acadiso.lin");
+                    using (Transaction acTrans = acCurDb.TransactionManager.StartOpenCloseTransaction())
+                    {
+                        LinetypeTable acLtTbl = (LinetypeTable)acTrans.GetObject(acCurDb.LinetypeTableId, OpenMode.ForRead);
+                        if (!acLtTbl.Has(lineTypeName))
+                            acCurDb.LoadLineTypeFile(lineTypeName, "acadiso.lin");
+                        acTrans.Commit();
+                    }
+                    acLine.Linetype = lineTypeName;
                 }
             }
 
