@@ -102,8 +102,6 @@ namespace AeccCustomDraw.Logic
                 }
                 li2.ColorIndex = Color;
                 ac.ColorIndex = Color;
-                BlockTableRecord.AppendEntity(li2);
-                BlockTableRecord.AppendEntity(ac);
                 wd.Geometry.Draw(li2);
                 wd.Geometry.Draw(ac);
                 Database db = HostApplicationServices.WorkingDatabase;
@@ -150,26 +148,34 @@ namespace AeccCustomDraw.Logic
                     circle.Layer = LayerName;
                 }
                 circle.ColorIndex = Color;
-                ObjectId circleId = BlockTableRecord.AppendEntity(circle);
-                wd.Geometry.Draw(circle);
-                ObjectIdCollection boundaryIds = new ObjectIdCollection();
-                boundaryIds.Add(circleId);
-                Hatch _hchObject = new Hatch();
-                _hchObject.SetHatchPattern(HatchPatternType.PreDefined, "SOLID");
-                _hchObject.SetDatabaseDefaults();
-                _hchObject.Associative = true;
-                _hchObject.AppendLoop(HatchLoopTypes.SelfIntersecting, boundaryIds);
-                _hchObject.PatternScale = 1;
-                _hchObject.PatternAngle = 0;
-                _hchObject.SetHatchPattern(HatchPatternType.PreDefined, "SOLID");
-                _hchObject.EvaluateHatch(false);
-                if (!string.IsNullOrEmpty(LayerName))
+                Database db = HostApplicationServices.WorkingDatabase;
+                using (Transaction trans = db.TransactionManager.StartTransaction())
                 {
-                    _hchObject.Layer = LayerName;
+                    BlockTable bt = trans.GetObject(db.BlockTableId, OpenMode.ForRead) as BlockTable;
+                    BlockTableRecord modelSpace = trans.GetObject(bt[BlockTableRecord.ModelSpace], OpenMode.ForWrite) as BlockTableRecord;
+                    ObjectId circleId = modelSpace.AppendEntity(circle);
+                    trans.AddNewlyCreatedDBObject(circle, true);
+                    wd.Geometry.Draw(circle);
+                    ObjectIdCollection boundaryIds = new ObjectIdCollection();
+                    boundaryIds.Add(circleId);
+                    Hatch _hchObject = new Hatch();
+                    _hchObject.SetHatchPattern(HatchPatternType.PreDefined, "SOLID");
+                    _hchObject.SetDatabaseDefaults();
+                    _hchObject.Associative = true;
+                    _hchObject.AppendLoop(HatchLoopTypes.SelfIntersecting, boundaryIds);
+                    _hchObject.PatternScale = 1;
+                    _hchObject.PatternAngle = 0;
+                    _hchObject.SetHatchPattern(HatchPatternType.PreDefined, "SOLID");
+                    _hchObject.EvaluateHatch(false);
+                    if (!string.IsNullOrEmpty(LayerName))
+                    {
+                        _hchObject.Layer = LayerName;
+                    }
+                    _hchObject.ColorIndex = Color;
+                    modelSpace.AppendEntity(_hchObject);
+                    trans.AddNewlyCreatedDBObject(_hchObject, true);
+                    wd.Geometry.Draw(_hchObject);
                 }
-                _hchObject.ColorIndex = Color;
-                BlockTableRecord.AppendEntity(_hchObject);
-                wd.Geometry.Draw(_hchObject);
             }
             // Without a layer name, the entities keep their default layer.
             if (!string.IsNullOrEmpty(LayerName))
