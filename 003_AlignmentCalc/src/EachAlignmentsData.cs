@@ -117,9 +117,9 @@ namespace AlignmentCalc
             // 12, 0.30 and 0.0045, and returns 12 + 0.5 + 0.0125 = 12.5125.
             if (dmsDisplay == AngleFormatType.Gradians && dataFormate == LandXMLAngularUnits.DegreesDmsSeconds)
             {
-                double degree = Math.Floor(angle);
-                double mint = Math.Floor(angle * 100) * 0.01 - degree;
-                double sec = Math.Floor(angle * 1e4) * 0.0001 - degree - mint;
+                double degree = Math.Floor(Math.Round(angle, 6));
+                double mint = Math.Floor(Math.Round(angle * 100, 6)) * 0.01 - degree;
+                double sec = Math.Floor(Math.Round(angle * 1e4, 6)) * 0.0001 - degree - mint;
                 return degree + mint / (60 * 0.01) + sec / (60 * 60 * 0.0001);
             }
             #endregion
