@@ -106,6 +106,7 @@ namespace AlignmentCalc
             // The first segment has no earlier direction, so its delta stays null. After that,
             // delta is the absolute change of direction between consecutive segments.
             if (directionBefore != null) delta = Math.Abs((direction - directionBefore) ?? 0.0);
+            if (delta > 180) delta = 360 - delta;
         }
     }
 
