@@ -32,7 +32,8 @@ namespace Utility.Tests
         {
             var v = new DmsValue(-1.5);
             Assert.Equal(-1, v.Degree);
-            Assert.Equal(-29, v.Minute);
+            Assert.Equal(-30, v.Minute);
+            Assert.Equal(0, v.Second, 6);
             Assert.Equal(-1.5, v.Value, 6);
         }
     }

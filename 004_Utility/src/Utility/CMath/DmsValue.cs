@@ -63,10 +63,10 @@ namespace Utility.CMath
                 // The 1e-8 nudge before truncation keeps a value stored just under a whole number,
                 // such as 29.999999999 meaning 30, from losing a degree or minute. Example: 12.5
                 // gives 12°, 30', 0".
-                int iD = (int)(value + 0.00000001);
+                int iD = (int)(value + Math.Sign(value) * 0.00000001);
                 _iDegree = iD;
                 double dM = value - iD;
-                int iM = (int)(dM * 60.0 + 0.00000001);
+                int iM = (int)(dM * 60.0 + Math.Sign(dM) * 0.00000001);
                 _iMinute = iM;
                 _dSecond = (dM - (iM / 60.0)) * 3600.00;
             }
