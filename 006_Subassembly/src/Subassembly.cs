@@ -41,8 +41,7 @@ _GetOutputParametersMethod = null;
 			}
 			else
 			{
-				// With an existing proxy and no template, the constructor returns before
-				// InitializeMethods, so every entry point below throws NullReferenceException.
+				// With an existing proxy and no template, the existing proxy is loaded as is.
 				if (File.Exists(tplPath))
 				{
 					DateTime dllTime = File.GetLastWriteTime(dllPath);
@@ -54,7 +53,8 @@ _GetOutputParametersMethod = null;
 				}
 				else
 				{
-					// Can't do anything because the tpl file is not present
+					// Can't rebuild because the tpl file is not present; load the existing proxy
+					InitializeMethods(dllPath);
 					return;
 				}
 			}
