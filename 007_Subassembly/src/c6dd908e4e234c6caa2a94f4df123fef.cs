@@ -43,7 +43,7 @@ namespace Subassembly
                         toCompile = true;
                 }
                 else
-                    return ; // keep the existing DLL file since we could not get the template file
+                    toCompile = false ; // keep the existing DLL file since we could not get the template file
             }
         
             if ( toCompile )
