@@ -48,7 +48,8 @@ namespace Subassembly
             }
             else
             {
-                //We don't have the template so just bail out 
+                //We don't have the template so just load the existing library
+                InitializeMethods(tempFile);
                 return;
             }
       
