@@ -53,8 +53,9 @@ namespace Subassembly
             }
             else
             {
-                // The library exists but the template is missing, so nothing is rebuilt or loaded
-                // and every cached method and the proxy stay null.
+                // The library exists but the template is missing, so nothing is rebuilt and the
+                // existing library is loaded as it is.
+                InitializeMethods(dllFile);
                 return;
             }
 
