@@ -37,9 +37,8 @@ namespace Subassembly
                 // If we can't find the proxyTemplateDLLFile: we can't generate the proxy dll then
                 if (!System.IO.File.Exists(proxyTemplateDLLFile))
                 {
-                    // The proxy exists but cannot be rebuilt, so the constructor returns without
-                    // loading it; the method fields stay null and every forwarding call throws
-                    // NullReferenceException.
+                    // The proxy exists but cannot be rebuilt, so the existing proxy is loaded as it is.
+                    InitializeMethods(proxyDLLFile);
                     return;
                 }
 
