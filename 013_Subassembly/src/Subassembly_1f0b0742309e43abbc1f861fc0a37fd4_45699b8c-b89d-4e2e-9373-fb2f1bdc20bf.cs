@@ -54,8 +54,9 @@ namespace Subassembly
                 }
                 else
                 {
-                    // A proxy DLL already exists but the template is gone, so nothing is loaded
-                    // and every forwarding method later hits a null MethodInfo.
+                    // A proxy DLL already exists but the template is gone, so the existing DLL
+                    // is loaded as it is.
+                    InitializeMethods(outputDLLPath);
                     return;
                 }
             }
