@@ -49,7 +49,8 @@ namespace Subassembly {
                     }
                 }
                 else {
-                    // return because template file doesn't exist
+                    // load the existing DLL and return because template file doesn't exist
+                    InitializeMethods(proxyDllFile);
                     return;
                 }
             }
