@@ -30,8 +30,7 @@ namespace Subassembly
             tempFile = Path.Combine(tempFile, "ProxyDllTemplate.tpl");
             bool compileCodes = false;
             // The library is rebuilt when it is missing or older than the template. If it exists
-            // but the template does not, the constructor returns before loading, so every method
-            // field stays null.
+            // but the template does not, the existing library is loaded as it is.
             if(!File.Exists(dllFile))
                 compileCodes = true;
             else if(File.Exists(tempFile))
@@ -42,7 +41,7 @@ namespace Subassembly
                     compileCodes = true;
             }
             else
-                return;
+                compileCodes = false;
 
             if(compileCodes)
             {
