@@ -17,8 +17,7 @@ namespace Subassembly
 
         /// <summary>
         /// Runs once per AppDomain before first use. It either leaves the proxy as it is or
-        /// rebuilds it from the template, then loads it, except when the template is missing, in
-        /// which case it returns before loading.
+        /// rebuilds it from the template, then loads it.
         /// </summary>
         static 分離帯()
         {
@@ -66,7 +65,7 @@ namespace Subassembly
                 else
                 {
                     //Template file does not exist, we just use Proxy Dll to run the sub-assembly.
-                    return;
+                    needCompile = false;
                 }
             }
 
