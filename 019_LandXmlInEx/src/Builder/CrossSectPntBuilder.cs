@@ -111,8 +111,8 @@ namespace LandXmlInEx.Builder
                     {
                         cgPoint=vop.Position.Polar(e.Param1, vop.RightAngle);
                         var profileZ = 0d;
-                        // With height type fhOffset the elevation is relative to the profile; past
-                        // the profile end its last elevation is used.
+                        // With height type fhOffset the elevation is relative to the profile; outside
+                        // the profile the elevation of its nearer end is used.
                         if(heightType!=null && getValue(heightType)== "fhOffset" && !profileId.IsNull)
                         {
                             using(Profile profile =provider.Transaction.GetObject(profileId,OpenMode.ForRead) as Profile)
@@ -120,6 +120,10 @@ namespace LandXmlInEx.Builder
                                 if(profile.EndingStation<=sta)
                                 {
                                     profileZ = profile.ElevationAt(profile.EndingStation);
+                                }
+                                else if(sta<profile.StartingStation)
+                                {
+                                    profileZ = profile.ElevationAt(profile.StartingStation);
                                 }
                                 else
                                 {
@@ -139,7 +143,7 @@ namespace LandXmlInEx.Builder
                         {
                             SingletonBase<Stack>.Instance.RightPnt.Add(p.Convert2d(new Plane()));
                         }
-                        elevation = e.Param2;
+                        elevation = e.Param2 + profileZ;
 
                     }
                     else
