@@ -39,7 +39,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
 
       // 幾何線形の情報から、始点からの距離を取得、時計回りかどうか取得
       var geomAlign = ((ali.First() as XElement ?? throw new InvalidOperationException()).XPathEvaluate(".//prefix:CoordGeom", namespaceManager) as IEnumerable<object>)?.FirstOrDefault();
-      double dist = 0.0;
+      double dist = AlignmentBegin;
       if (geomAlign != null)
          foreach (var element in ((XElement)geomAlign).Elements())
          {
@@ -244,11 +244,11 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
                // RerverseCrownの場合
                if (element1.Attribute("name")?.Value == "ReverseCrown")
                {
-                  SuperElevationItem superelev = new SuperElevationItem();
-                  superelev.Grp = count.ToString();
-                  superelev.Desc = "Reverse Crown";
                   foreach (var item in (element1.XPathEvaluate("./prefix:Property[@label='sta']", namespaceManager) as IEnumerable<object>)!.ToList())
                   {
+                     SuperElevationItem superelev = new SuperElevationItem();
+                     superelev.Grp = count.ToString();
+                     superelev.Desc = "Reverse Crown";
                      double sta = Convert.ToDouble((item as XElement)!.Attribute("value")?.Value);
                      superelev.Station = convertToStaString(sta);
                      if (IsCcw(sta))
@@ -268,11 +268,11 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
                // FlatStaの場合
                if (element1.Attribute("name")?.Value == "FlatSta")
                {
-                  SuperElevationItem superelev = new SuperElevationItem();
-                  superelev.Grp = count.ToString();
-                  superelev.Desc = "Reverse Crown";
                   foreach (var item in (element1.XPathEvaluate("./prefix:Property[@label='sta']", namespaceManager) as IEnumerable<object>)!.ToList())
                   {
+                     SuperElevationItem superelev = new SuperElevationItem();
+                     superelev.Grp = count.ToString();
+                     superelev.Desc = "Reverse Crown";
                      double sta = Convert.ToDouble((item as XElement)!.Attribute("value")?.Value);
                      superelev.Station = convertToStaString(sta);
                      superelev.LeftOutsideSlode = 0.0;
@@ -361,8 +361,8 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
          }
          else
          {
-            EndAlignSelev.LeftOutsideSlode = NormalCrown;
-            EndAlignSelev.RightOutsideSlode = NormalCrown;
+            EndAlignSelev.LeftOutsideSlode = -NormalCrown;
+            EndAlignSelev.RightOutsideSlode = -NormalCrown;
          }
          superelevationList.Add(EndAlignSelev);
 
@@ -405,7 +405,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
       List<double> oldStaList = new List<double>();
       List<double> newStaList = new List<double>();
 
-      double newSta = 0.0;  // 既存始点の累積延長の計算用
+      double newSta = AlignmentBegin;  // 既存始点の累積延長の計算用
       bool beforeCurve = false;   // 前のエレメントが円弧だったかどうか判別用
 
 
@@ -454,7 +454,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
             double staStart = double.Parse(element2[0]);
             double[] elementHori = { double.Parse(element2[1]), double.Parse(element2[2]) };
 
-            if (Math.Round(newStaList[0],3) < Math.Round(staStart,3))
+            while (newStaList.Count > 0 && Math.Round(newStaList[0],3) < Math.Round(staStart,3))
             {
                if (Math.Round(sta,3) != Math.Round(newStaList[0],3))
                {
@@ -526,8 +526,8 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
          }
          else
          {
-            EndAlignSelev.LeftOutsideSlode = NormalCrown;
-            EndAlignSelev.RightOutsideSlode = NormalCrown;
+            EndAlignSelev.LeftOutsideSlode = -NormalCrown;
+            EndAlignSelev.RightOutsideSlode = -NormalCrown;
          }
          superelevationList.Add(EndAlignSelev);
 
