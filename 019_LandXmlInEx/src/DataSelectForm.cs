@@ -50,7 +50,7 @@ namespace LandXmlInEx
 		private void btnSelect_Click(object sender, EventArgs e)
 		{
 			// SelectedItem holds the KeyValuePair<String,String> bound in Form1_Load.
-			String item = ((System.Collections.Generic.KeyValuePair<String, String>)(this.cbAlignment.SelectedItem)).Key;
+			String item = this.cbAlignment.SelectedItem == null ? string.Empty : ((System.Collections.Generic.KeyValuePair<String, String>)(this.cbAlignment.SelectedItem)).Key;
 			setLineName(item);
 			this.Close();
 		}
