@@ -48,8 +48,8 @@ namespace LandXmlInEx
 
 
         
-                // Sites and COGO points come from model space; point groups come from the Civil
-                // document's collection.
+                // COGO points come from model space; sites and point groups come from the Civil
+                // document's collections.
                 foreach (ObjectId id in btr)
                 {
                     using (Autodesk.AutoCAD.DatabaseServices.DBObject dbObj = tr.GetObject(id, OpenMode.ForRead))
@@ -61,6 +61,16 @@ namespace LandXmlInEx
                         if (dbObj is CogoPoint)
                         {
                             _cgpointNames.Add((dbObj as CogoPoint).PointName);
+                        }
+                    }
+                }
+                foreach (ObjectId id in CivilApplication.ActiveDocument.GetSiteIds())
+                {
+                    using (Autodesk.AutoCAD.DatabaseServices.DBObject dbObj = tr.GetObject(id, OpenMode.ForRead))
+                    {
+                        if (dbObj is Site)
+                        {
+                            _siteNames.Add((dbObj as Site).Name);
                         }
                     }
                 }
