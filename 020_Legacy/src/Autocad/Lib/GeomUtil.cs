@@ -69,9 +69,9 @@ namespace Legacy.Autocad.Lib
             double dX = aTo.X - aFrom.X;
             double dY = aTo.Y - aFrom.Y;
 
-            // The offsets are compared as angles: cos and sin of dX and dY must match those of 0
-            // within tolerance, so zero offsets return 0.
-            if (IsEqualAngle(dX, 0) && IsEqualAngle(dY, 0))
+            // The offsets are compared as non-periodic angles: cos and sin of dX and dY must match
+            // those of 0 within tolerance, so zero offsets return 0.
+            if (IsEqualAngle(dX, 0, false, Tolerance.Global) && IsEqualAngle(dY, 0, false, Tolerance.Global))
             {
                 return 0;
             }

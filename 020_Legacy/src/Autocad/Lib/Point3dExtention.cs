@@ -15,7 +15,7 @@ namespace Legacy.Autocad.Lib
             var dY = other.Y - p.Y;
 
             // Coincident points in XY return 0 rather than an undefined direction.
-            if (GeomUtil.IsEqualAngle(dX, 0) && GeomUtil.IsEqualAngle(dY, 0))
+            if (GeomUtil.IsEqualAngle(dX, 0, false, Tolerance.Global) && GeomUtil.IsEqualAngle(dY, 0, false, Tolerance.Global))
             {
                 return 0;
             }
