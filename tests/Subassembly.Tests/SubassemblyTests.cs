@@ -105,5 +105,26 @@ namespace Subassembly.Tests
             AssertReached(Run(dll, cls), cls, id, version);
             Assert.True(File.Exists(Path.Combine(SaDir, id + "_Proxy.dll")));
         }
+
+        [Theory]
+        [InlineData("Subassembly.dll", "軌道敷", "8a8636dc78b74e48aca08228e0cb6836", "13.5.131.0")]
+        [InlineData("c6dd908e4e234c6caa2a94f4df123fef.dll", "その他", "c6dd908e4e234c6caa2a94f4df123fef", "13.4.1358.0")]
+        [InlineData("64553106cb39446fa16282acff22b318.dll", "側帯", "64553106cb39446fa16282acff22b318", "13.5.131.0")]
+        [InlineData("8ba843515e1242feab32fe5ba843d106.dll", "その他_点指定", "8ba843515e1242feab32fe5ba843d106", "13.5.131.0")]
+        [InlineData("8a74df34d8ab4868b0e5f80b6cd4440c.dll", "車道", "8a74df34d8ab4868b0e5f80b6cd4440c", "13.5.131.0")]
+        [InlineData("Subassembly_1f0b0742309e43abbc1f861fc0a37fd4_45699b8c-b89d-4e2e-9373-fb2f1bdc20bf.dll", "幅員中心", "1f0b0742309e43abbc1f861fc0a37fd4", "13.5.131.0")]
+        [InlineData("0dd408aea5da49f9895a6be50ada209b.dll", "路肩", "0dd408aea5da49f9895a6be50ada209b", "13.5.131.0")]
+        [InlineData("fce10fd799e14c1abb248ae9c2d21bdf.dll", "堤防天端", "fce10fd799e14c1abb248ae9c2d21bdf", "13.5.131.0")]
+        [InlineData("5adacf744492478f91284d3d08171ad8_SubassemblyDLL.dll", "分離帯", "5adacf744492478f91284d3d08171ad8", "13.5.131.0")]
+        [InlineData("fb97ea71fb034a34a53a4d5cff8842a9.dll", "擁壁", "fb97ea71fb034a34a53a4d5cff8842a9", "13.5.131.0")]
+        public void ExistingProxyWithoutTheTemplateIsLoadedAsItIs(string dll, string cls, string id, string version)
+        {
+            var proxy = Path.Combine(SaDir, id + "_Proxy.dll");
+            Run(dll, cls);
+            File.Delete(Template);
+            var built = File.GetLastWriteTime(proxy);
+            AssertReached(Run(dll, cls), cls, id, version);
+            Assert.Equal(built, File.GetLastWriteTime(proxy));
+        }
     }
 }
