@@ -86,6 +86,31 @@ namespace AeccCustomDraw.Tests
         }
 
         [Fact]
+        public void ViewBetweenTwoCurvesShowsTheGradeLeavingTheCurveBeforeIt()
+        {
+            var db = Open();
+            foreach (var (v, i, l) in new[] { ("D3", "i=1.000 %", "L=90.000m"), ("D4", "I=1.000 %", "L=90.000M") })  // MLIT, HRDB
+            {
+                View(db, v).StationStart = 310;                                          // past the curves at 150 and 300
+                View(db, v).StationEnd = 390;
+                var ps = Draw(View(db, v));
+                Assert.Contains(ps, p => p.Text == i);                                   // grade out of 300, not of 150 (-2 %)
+                Assert.Contains(ps, p => p.Text == l);                                   // from the PVI at 300 to the view end
+            }
+        }
+
+        [Fact]
+        public void CorrectionBandLabelsACurveRunningThroughTheWholeView()
+        {
+            var db = Open();
+            View(db, "D1").StationStart = 120;                                           // inside the parabola 110–190
+            View(db, "D1").StationEnd = 160;
+            var ps = Draw(View(db, "D1"));
+            Assert.Contains(ps, p => p.Text == "0.400" && Math.Abs(p.Points[0].X - 30) < 1e-3 && p.Points[0].Y > -715); // 補正値 at the PVI 150
+            Assert.True(HasLine(ps, 0, -715, 40, -715));                                 // band frame across the view
+        }
+
+        [Fact]
         public void ExplodeAfterARegenAddsOneTriangle()
         {
             var db = Open();
