@@ -45,6 +45,7 @@ namespace AeccCustomDraw
             // narrowed to the profile's own extent, so X offsets stay relative to the view's left
             // edge.
             num5 = num3;
+            double numEnd = num4;
             // In the 2009 mode the X origin is taken from where the view itself places the start
             // station. The Y and Z values still come from Apa.
             if (Is2009)
@@ -126,6 +127,8 @@ namespace AeccCustomDraw
                     color = lineExtensionDisplayStyle2d.Color;
                     IAeccProfilePVIs pVIs = aeccProfile2.PVIs;
                     int count4 = pVIs.Count;
+                    num3 = num5;
+                    num4 = numEnd;
                     startingStation = aeccProfile2.StartingStation;
                     endingStation = aeccProfile2.EndingStation;
                     // num10 counts the curves that are processed; nothing in this method reads it.
@@ -189,9 +192,9 @@ namespace AeccCustomDraw
                             num17 = aeccProfilePVICurveParabolic.EndElevation;
                             num18 = aeccProfilePVICurveParabolic.Radius;
                         }
-                        // The range only narrows here. If several finished-ground profiles are
-                        // processed, each later one is clipped to the range already reduced by the
-                        // earlier ones.
+                        // The range is narrowed to the current profile's extent here. It is reset
+                        // to the view's range for each profile, so earlier profiles do not narrow
+                        // it.
                         if (num3 < startingStation)
                         {
                             num3 = startingStation;
