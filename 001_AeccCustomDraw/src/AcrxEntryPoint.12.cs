@@ -317,6 +317,7 @@ namespace AeccCustomDraw
                                 pTmpLine.ColorIndex = iaxiscolor;
                                 pTmpLine.Layer = strlayer;
                                 wd.Geometry.Draw(pTmpLine);
+                                pTmpLine.Dispose();
                             }
                         }
 
@@ -339,6 +340,7 @@ namespace AeccCustomDraw
                                 pLine1.ColorIndex = iaxiscolor;
                                 pLine1.Layer = strlayer;
                                 wd.Geometry.Draw(pLine1);
+                                pLine1.Dispose();
                             }
 
                             // 레이블 텍스트 (소수점 format)
@@ -459,6 +461,10 @@ namespace AeccCustomDraw
                             wd.Geometry.Draw(l2);
                             wd.Geometry.Draw(l3);
                             wd.Geometry.Draw(l4);
+                            l1.Dispose();
+                            l2.Dispose();
+                            l3.Dispose();
+                            l4.Dispose();
                         }
 
                         // 배너 상/하단 텍스트 (drawbanner1 / drawbanner2)
@@ -496,6 +502,7 @@ namespace AeccCustomDraw
                                 pTmpLine.ColorIndex = iaxiscolor;
                                 pTmpLine.Layer = strlayer;
                                 wd.Geometry.Draw(pTmpLine);
+                                pTmpLine.Dispose();
                             }
                         }
 
@@ -518,6 +525,7 @@ namespace AeccCustomDraw
                                 pLine1.ColorIndex = iaxiscolor;
                                 pLine1.Layer = strlayer;
                                 wd.Geometry.Draw(pLine1);
+                                pLine1.Dispose();
                             }
 
                             // 레이블
@@ -619,6 +627,10 @@ namespace AeccCustomDraw
                             wd.Geometry.Draw(l2);
                             wd.Geometry.Draw(l3);
                             wd.Geometry.Draw(l4);
+                            l1.Dispose();
+                            l2.Dispose();
+                            l3.Dispose();
+                            l4.Dispose();
                         }
 
                         // HRDB 배너

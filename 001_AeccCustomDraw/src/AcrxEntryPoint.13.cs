@@ -351,6 +351,7 @@ namespace AeccCustomDraw
                         l1.ColorIndex = cr;
                         l1.Layer = layer;
                         wd.Geometry.Draw(l1);
+                        l1.Dispose();
                     }
                     if (endSta >= num && endSta <= num2)
                     {
@@ -360,6 +361,7 @@ namespace AeccCustomDraw
                         l1.ColorIndex = cr;
                         l1.Layer = layer;
                         wd.Geometry.Draw(l1);
+                        l1.Dispose();
                     }
                 }
                     

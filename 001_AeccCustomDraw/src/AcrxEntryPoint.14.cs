@@ -302,6 +302,7 @@ namespace AeccCustomDraw
                                     aLine.ColorIndex = StartSta;
                                     aLine.Layer = LineExtensionLineLayer;
                                     wd.Geometry.Draw(aLine);
+                                    aLine.Dispose();
 
                                     aText = new CMText();
                                     aText.Color = (ushort)StartSta;
@@ -324,6 +325,7 @@ namespace AeccCustomDraw
                                     aLine.ColorIndex = StartSta;
                                     aLine.Layer = LineExtensionLineLayer;
                                     wd.Geometry.Draw(aLine);
+                                    aLine.Dispose();
 
                                     aText = new CMText();
                                     aText.Color = (ushort)StartSta;
@@ -361,6 +363,7 @@ namespace AeccCustomDraw
                                     aLine.ColorIndex = StartSta;
                                     aLine.Layer = LineExtensionLineLayer;
                                     wd.Geometry.Draw(aLine);
+                                    aLine.Dispose();
 
                                     aText = new CMText();
                                     aText.Color = (ushort)StartSta;
@@ -397,6 +400,7 @@ namespace AeccCustomDraw
                                     aLine.ColorIndex = StartSta;
                                     aLine.Layer = LineExtensionLineLayer;
                                     wd.Geometry.Draw(aLine);
+                                    aLine.Dispose();
 
                                     aText = new CMText();
                                     aText.Color = (ushort)StartSta;
@@ -416,6 +420,7 @@ namespace AeccCustomDraw
                                     aLine.ColorIndex = StartSta;
                                     aLine.Layer = LineExtensionLineLayer;
                                     wd.Geometry.Draw(aLine);
+                                    aLine.Dispose();
 
                                     aText = new CMText();
                                     aText.Color = (ushort)StartSta;
@@ -445,6 +450,7 @@ namespace AeccCustomDraw
                                     aLine.ColorIndex = StartSta;
                                     aLine.Layer = LineExtensionLineLayer;
                                     wd.Geometry.Draw(aLine);
+                                    aLine.Dispose();
 
                                     aText = new CMText();
                                     aText.Color = (ushort)StartSta;

@@ -234,6 +234,7 @@ namespace AeccCustomDraw
                             line.ColorIndex = color;
                             line.Layer = text;
                             wd.Geometry.Draw(line);
+                            line.Dispose();
                             // The label is rotated 90 degrees and shows the station after
                             // converting it back to the ahead basis through the station equations,
                             // formatted by sokudenview.
@@ -262,6 +263,7 @@ namespace AeccCustomDraw
                             line.ColorIndex = color;
                             line.Layer = text;
                             wd.Geometry.Draw(line);
+                            line.Dispose();
                             CMText cMText = new CMText
                             {
                                 Color = (ushort)color,
@@ -284,6 +286,7 @@ namespace AeccCustomDraw
                             line.ColorIndex = color;
                             line.Layer = text;
                             wd.Geometry.Draw(line);
+                            line.Dispose();
                             CMText cMText = new CMText
                             {
                                 Color = (ushort)color,
@@ -471,6 +474,10 @@ namespace AeccCustomDraw
                 wd.Geometry.Draw(line2);
                 wd.Geometry.Draw(line3);
                 wd.Geometry.Draw(line4);
+                line.Dispose();
+                line2.Dispose();
+                line3.Dispose();
+                line4.Dispose();
             }
             Point3d pt = default(Point3d);
             Point3d pt2 = default(Point3d);
@@ -498,6 +505,10 @@ namespace AeccCustomDraw
                 wd.Geometry.Draw(line6);
                 wd.Geometry.Draw(line7);
                 wd.Geometry.Draw(line8);
+                line5.Dispose();
+                line6.Dispose();
+                line7.Dispose();
+                line8.Dispose();
             }
             if ((DrawItem & 4) != 0)
             {
@@ -513,6 +524,7 @@ namespace AeccCustomDraw
                 mText.TextHeight = processunits(d2);
                 mText.Attachment = AttachmentPoint.MiddleCenter;
                 wd.Geometry.Draw(mText);
+                mText.Dispose();
             }
             return tbcenter;
         }

@@ -49,6 +49,7 @@ namespace AeccCustomDraw
                 l.ColorIndex = axiscolor;
                 l.Layer = axislayer;
                 wd.Geometry.Draw(l);
+                l.Dispose();
             }
 
             string format = "{{\\fStandard;{0}}}";
@@ -63,6 +64,7 @@ namespace AeccCustomDraw
             text1.Layer = axislayer;
             text1.ColorIndex = (ushort)axiscolor;
             wd.Geometry.Draw(text1);
+            text1.Dispose();
 
             MText text2 = new MText();
             text2.Location = new Point3d(p1.X + txtheight * 0.1, (p1.Y + p2.Y) / 2, p1.Z);
@@ -73,6 +75,7 @@ namespace AeccCustomDraw
             text2.Layer = axislayer;
             text2.ColorIndex = (ushort)axiscolor;
             wd.Geometry.Draw(text2);
+            text2.Dispose();
 
             if (flag == 1)
             {
@@ -85,6 +88,7 @@ namespace AeccCustomDraw
                 text3.Layer = axislayer;
                 text3.ColorIndex = (ushort)axiscolor;
                 wd.Geometry.Draw(text3);
+                text3.Dispose();
             }
         }
     }

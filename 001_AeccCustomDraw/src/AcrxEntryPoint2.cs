@@ -237,6 +237,7 @@ namespace AeccCustomDraw
                             myline.Layer = centerName;
                             myline.ColorIndex = (int)(UInt16)color;
                             wd.Geometry.Draw(myline);
+                            myline.Dispose();
 
                         }
 
@@ -305,6 +306,7 @@ namespace AeccCustomDraw
                                     myline.ColorIndex = (int)(UInt16)color;
                                     myline.Layer = centerName;
                                     wd.Geometry.Draw(myline);
+                                    myline.Dispose();
                                 }
                             }
                             else
@@ -344,6 +346,7 @@ namespace AeccCustomDraw
                                 myline.ColorIndex = (int)(UInt16)color;
                                 myline.Layer = centerName;
                                 wd.Geometry.Draw(myline);
+                                myline.Dispose();
                             }
                             CMText textline = new CMText();
                             textline.LayerName = centerName;
@@ -442,6 +445,7 @@ namespace AeccCustomDraw
                                 myline.ColorIndex = (int)(UInt16)color;
                                 myline.Layer = centerName;
                                 wd.Geometry.Draw(myline);
+                                myline.Dispose();
                             }
                             CMText textline = new CMText();
                             textline.LayerName = centerName;
@@ -499,6 +503,7 @@ namespace AeccCustomDraw
                             myline.Layer = centerName;
                             myline.ColorIndex = (int)(UInt16)color;
                             wd.Geometry.Draw(myline);
+                            myline.Dispose();
 
                             CMText textline = new CMText();
                             textline.LayerName = centerName;
@@ -787,6 +792,7 @@ namespace AeccCustomDraw
                             myline.ColorIndex = (int)(UInt16)color;
                             myline.Layer = centerName;
                             wd.Geometry.Draw(myline);
+                            myline.Dispose();
 
                             CMText textline1 = new CMText();
                             textline1.LayerName = centerName;
@@ -950,6 +956,7 @@ namespace AeccCustomDraw
                                 myline.Layer = centerName;
                                 myline.ColorIndex = (int)(UInt16)color;
                                 wd.Geometry.Draw(myline);
+                                myline.Dispose();
 
                                 //画文字
                                 double spilen1 = 0;
@@ -1112,6 +1119,7 @@ namespace AeccCustomDraw
                                 myline.Layer = centerName;
                                 myline.ColorIndex = color;
                                 wd.Geometry.Draw(myline);
+                                myline.Dispose();
 
                                 CMText textline = new CMText();
                                 textline.Color = (UInt16)color;
@@ -1229,6 +1237,7 @@ namespace AeccCustomDraw
                                 myline.Layer = centerName;
                                 myline.ColorIndex = color;
                                 wd.Geometry.Draw(myline);
+                                myline.Dispose();
 
                                 double spilen2 = 0;
                                 spilen2 = varSpiralOut.Length;
