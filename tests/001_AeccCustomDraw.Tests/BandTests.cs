@@ -97,6 +97,27 @@ namespace AeccCustomDraw.Tests
         }
 
         [Fact]
+        public void BannerIsDrawnWhenTheFirstAlignmentHasNoViewAndTheDrawingNoSite()
+        {
+            var db = Open();
+            db.AddObject(new Alignment { Name = "側道", Layer = "0" }, db.CurrentSpaceId, 0x90);   // first siteless alignment, no profile view
+            Assert.Contains(Draw(View(db, "D0")), p => p.Text == "{\\fStandard;DL=45.0}");
+        }
+
+        [Fact]
+        public void BannerLinesOfEachFinishedGroundProfileUseTheWholeView()
+        {
+            var db = Open();
+            var fg = (Profile)db.GetObjectId(false, new Handle(0xB1), 0).GetObject(OpenMode.ForRead);
+            db.AddObject(new Profile { Name = "FG2", AlignmentId = fg.AlignmentId, ProfileType = ProfileType.FG, StyleId = fg.StyleId,   // a first FG profile 0–200
+                PVIList = { new ProfilePVI { Station = 0, Elevation = 50.5 }, new ProfilePVI { Station = 100, Elevation = 52.5, Curve = VerticalCurveType.Parabola, CurveLength = 40 },
+                            new ProfilePVI { Station = 200, Elevation = 50.5 } } }, db.CurrentSpaceId, 0xAF);
+            foreach (var (view, y0) in new[] { ("D0", -300.0), ("D3", -1500.0), ("D4", -1900.0) })   // JH, MLIT, HRDB banners
+                Assert.Contains(Draw(View(db, view)), p => p.Kind == "line" && Math.Abs(p.Points[0].X - 270.007) < 1e-3
+                    && Math.Abs(p.Points[1].X - 270.007) < 1e-3 && Math.Max(p.Points[0].Y, p.Points[1].Y) > y0 + 1);   // FG's circle BVC, past 200
+        }
+
+        [Fact]
         public void ViewFromTheSideGetsOnlyTheProfileViewItself()
         {
             var db = Open();
