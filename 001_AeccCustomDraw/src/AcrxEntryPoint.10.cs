@@ -212,10 +212,9 @@ namespace AeccCustomDraw
                         double ded12 = arcPVI.Station;
                         double ded11 = arcPVI.Elevation;
                         // Curves starting inside the view are drawn from their start to their end,
-                        // or to the view end if the end lies past it. Curves that only end inside
-                        // the view fall to the next branch and are drawn from the view start. A
-                        // curve that spans the whole view on both sides matches neither branch and
-                        // draws nothing.
+                        // or to the view end if the end lies past it. Curves that start before the
+                        // view fall to the next branch and are drawn from the view start to their
+                        // end, or to the view end.
                         if (dStation1 >= stf && dStation1 < enf)
                         {
                             //line
@@ -332,11 +331,12 @@ namespace AeccCustomDraw
                                 }
                             }
                         }
-                        else if (dStation2 > stf && dStation2 <= enf)
+                        else if (dStation2 > stf && dStation1 < enf)
                         {
+                            double dSt2w = Math.Min(dStation2, enf);
                             //line
                             ptCorner = new Point3d(stf - BasoxS + vptCorner.X, vptCorner.Y, 0);
-                            cnt = new Point3d(dStation2 - BasoxS + vptCorner.X, vptCorner.Y, 0);
+                            cnt = new Point3d(dSt2w - BasoxS + vptCorner.X, vptCorner.Y, 0);
                             Line lin = new Line(ptCorner, cnt);
                             lin.ColorIndex = sh;
                             ptCorner = new Point3d(ptCorner.X, halfBh + vptCorner.Y, 0);
@@ -355,7 +355,7 @@ namespace AeccCustomDraw
                             {
                                 // Ticks start at the clamped view start, because the part of the
                                 // curve before it is not drawn.
-                                if (ls2[i1].oldval >= stf && ls2[i1].oldval <= dStation2)
+                                if (ls2[i1].oldval >= stf && ls2[i1].oldval <= dSt2w)
                                 {
                                     ptCorner = new Point3d(ls2[i1].oldval - BasoxS + vptCorner.X, vptCorner.Y, 0);
 

@@ -457,8 +457,7 @@ namespace AeccCustomDraw
                 // Case 1: the curve starts inside the view. It is drawn from its start to its end,
                 // or to the view end if it runs past. Stations map to X one-to-one: with staSt1 =
                 // 120, backunits = 100 and origin X = 50, the start line sits at X = 70. A curve
-                // that starts before the view and ends after it matches neither branch and is not
-                // drawn.
+                // that starts before the view is drawn by the next branch from the view start.
                 if (staSt1 >= staStart && staSt1 < staEnd)
                 {
                     /*始点位置*/
@@ -564,8 +563,9 @@ namespace AeccCustomDraw
 
                     #endregion
                 }
-                else if (staEd1 > staStart && staEd1 <= staEnd)
+                else if (staEd1 > staStart && staSt1 < staEnd)
                 {
+                    double staEd1w = Math.Min(staEd1, staEnd);
                     pPoint20 = new Point3d((staStart - backunits) + pOrigin.X, bandheight + pOrigin.Y, 0);
                     pPoint1 = new Point3d(pPoint20.X, pOrigin.Y, 0);
 
@@ -575,7 +575,7 @@ namespace AeccCustomDraw
                     /* 上端線座標 */
 
                     pPoint20 = new Point3d(pPoint20.X, bandheight + pOrigin.Y, 0);
-                    pP2 = new Point3d((staEd1 - backunits) + pOrigin.X, bandheight + pOrigin.Y, 0);
+                    pP2 = new Point3d((staEd1w - backunits) + pOrigin.X, bandheight + pOrigin.Y, 0);
 
                     Line Cline2 = new Line(pPoint20, pP2);
                     Cline2.ColorIndex = colder;

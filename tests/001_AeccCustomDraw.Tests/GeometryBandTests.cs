@@ -100,7 +100,7 @@ namespace AeccCustomDraw.Tests
         }
 
         [Fact]
-        public void CorrectionBandLabelsACurveRunningThroughTheWholeView()
+        public void HrdbBandsLabelACurveRunningThroughTheWholeView()
         {
             var db = Open();
             View(db, "D1").StationStart = 120;                                           // inside the parabola 110–190
@@ -108,6 +108,8 @@ namespace AeccCustomDraw.Tests
             var ps = Draw(View(db, "D1"));
             Assert.Contains(ps, p => p.Text == "0.400" && Math.Abs(p.Points[0].X - 30) < 1e-3 && p.Points[0].Y > -715); // 補正値 at the PVI 150
             Assert.True(HasLine(ps, 0, -715, 40, -715));                                 // band frame across the view
+            Assert.Contains(ps, p => p.Text == "53.500" && Math.Abs(p.Points[0].X - 30) < 1e-3);  // 仮施工基面高 at the PVI
+            Assert.Contains(ps, p => p.Text == "VCL=80.000M");                           // 補正区分
         }
 
         [Fact]
