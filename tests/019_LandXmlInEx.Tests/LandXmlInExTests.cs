@@ -121,6 +121,20 @@ namespace LandXmlInEx.Tests
         }
 
         [Fact]
+        public void OkWithNoAlignmentSelectedInTheSelectionFormImportsNothing()
+        {
+            var doc = XDocument.Load(Sample);
+            var a1 = doc.Descendants().Single(e => e.Name.LocalName == "Alignment");
+            var a2 = new XElement(a1);
+            a2.SetAttributeValue("name", "A2");
+            a1.AddAfterSelf(a2);
+            var (db, output) = Run("AeccLandXMLInEx", "@file " + Copy(doc), "@select cbAlignment=-1", "@click btnSelect");
+
+            Assert.Empty(All<Alignment>(db));
+            Assert.DoesNotContain("Exception", output);
+        }
+
+        [Fact]
         public void SectionViewsAreMadeAtThePointAndGetTheSolidsOfTheirStation()
         {
             var (db, output) = Run("AeccLandXMLInEx", "@file " + Copy(XDocument.Load(Sample)),
@@ -142,6 +156,60 @@ namespace LandXmlInEx.Tests
                 Assert.Subset(v.ProjectedObjectIds.ToHashSet(), own.ToHashSet());
             }
             Assert.Contains("Command: PROJECTOBJECTSTOMULTISECT", output);
+        }
+
+        [Fact]
+        public void DesignPointsAboveTheProfileGetItsHeightAlsoBeforeItsStart()
+        {
+            var doc = XDocument.Load(Sample);
+            XNamespace ns = doc.Root.Name.Namespace;
+            doc.Descendants(ns + "PVI").First().Value = "30 50.60";
+            var left = doc.Descendants(ns + "DesignCrossSectSurf").First();
+            left.AddFirst(new XElement(ns + "Feature", new XElement(ns + "Property", new XAttribute("label", "heightType"), new XAttribute("value", "fhOffset"))));
+            left.Elements(ns + "CrossSectPnt").First().Value = "-3.5 -0.07";
+            var (db, _) = Run("AeccLandXMLInEx", "@file " + Copy(doc));
+
+            // Station 20 lies before the FG profile's start (30, elevation 50.60): the point stands on that height, like the polyline's vertex.
+            var l1 = All<CogoPoint>(db).Single(p => p.PointName == "CS_20.000000_Carriageway_車道_L1");
+            Assert.Equal(50.53, l1.Elevation, 6);
+            Assert.Contains(All<Polyline3d>(db), p => p.Layer == "CS_Carriageway_車道" && Math.Abs(p.StartPoint.Z - 50.53) < 1e-6);
+        }
+
+        [Fact]
+        public void SlopeListOfAnAlignmentStartingAt1000IsInterpolatedAtEachElementEnd()
+        {
+            var doc = XDocument.Load(Sample);
+            XNamespace ns = doc.Root.Name.Namespace;
+            var al = doc.Descendants(ns + "Alignment").Single();
+            al.SetAttributeValue("staStart", "1000");
+            doc.Descendants(ns + "Superelevation").Single().Remove();
+            var config = al.Elements(ns + "Feature").Single(f => (string)f.Attribute("name") == "SuperelevationConfig");
+            config.Elements().Single(p => (string)p.Attribute("label") == "useSlopeList").SetAttributeValue("value", "true");
+            config.AddAfterSelf(new XElement(ns + "Feature", new XAttribute("name", "SlopeList"),
+                new[] { "1000 -2 2", "1100 8 -8", "1120 -2 2" }.Select(v => new XElement(ns + "Property", new XAttribute("label", "slope"), new XAttribute("value", v)))));
+            var (db, _) = Run("AeccLandXMLInEx", "@file " + Copy(doc));
+
+            // The curve runs from 1050 to 1090; both its ends lie between the slope stations 1000 and 1100.
+            var stations = Assert.Single(All<Alignment>(db)).SuperelevationCurves.SelectMany(c => c.CriticalStations).OrderBy(s => s.Station).ToList();
+            Assert.Equal(new double[] { 1000, 1000, 1050, 1050, 1090, 1090, 1100, 1120, 1120 }, stations.Select(s => s.Station));
+            Assert.Equal(0.07, stations[4].GetSlope(SuperelevationCrossSegmentType.LeftOutLaneCrossSlope), 9);
+        }
+
+        [Fact]
+        public void AlignmentEndingInARightHandCurveEndsOnNormalCrown()
+        {
+            var doc = XDocument.Load(Sample);
+            XNamespace ns = doc.Root.Name.Namespace;
+            var al = doc.Descendants(ns + "Alignment").Single();
+            al.SetAttributeValue("length", "130");
+            al.Element(ns + "CoordGeom").Add(new XElement(ns + "Curve", new XAttribute("rot", "cw"), new XAttribute("length", "10"), new XAttribute("radius", "100"),
+                new XElement(ns + "Start", "2019.576450869 1116.573664051"), new XElement(ns + "Center", "1927.470393 1155.515516"), new XElement(ns + "End", "2022.997 1126.005")));
+            var (db, _) = Run("AeccLandXMLInEx", "@file " + Copy(doc));
+
+            var end = Assert.Single(All<Alignment>(db)).SuperelevationCurves.Single(c => c.Name == "").CriticalStations.Last();
+            Assert.Equal(130, end.Station, 6);
+            Assert.Equal(-0.02, end.GetSlope(SuperelevationCrossSegmentType.LeftOutLaneCrossSlope), 9);
+            Assert.Equal(-0.02, end.GetSlope(SuperelevationCrossSegmentType.RightOutLaneCrossSlope), 9);
         }
 
         [Fact]
