@@ -90,8 +90,8 @@ namespace AeccCustomDraw.Logic
 
         private void CreateDrawTypeIs0(WorldDraw wd, Vector3d vNormal)
         {
-            Circle circle = new Circle(Position, vNormal, Radius);
-            MText mtext = new MText();
+            using Circle circle = new Circle(Position, vNormal, Radius);
+            using MText mtext = new MText();
             if (!string.IsNullOrEmpty(LayerName))
             {
                 circle.Layer = LayerName;
@@ -112,7 +112,7 @@ namespace AeccCustomDraw.Logic
 
         private void CreateDrawTypeIs1(WorldDraw wd, Vector3d vNormal)
         {
-            MText mtext = new MText();
+            using MText mtext = new MText();
             if (!string.IsNullOrEmpty(LayerName))
             {
                 mtext.Layer = LayerName;
@@ -129,13 +129,13 @@ namespace AeccCustomDraw.Logic
             // it. That needs |Length| <= Radius/2; otherwise Acos and Sqrt return NaN. Example:
             // Radius 10, Length 3 gives acos(0.6) ≈ 0.927 rad, so the upper arc spans 0.927 to
             // 2.214 rad.
-            Arc arc = new Arc(Position, Radius / 2.0, Math.Acos(2.0 * Length / Radius), Math.PI - Math.Acos(2.0 * Length / Radius));
-            Arc arc2 = new Arc(Position, Radius / 2.0, Math.PI + Math.Acos(2.0 * Length / Radius), Math.PI * 2.0 - Math.Acos(2.0 * Length / Radius));
+            using Arc arc = new Arc(Position, Radius / 2.0, Math.Acos(2.0 * Length / Radius), Math.PI - Math.Acos(2.0 * Length / Radius));
+            using Arc arc2 = new Arc(Position, Radius / 2.0, Math.PI + Math.Acos(2.0 * Length / Radius), Math.PI * 2.0 - Math.Acos(2.0 * Length / Radius));
             // The half-height is sqrt(R²/4 − L²), so each line ends exactly on an arc end; with R
             // 10 and L 3 the lines run from y+4 to y−4. Z is taken from vNormal.Z (1.0), not from
             // Position.Z.
-            Line line = new Line(new Point3d(Position.X + Length, Position.Y + Math.Sqrt(Radius * Radius / 4.0 - Length * Length), vNormal.Z) , new Point3d(Position.X + Length, Position.Y - Math.Sqrt(Radius * Radius / 4.0 - Length * Length), vNormal.Z));
-            Line line2 = new Line(new Point3d(Position.X - Length, Position.Y + Math.Sqrt(Radius * Radius / 4.0 - Length * Length), vNormal.Z), new Point3d(Position.X - Length, Position.Y - Math.Sqrt(Radius * Radius / 4.0 - Length * Length), vNormal.Z));
+            using Line line = new Line(new Point3d(Position.X + Length, Position.Y + Math.Sqrt(Radius * Radius / 4.0 - Length * Length), vNormal.Z) , new Point3d(Position.X + Length, Position.Y - Math.Sqrt(Radius * Radius / 4.0 - Length * Length), vNormal.Z));
+            using Line line2 = new Line(new Point3d(Position.X - Length, Position.Y + Math.Sqrt(Radius * Radius / 4.0 - Length * Length), vNormal.Z), new Point3d(Position.X - Length, Position.Y - Math.Sqrt(Radius * Radius / 4.0 - Length * Length), vNormal.Z));
             if (!string.IsNullOrEmpty(LayerName))
             {
                 arc.Layer = LayerName;
@@ -223,7 +223,7 @@ namespace AeccCustomDraw.Logic
                 }
                 array[2] = new Line(point3d, new Point3d(num12, num13, z));
 
-                MText mtext = new MText();
+                using MText mtext = new MText();
                 mtext.TextHeight = TextHeight;
                 mtext.Contents = ShowString[0];
                 if (IsLiftUp)
@@ -257,7 +257,7 @@ namespace AeccCustomDraw.Logic
                 mtext.Attachment = AttachmentPoint.BottomCenter;
 
 
-                MText mtext2 = new MText();
+                using MText mtext2 = new MText();
                 mtext2.TextHeight = TextHeight;
                 mtext2.Contents = ShowString[1];
                 if (IsLiftUp)
@@ -368,7 +368,7 @@ namespace AeccCustomDraw.Logic
                 num16 -= num2;
                 // This extra closing line drops num2 at the slope end; it does not fit into the
                 // five-slot array, so it is drawn on its own.
-                Line line = new Line(point3d3, new Point3d(num14, num16, num18));
+                using Line line = new Line(point3d3, new Point3d(num14, num16, num18));
                 if (!string.IsNullOrEmpty(LayerName))
                 {
                     line.Layer = LayerName;
@@ -399,7 +399,7 @@ namespace AeccCustomDraw.Logic
 
                 point3d3 = new Point3d(num14, num16, num18);
                 num16 -= num2;
-                Line line2 = new Line(point3d3, new Point3d(num14, num16, num18));
+                using Line line2 = new Line(point3d3, new Point3d(num14, num16, num18));
                 if (!string.IsNullOrEmpty(LayerName))
                 {
                     line2.Layer = LayerName;
@@ -407,7 +407,7 @@ namespace AeccCustomDraw.Logic
                 line2.ColorIndex = IneColor;
                 wd.Geometry.Draw(line2);
             }
-            MText mtext3 = new MText();
+            using MText mtext3 = new MText();
             mtext3.TextHeight = TextHeight;
             mtext3.Contents = ShowString[0];
             mtext3.Location = new Point3d(num4, num5, num6);
@@ -415,7 +415,7 @@ namespace AeccCustomDraw.Logic
             // along the slope.
             mtext3.Rotation = GetMTextRotation();
             mtext3.Attachment = AttachmentPoint.BottomCenter;
-            MText mtext4 = new MText();
+            using MText mtext4 = new MText();
             mtext4.TextHeight = TextHeight;
             mtext4.Contents = ShowString[1];
             mtext4.Location = new Point3d(num7, num8, num9);

@@ -40,7 +40,7 @@ namespace AeccCustomDraw.Logic
         }
         public void Create(WorldDraw wd)
         {
-            MText mtxt = new MText();
+            using MText mtxt = new MText();
 
 
             double angle = 0.0;
