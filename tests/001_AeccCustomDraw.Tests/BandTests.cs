@@ -72,7 +72,7 @@ namespace AeccCustomDraw.Tests
         {
             var db = Open();
             ((Alignment)View(db, "D0").AlignmentId.GetObject(OpenMode.ForWrite)).StartingStation = -10; // profiles still start at 0
-            Assert.Equal("10.000", Texts(Draw(View(db, "D0")), -300, 0)[0]);    // issue 17: not 0 - 0 (an empty label)
+            Assert.Equal("10.000", Texts(Draw(View(db, "D0")), -300, 0)[0]);    // not 0 - 0 (an empty label)
         }
 
         [Fact]

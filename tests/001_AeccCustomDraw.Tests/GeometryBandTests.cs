@@ -70,7 +70,7 @@ namespace AeccCustomDraw.Tests
                 View(db, v).StationStart = 120;                                          // halfway into the spiral 100–140
                 View(db, v).StationEnd = 240;                                            // and into the spiral 220–260
                 var ps = Draw(View(db, v));
-                Assert.True(HasLine(ps, 0, y - 51.25, 20, y - 57.5));                   // issue 17: centre -45, half of 12.5 below
+                Assert.True(HasLine(ps, 0, y - 51.25, 20, y - 57.5));                   // centre -45, half of 12.5 below
                 Assert.True(HasLine(ps, 100, y - 57.5, 120, y - 51.25));                // from the arc's level back to half of it
             }
         }
@@ -82,7 +82,7 @@ namespace AeccCustomDraw.Tests
             View(db, "D2").StationEnd = 320;                                             // the circle at 300 runs to 330
             var ps = Draw(View(db, "D2"));
             Assert.True(HasLine(ps, 313.5, -1115, 320, -1115));                          // from the PVI circle to the view end
-            Assert.False(HasLine(ps, 192.25, -1115, 320, -1115));                        // issue 17: not again from the parabola's end
+            Assert.False(HasLine(ps, 192.25, -1115, 320, -1115));                        // not again from the parabola's end
         }
 
         [Fact]
