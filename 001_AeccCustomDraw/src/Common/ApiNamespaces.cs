@@ -1,4 +1,4 @@
-// The namespaces AcrxEntryPoint.11.cs imports; no member of theirs is used.
+// The namespaces AcrxEntryPoint.BandDraw.cs imports; no member of theirs is used.
 namespace AeccCustomDraw.DataIo.SettingsIO
 {
     internal static class SettingsIO { }
