@@ -167,9 +167,9 @@ namespace AeccCustomDraw
             double lastSlopeTo = 0.0;
             double firstSlopeTo = 0.0;
 
-            // isReversed counts the elevation markers drawn at curve PVIs within the view. If it
+            // markerCount counts the elevation markers drawn at curve PVIs within the view. If it
             // stays at zero, the single-segment case at the end is drawn instead.
-            int isReversed = 0;
+            int markerCount = 0;
 
             // Only curve PVIs (parabola, arc, asymmetric) are used. Tangent-only PVIs and other
             // curve types are skipped entirely, so they never move start or lastSlopeTo.
@@ -332,7 +332,7 @@ namespace AeccCustomDraw
                     chj.Create(wd);
                     if (ximin >= curStart && ximin <= curEnd)
                     {
-                        isReversed++;
+                        markerCount++;
                     }
 
                     // The next grade segment starts after this marker: half the radius without a
@@ -628,7 +628,7 @@ namespace AeccCustomDraw
                     gEx.ShowString[2] = string.Format(acrxEntryPoint.dbstrForm, _ele);
                     gEx.Create(wd);
 
-                    isReversed++;
+                    markerCount++;
                     double llabelLen = 0;
                     // The value of llabelLen must match how far the marker reaches along the band,
                     // because the next segment starts at iStart.
@@ -654,7 +654,7 @@ namespace AeccCustomDraw
 
             // A closing segment and end marker are drawn only if a marker was drawn at a curve PVI
             // within the view and its space ends before the view end.
-            if (isReversed > 0 && iStart < curEnd)
+            if (markerCount > 0 && iStart < curEnd)
             {
                 CGPObjEx gEx = new CGPObjEx();
                 gEx.LayerName = currlayername;
@@ -744,7 +744,7 @@ namespace AeccCustomDraw
 
             // If no marker was drawn, the view lies inside one grade segment. It is drawn only if
             // a curve PVI exists before the view or after it.
-            if (isReversed == 0)
+            if (markerCount == 0)
             {
                 if (parabolastart > 0 || tpk > 0)//骑在断链线里的，需要画字符串
                 {
