@@ -147,8 +147,8 @@ Partial Public Class frmSetting
             Exit Sub
         End If
         DKanri.CopyFIle(Template, OutFile)
-        Dim Excel As New ClosdXMLExcel
-        If Excel.SdataExportClosdXMLExcel(OutFile, "計算用シート", surGridVolSurf, DKanri.GetActiveAcadDocumentName()) Then
+        Dim Excel As New ClosedXMLExcel
+        If Excel.SdataExportClosedXMLExcel(OutFile, "計算用シート", surGridVolSurf, DKanri.GetActiveAcadDocumentName()) Then
             ShowAlertDialog("出来形合否判定表を出力しました。" & vbCr & OutFile)
         End If
     End Sub

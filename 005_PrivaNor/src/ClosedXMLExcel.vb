@@ -1,8 +1,8 @@
 Imports ClosedXML.Excel
-Public Class ClosdXMLExcel
-    Public Function SdataExportClosdXMLExcel(ByVal filename As String, ByVal sheetname As String, ByVal surfData As SurfDataInfo, ByVal AdocName As String) As Boolean
+Public Class ClosedXMLExcel
+    Public Function SdataExportClosedXMLExcel(ByVal filename As String, ByVal sheetname As String, ByVal surfData As SurfDataInfo, ByVal AdocName As String) As Boolean
         Dim loopMax As Integer = surfData.surfDataNo - 1
-        SdataExportClosdXMLExcel = False
+        SdataExportClosedXMLExcel = False
 
         ' Opens the existing workbook and saves it back in place.
         Using book As XLWorkbook = New XLWorkbook(filename)
@@ -37,7 +37,7 @@ Public Class ClosdXMLExcel
             ' The result turns True only after Save returns. An exception from opening, the sheet
             ' lookup or saving leaves the Using block rather than returning False.
             book.Save()
-            SdataExportClosdXMLExcel = True
+            SdataExportClosedXMLExcel = True
         End Using
     End Function
 
