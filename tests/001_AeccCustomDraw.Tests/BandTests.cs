@@ -17,16 +17,16 @@ namespace AeccCustomDraw.Tests
     public class BandTests
     {
         internal static Host host;
-        static string Example()
+        internal static string Example()
         {
             var dir = AppDomain.CurrentDomain.BaseDirectory;
             while (!File.Exists(Path.Combine(dir, "001_AeccCustomDraw", "example", "bands.json"))) dir = Path.GetDirectoryName(dir);
             return Path.Combine(dir, "001_AeccCustomDraw", "example", "bands.json");
         }
-        internal static Database Open()
+        internal static Database Open(string drawing = null)
         {
             host = new Host(new PeekableReader(new string[0]), new StringWriter());
-            var db = host.Open(Example()).Database;
+            var db = host.Open(drawing ?? Example()).Database;
             host.Load(typeof(MyPlugin).Assembly);
             return db;
         }

@@ -14,16 +14,11 @@ namespace AeccCustomDraw.Tests
         /// <summary>The example drawing with its alignment's entities replaced.</summary>
         static Database OpenWithAlignment(string entities)
         {
-            var dir = AppDomain.CurrentDomain.BaseDirectory;
-            while (!File.Exists(Path.Combine(dir, "001_AeccCustomDraw", "example", "bands.json"))) dir = Path.GetDirectoryName(dir);
-            var j = JObject.Parse(File.ReadAllText(Path.Combine(dir, "001_AeccCustomDraw", "example", "bands.json")));
+            var j = JObject.Parse(File.ReadAllText(Example()));
             j["objects"].First(o => (string)o["type"] == "Alignment")["Entities"] = JArray.Parse(entities);
             var path = Path.Combine(Path.GetTempPath(), "001_symbols.json");
             File.WriteAllText(path, j.ToString());
-            host = new AcadHost.Host(new AcadHost.PeekableReader(new string[0]), new StringWriter());
-            var db = host.Open(path).Database;
-            host.Load(typeof(MyPlugin).Assembly);
-            return db;
+            return Open(path);
         }
 
         [Fact]
