@@ -273,9 +273,9 @@ Public Class OpenXMLSDK
             ' Cells must be in sequential order according to CellReference. Determine where to insert the new cell.
             Dim refCell As Cell = Nothing
             For Each curCell As Cell In targetRow.Elements(Of Cell)()
-                ' The new cell goes before the first cell whose reference compares greater as a
-                ' string.
-                If String.Compare(curCell.CellReference, cellReference) > 0 Then
+                ' The new cell goes before the first cell whose reference is longer, or of equal
+                ' length and greater as a string.
+                If curCell.CellReference.Value.Length > cellReference.Length OrElse (curCell.CellReference.Value.Length = cellReference.Length AndAlso String.CompareOrdinal(curCell.CellReference.Value, cellReference) > 0) Then
                     refCell = curCell
                     Exit For
                 End If
