@@ -254,8 +254,8 @@ Partial Public Class frmSetting
         HelpFileName = A_End & "Contents\" & HelpMenu & Extent 'ヘルプファイルのファイル名を設定
 
         ' Only InvalidOperationException is caught, so other exceptions from Start leave this
-        ' handler. When the viewer starts, WaitForExit keeps the handler blocked until the viewer
-        ' closes.
+        ' handler. When the viewer starts, the handler returns without waiting for the viewer to
+        ' close.
         Try         'ヘルプファイルを開く
             With p
                 'ヘルプファイルのパスを指定する
@@ -266,8 +266,8 @@ Partial Public Class frmSetting
             'アプリケーションを起動する
 
             If pcs.Start() Then
-                'アプリケーションが終了するまで待機する
-                pcs.WaitForExit()
+                '起動したプロセスの参照を解放する（終了は待機しない）
+                pcs.Dispose()
             Else
                 'アプリケーションの起動に失敗した時の処理
             End If
