@@ -1058,7 +1058,7 @@ Public Class CdmInfo
                         Else
                             For j = 1 To 1 + 3 * 21 Step 21
                                 GetXYZ(inStreamline, j, x, y, z)
-                                pt = New Autodesk.AutoCAD.Geometry.Point3d(y, x, z)
+                                pt = New Autodesk.AutoCAD.Geometry.Point3d(y, x, 0.0)
                                 resColl.Add(pt)
                                 If resColl.Count >= inDataNum Then Return
                             Next
