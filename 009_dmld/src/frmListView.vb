@@ -9,6 +9,7 @@ Public Class frmListView
     ''' closes.
     ''' </summary>
     Public objInfo As CdmInfo
+    Private listLoaded As Boolean
 
     Private Shared ReadOnly Property AcadEditor As Editor
         Get
@@ -68,11 +69,13 @@ Public Class frmListView
         Dim oItems As ListViewItem
         Dim objs As ListView.ListViewItemCollection
 
+        If listLoaded Then Exit Sub
+        listLoaded = True
         Try
 
             objs = ListView1.Items
-            ' Activated fires on every refocus, so the list is rebuilt from objInfo each time;
-            ' clearing first stops rows from doubling.
+            ' Activated fires on every refocus, but the list is built from objInfo on the first
+            ' activation only; clearing first stops rows from doubling.
             objs.Clear()
 
             For Each o_Stinfo In objInfo.ElmCode
@@ -107,7 +110,9 @@ Public Class frmListView
 
             initLayerListCombo(cmbLayList)
 
-            cmbLayList.Text = ListView1.TopItem.SubItems.Item(1).Text
+            If ListView1.TopItem IsNot Nothing Then
+                cmbLayList.Text = ListView1.TopItem.SubItems.Item(2).Text
+            End If
             cmbLayList.MaxDropDownItems = 30
 
             cmbLayList.Visible = False
