@@ -308,7 +308,7 @@ ErrorHandler:
     ''' </summary>
     Private Sub DoBlockMasonryFill(ByVal data As BenchJPData, ByRef dataman As MasonryData)
 
-        If data.nSide = 0 Then
+        If dataman.nSide = 0 Then
             data.bLookRight = True
         Else
             data.bLookRight = False
@@ -425,7 +425,7 @@ ErrorHandler:
             H = TotalHmax
 
             TotalWidth = TotalWidth + data.cFillBenchWidth(nBenchNum).dvalue * dataman.dFlip
-            TotalHmax = TotalHmax + System.Math.Abs(data.cFillBenchWidth(nBenchNum).dvalue) * data.cFillBenchSlope(nBenchNum).dvalue * dataman.dFlip
+            TotalHmax = TotalHmax + System.Math.Abs(data.cFillBenchWidth(nBenchNum).dvalue) * data.cFillBenchSlope(nBenchNum).dvalue
 
             X = Math.Abs(data.Yrow) - Math.Abs(TotalHmax)
             Y = data.dRowOffset + X * dataman.FrontSlope + (U.a + U.B + U.c) * System.Math.Sqrt(1.0 + dataman.FrontSlope * dataman.FrontSlope) / 1000.0
@@ -471,7 +471,7 @@ ErrorHandler:
             ' In fill the claim point always lies below the origin, so only the size of the
             ' solution is kept.
             dClaimY = -System.Math.Abs(dClaimY)
-            dClaimX = K - (dClaimY - H) * dStoppedSlope * data.dFlip
+            dClaimX = K - (dClaimY - H) * dStoppedSlope * dataman.dFlip
 
         ElseIf bSecondSlope = True Then
             ' On a flat bench the claim point sits at the bench level H. Only the horizontal
@@ -506,7 +506,7 @@ ErrorHandler:
     ''' </summary>
     Private Sub DoBlockMasonryCut(ByVal data As BenchJPData, ByRef dataman As MasonryData)
 
-        If data.nSide = 0 Then
+        If dataman.nSide = 0 Then
             data.bLookRight = True
         Else
             data.bLookRight = False
@@ -607,7 +607,7 @@ ErrorHandler:
             H = TotalHmax
 
             TotalWidth = TotalWidth + data.cCutBenchWidth(nBenchNum + 1).dvalue * dataman.dFlip
-            TotalHmax = TotalHmax - System.Math.Abs(data.cCutBenchWidth(nBenchNum + 1).dvalue) * data.cCutBenchSlope(nBenchNum + 1).dvalue * dataman.dFlip
+            TotalHmax = TotalHmax - System.Math.Abs(data.cCutBenchWidth(nBenchNum + 1).dvalue) * data.cCutBenchSlope(nBenchNum + 1).dvalue
 
             X = Math.Abs(data.Yrow) - Math.Abs(TotalHmax)
             Y = data.dRowOffset + X * dataman.FrontSlope + (U.a + U.B + U.c) * System.Math.Sqrt(1.0 + dataman.FrontSlope * dataman.FrontSlope) / 1000.0
@@ -656,7 +656,7 @@ ErrorHandler:
                 dClaimX = Math.Abs(data.Xrow) - Math.Abs(data.oOriginStart.Offset) - Math.Abs(data.dRowOffset) + Math.Abs(H) * dataman.FrontSlope
                 dClaimX = dClaimX * dataman.dFlip
             Else
-                dStoppedSlope = data.cCutSlope(BenchNum + 1).dvalue
+                dStoppedSlope = -1 / data.cCutBenchSlope(BenchNum + 1).dvalue
                 Dim T As Double = Math.Abs(data.Xrow) - Math.Abs(data.oOriginStart.Offset) - Math.Abs(K) - Math.Abs(data.dRowOffset)
 
                 WallWidth = (AddU.a + AddU.B + AddU.c) * System.Math.Sqrt(1.0 + dataman.FrontSlope * dataman.FrontSlope) / 1000.0
@@ -853,7 +853,7 @@ ErrorHandler:
         oPointInMem1.Offset = data.oOriginStart.Offset + (X + dataman.EmbedmentOffset * dataman.dFlip)
         oPointInMem1.Elevation = data.oOriginStart.Elevation + Y
 
-        oPointInMem = data.oRwyState.IntersectSurface(data.oTargetDTMID, data.oAlignmentID, oPointInMem1, data.nSide <> 1, beg1Slope)
+        oPointInMem = data.oRwyState.IntersectSurface(data.oTargetDTMID, data.oAlignmentID, oPointInMem1, dataman.nSide <> 1, beg1Slope)
 
         Point(21) = iPoints.Add(oPointInMem.Offset - data.oOriginStart.Offset - data.oRwyState.CurrentSubassemblyOffset, oPointInMem.Elevation - data.oOriginStart.Elevation)
         Point(21).Codes.Add(dataman.sPointCodesArray(6))
