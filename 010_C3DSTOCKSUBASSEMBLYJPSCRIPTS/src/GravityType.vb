@@ -467,7 +467,7 @@ Err_:
             ' Extends the line across bench Benchk and repeats the test. A wall that fits on the
             ' bench sets bStopFoundSituati instead.
             dOffset_Slope += data.cFillBenchWidth(Benchk).dvalue * datagra.dFlip
-            dElev_Slope += Math.Abs(data.cFillBenchWidth(Benchk).dvalue) * data.cFillBenchSlope(Benchk).dvalue * datagra.dFlip
+            dElev_Slope += Math.Abs(data.cFillBenchWidth(Benchk).dvalue) * data.cFillBenchSlope(Benchk).dvalue
 
             dRemainderArea = Math.Abs(data.Yrow) - Math.Abs(dElev_Slope)
             If dRemainderArea > datagra.Hmax - datagra.Embedment Then
@@ -507,7 +507,7 @@ Err_:
             dSlopeSlope = data.cFillSlope(BenchNum).dvalue
             dRemainderAreaSlope = Math.Abs(data.Yrow) * datagra.FrontSlope
             dRightLimitChainageSlope = datagra.CrownWidth
-            dRightLimitChainage = Math.Abs(data.Xrow) - Math.Abs(dOffset) - Math.Abs(data.oOriginStart.Offset) - Math.Abs(data.dRowOffset) * datagra.dFlip
+            dRightLimitChainage = Math.Abs(data.Xrow) - Math.Abs(dOffset) - Math.Abs(data.oOriginStart.Offset) - Math.Abs(data.dRowOffset)
             dRightLimitChainageSlopeAlignment = Math.Abs(dElev * dSlopeSlope)
             ' Solves for the depth where the last slope line meets the wall's back line. The room
             ' to the boundary, less crown and face batter, is divided by the difference of the two
@@ -529,7 +529,7 @@ Err_:
             Else
                 dRemainderAreaSlope = Math.Abs(data.Yrow) * datagra.FrontSlope
                 dRightLimitChainageSlope = datagra.CrownWidth
-                dRightLimitChainage = Math.Abs(data.Xrow) - Math.Abs(dOffset) - Math.Abs(data.oOriginStart.Offset) - Math.Abs(data.dRowOffset) * datagra.dFlip
+                dRightLimitChainage = Math.Abs(data.Xrow) - Math.Abs(dOffset) - Math.Abs(data.oOriginStart.Offset) - Math.Abs(data.dRowOffset)
                 dRightLimitChainageSlopeAlignment = Math.Abs(dElev * dSlopeSlope)
                 dWallTopElev = (dRightLimitChainage + dRightLimitChainageSlopeAlignment - dRemainderAreaSlope - dRightLimitChainageSlope) / (Math.Abs(dSlopeSlope) - Math.Abs(datagra.FrontSlope))
                 dWallTopElev = -Math.Abs(dWallTopElev)
@@ -624,7 +624,7 @@ Err_:
             dElev = dElev_Slope
 
             dOffset_Slope += data.cCutBenchWidth(Benchk + 1).dvalue * datagra.dFlip
-            dElev_Slope -= Math.Abs(data.cCutBenchWidth(Benchk + 1).dvalue) * data.cCutBenchSlope(Benchk + 1).dvalue * datagra.dFlip
+            dElev_Slope -= Math.Abs(data.cCutBenchWidth(Benchk + 1).dvalue) * data.cCutBenchSlope(Benchk + 1).dvalue
 
             dRemainderArea = Math.Abs(data.Yrow) - Math.Abs(dElev_Slope)
             If dRemainderArea > datagra.Hmax - datagra.Embedment Then
