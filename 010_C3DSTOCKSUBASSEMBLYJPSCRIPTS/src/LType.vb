@@ -398,7 +398,7 @@ ErrorHandler:
                 dYcoord = dYcoordPrev
             Else
                 dXcoord = (Math.Abs(data.Xrow) - Math.Abs(data.oOriginStart.Offset) - data.dRowOffset - datal.CrownWidth) * datal.dFlip
-                dYcoord = (dXcoord - dXcoordPrev) / (dSlope * datal.dFlip)
+                dYcoord = Math.Abs(dXcoord - dXcoordPrev) * dSlope + dYcoordPrev
             End If
         End If
         '
@@ -490,7 +490,7 @@ ErrorHandler:
         '
         nBenchNum = BenchCountLoop
         If bStopSlope0_99 Then
-            dSlope = data.cCutSlope(nBenchNum).dvalue
+            dSlope = data.cCutSlope(nBenchNum + 1).dvalue
             ' In cut the wall stands at the origin, so the claim x is just the crown width and the
             ' slope starts behind it.
             dXcoord = datal.CrownWidth * datal.dFlip
@@ -501,7 +501,7 @@ ErrorHandler:
             ' on the last slope gives a claim height of 2.5.
             dYcoord = Math.Abs(data.Yrow) - Math.Abs(dYcoordPrev) - Math.Abs(dHorizontal)
         ElseIf bStopBench Then
-            dSlope = data.cCutBenchSlope(nBenchNum).dvalue
+            dSlope = data.cCutBenchSlope(nBenchNum + 1).dvalue
             ' On a flat bench the wall takes all the height above the bench.
             If dSlope = 0 Then
                 dXcoord = datal.CrownWidth * datal.dFlip
