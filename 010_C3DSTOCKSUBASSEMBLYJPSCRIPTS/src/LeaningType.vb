@@ -218,7 +218,7 @@ errorHandler:
                 datalea.BaseOverhang = c_dblBaseOverhangDefault
             End If
 
-            If datalea.EmbedmentSlope < 0 Then
+            If datalea.EmbedmentSlope <= 0 Then
                 RecordError(-2147221484, "EmbedmentSlope", "LeaningType")
                 datalea.EmbedmentSlope = c_dblEmbedmentSlopeDefault
             End If
@@ -226,6 +226,11 @@ errorHandler:
             If datalea.EmbedmentOffset < 0 Then
                 RecordError(-2147221484, "EmbedmentOffset", "LeaningType")
                 datalea.EmbedmentOffset = c_dblEmbedmentOffsetDefault
+            End If
+
+            If datalea.UseStandard < 0 Or datalea.UseStandard > 9 Then
+                RecordError(-2147221484, "UseStandard", "LeaningType")
+                datalea.UseStandard = c_nUseStandardDefault
             End If
 
             ' Filled before the layout branch because DoLayoutMode uses these codes.
@@ -543,8 +548,7 @@ errorHandler:
 
             dFinalTotalWidth += data.cFillBenchWidth(iBench).dvalue * datalea.dFlip  'Next widths
             dFinalTotalDepth += Math.Abs(data.cFillBenchWidth(iBench).dvalue) _
-                                * data.cFillBenchSlope(iBench).dvalue _
-                                * datalea.dFlip 'Next heights
+                                * data.cFillBenchSlope(iBench).dvalue 'Next heights
             ' Reset so the second table search starts clean.
             bNeedRetainingWall = False
 
@@ -794,8 +798,7 @@ errorHandler:
 
             dFinalTotalWidth += data.cCutBenchWidth(iBench + 1).dvalue * datalea.dFlip  'Next widths
             dFinalTotalDepth -= Math.Abs(data.cCutBenchWidth(iBench + 1).dvalue) _
-                                * data.cCutBenchSlope(iBench + 1).dvalue _
-                                * datalea.dFlip 'Next heights
+                                * data.cCutBenchSlope(iBench + 1).dvalue 'Next heights
             bNeedRetainingWall = False
 
 
@@ -920,7 +923,7 @@ errorHandler:
                 dBuhen2 = 0.45 + (0.5 * (Math.Sqrt(1.0 + (H_.N2 * H_.N2)))) _
                           - (0.15 * H_.N2)
 
-                dCutSlope = data.cCutSlope(iBench + 1).dvalue
+                dCutSlope = data.cCutBenchSlope(iBench + 1).dvalue
                 dBuhen3 = dBuhen2 + ((Math.Abs(data.Yrow) - Math.Abs(dLastTotalDepth)) * dCutSlope)
                 m_B = (dBuhen1 - dBuhen3) / (H_.N1 - dCutSlope) '(DH_bucL1 + DH_bucL2 - DH_bucL3) / DH_bucL4
                 m_B = Math.Abs(m_B)
@@ -1139,7 +1142,7 @@ errorHandler:
         Dim lsp As Double
         With data
             ' EmbedmentSlope is inverted before it goes to IntersectSurface, so 0.5 gives 2.0. The
-            ' checks in DrawImplement let zero through.
+            ' checks in DrawImplement keep it above zero.
             lsp = 1.0 / datalea.EmbedmentSlope
             pntBtemp.Station = .oOriginStart.Station
             ' The search point is oOriginStart plus local values, and omPoint(21) shifts the
