@@ -492,7 +492,7 @@ ErrorHandler:
             ' Adds the bench after the current layer. A match found after this step sets isFind2,
             ' so the wall stops on the bench, not on the slope face.
             Vertical = Vertical + data.cFillBenchWidth(nBench).dvalue * datarev.dFlip
-            dPreTotalSlopeByTotalZhigth = dPreTotalSlopeByTotalZhigth + System.Math.Abs(data.cFillBenchWidth(nBench).dvalue) * data.cFillBenchSlope(nBench).dvalue * datarev.dFlip
+            dPreTotalSlopeByTotalZhigth = dPreTotalSlopeByTotalZhigth + System.Math.Abs(data.cFillBenchWidth(nBench).dvalue) * data.cFillBenchSlope(nBench).dvalue
 
 
             '根入れ地点のチェック
@@ -539,7 +539,7 @@ ErrorHandler:
                 dSlopeZ = dPreTotalZHight
             Else
                 dSlopeX = (System.Math.Abs(data.Xrow) - System.Math.Abs(data.oOriginStart.Offset) - data.dRowOffset - datarev.CrownWidth) * datarev.dFlip
-                dSlopeZ = (dSlopeX - dPreTotalSlope) / (dslope * datarev.dFlip)
+                dSlopeZ = System.Math.Abs(dSlopeX - dPreTotalSlope) * dslope + dPreTotalZHight
             End If
         End If
 
@@ -612,7 +612,7 @@ ErrorHandler:
             If (System.Math.Abs(data.Yrow) - System.Math.Abs(dPreTotalSlopeByTotalZhigth)) <= (datarev.Hmax - datarev.Embedment - datarev.BottomWidth) Then
                 '   法小段幅を検索する
 
-                Xc = System.Math.Abs(data.Xrow) - System.Math.Abs(data.oOriginStart.Offset) - System.Math.Abs(data.dRowOffset) - System.Math.Abs(Xc) - System.Math.Abs(datarev.CrownWidth)
+                Xc = System.Math.Abs(data.Xrow) - System.Math.Abs(data.oOriginStart.Offset) - System.Math.Abs(data.dRowOffset) - System.Math.Abs(datarev.CrownWidth)
                 If System.Math.Abs(Xc) < System.Math.Abs(Vertical) Then
                     isFind1 = True
                     Exit For
@@ -623,13 +623,13 @@ ErrorHandler:
             dPreTotalZHight = dPreTotalSlopeByTotalZhigth
 
             Vertical = Vertical + data.cCutBenchWidth(nBench + 1).dvalue * datarev.dFlip
-            dPreTotalSlopeByTotalZhigth = dPreTotalSlopeByTotalZhigth - System.Math.Abs(data.cCutBenchWidth(nBench + 1).dvalue) * data.cCutBenchSlope(nBench + 1).dvalue * datarev.dFlip
+            dPreTotalSlopeByTotalZhigth = dPreTotalSlopeByTotalZhigth - System.Math.Abs(data.cCutBenchWidth(nBench + 1).dvalue) * data.cCutBenchSlope(nBench + 1).dvalue
 
 
             '根入れ地点のチェック
             If (System.Math.Abs(data.Yrow) - System.Math.Abs(dPreTotalSlopeByTotalZhigth)) <= (datarev.Hmax - datarev.Embedment - datarev.BottomWidth) Then
 
-                Xc = System.Math.Abs(data.Xrow) - System.Math.Abs(data.oOriginStart.Offset) - System.Math.Abs(data.dRowOffset) - System.Math.Abs(Xc) - System.Math.Abs(datarev.CrownWidth)
+                Xc = System.Math.Abs(data.Xrow) - System.Math.Abs(data.oOriginStart.Offset) - System.Math.Abs(data.dRowOffset) - System.Math.Abs(datarev.CrownWidth)
                 If System.Math.Abs(Xc) < System.Math.Abs(Vertical) Then
                     isFind2 = True
                     Exit For
