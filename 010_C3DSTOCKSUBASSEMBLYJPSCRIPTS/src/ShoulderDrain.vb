@@ -51,12 +51,12 @@ ErrorHandler:
         On Error GoTo ErrorHandler
 
         With corridorState.ParamsLong
-            ' Side and Type are registered again with Output access; a Nothing result is
+            ' Side and Type are registered again with Input access; a Nothing result is
             ' skipped.
             Dim param = .Add("Side", c_nSide)
-            If Not param Is Nothing Then param.Access = ParamAccessType.Output
+            If Not param Is Nothing Then param.Access = ParamAccessType.Input
             param = .Add("Type", c_dblShoulderDrainTypeDefault)
-            If Not param Is Nothing Then param.Access = ParamAccessType.Output
+            If Not param Is Nothing Then param.Access = ParamAccessType.Input
         End With
         Exit Sub
 ErrorHandler:
