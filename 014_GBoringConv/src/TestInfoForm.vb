@@ -147,6 +147,7 @@ Public Class TestInfoForm
 
         Dim lastStr As String
         Dim sRead(sXmlProp.Length - 1) As String
+        Try
         Do
             lastStr = XmlRead(reader, sRead)
             ' A record with no values at end of file is dropped, while XML_READER_CLOSE still adds
@@ -172,6 +173,9 @@ Public Class TestInfoForm
             '配列の初期化
             Array.Clear(sRead, 0, sRead.Length)
         Loop Until lastStr = "XML_READER_CLOSE"
+        Finally
+            reader.Close()
+        End Try
 
 
         Return True
