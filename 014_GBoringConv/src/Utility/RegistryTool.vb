@@ -13,20 +13,27 @@ Namespace Utility
         Public Shared ACADCurrentProfileName As String
 
 
+        Private Shared Function ReadRegValue(ByVal Hive As RegistryKey, ByVal SubKey As String, ByVal Name As String) As Object
+            Using Key As RegistryKey = Hive.OpenSubKey(SubKey)
+                Return Key.GetValue(Name)
+            End Using
+        End Function
+
+
         'AutoCAD CurVer
         Public Shared Function GetACADreg() As Boolean
             Try
                 ' OpenSubKey returns Nothing for a missing key, and the following GetValue then
                 ' throws. The catch turns that into False, leaving fields already read set and the
                 ' rest at their old values.
-                ACADregCurVer1 = Registry.CurrentUser.OpenSubKey("Software\Autodesk\AutoCAD").GetValue("CurVer")
-                ACADregCurVer2 = Registry.CurrentUser.OpenSubKey("Software\Autodesk\AutoCAD\" & ACADregCurVer1).GetValue("CurVer")
+                ACADregCurVer1 = ReadRegValue(Registry.CurrentUser, "Software\Autodesk\AutoCAD", "CurVer")
+                ACADregCurVer2 = ReadRegValue(Registry.CurrentUser, "Software\Autodesk\AutoCAD\" & ACADregCurVer1, "CurVer")
                 ' Version keys come from HKEY_CURRENT_USER but the install location from
                 ' HKEY_LOCAL_MACHINE, so both hives must hold the same version path.
-                ACADregLocation = Registry.LocalMachine.OpenSubKey("Software\Autodesk\AutoCAD\" & ACADregCurVer1 & "\" & ACADregCurVer2).GetValue("AcadLocation")
-                ACADregProductName = Registry.LocalMachine.OpenSubKey("Software\Autodesk\AutoCAD\" & ACADregCurVer1 & "\" & ACADregCurVer2).GetValue("ProductName")
+                ACADregLocation = ReadRegValue(Registry.LocalMachine, "Software\Autodesk\AutoCAD\" & ACADregCurVer1 & "\" & ACADregCurVer2, "AcadLocation")
+                ACADregProductName = ReadRegValue(Registry.LocalMachine, "Software\Autodesk\AutoCAD\" & ACADregCurVer1 & "\" & ACADregCurVer2, "ProductName")
                 ' The empty name reads the key's default value.
-                ACADCurrentProfileName = Registry.CurrentUser.OpenSubKey("Software\Autodesk\AutoCAD\" & ACADregCurVer1 & "\" & ACADregCurVer2 & "\Profiles").GetValue("")
+                ACADCurrentProfileName = ReadRegValue(Registry.CurrentUser, "Software\Autodesk\AutoCAD\" & ACADregCurVer1 & "\" & ACADregCurVer2 & "\Profiles", "")
                 Return True
             Catch ex As Exception
                 Return False
