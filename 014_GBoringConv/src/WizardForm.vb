@@ -288,7 +288,7 @@ Partial Public Class WizardForm
 
     Private Sub DBW_SetCrdSys()
         dbWatcher = New GBoringConv.CAD.AutoCAD.BoringBaseMapDbWatcher(Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument)
-        dbWatcher.SendStringToExecute("_ADESETCRDSYS", False, True, False)
+        dbWatcher.SendStringToExecute("_ADESETCRDSYS ", False, True, False)
 
     End Sub
 
