@@ -360,7 +360,7 @@ ErrorHandler:
             dXcoordPrev = BenchWiseHmax
             dYcoordPrev = BenchWiseWidth
             BenchWiseHmax = BenchWiseHmax + data.cFillBenchWidth(BenchCountLoop).dvalue * datal.dFlip
-            BenchWiseWidth = BenchWiseWidth + Math.Abs(data.cFillBenchWidth(BenchCountLoop).dvalue) * data.cFillBenchSlope(BenchCountLoop).dvalue * datal.dFlip
+            BenchWiseWidth = BenchWiseWidth + Math.Abs(data.cFillBenchWidth(BenchCountLoop).dvalue) * data.cFillBenchSlope(BenchCountLoop).dvalue
             ' The same test runs again after this bench is added, so a stop here puts the wall on
             ' the bench rather than on the slope.
             If Math.Abs(data.Yrow) - Math.Abs(BenchWiseWidth) <= datal.Hmax - datal.Embedment - datal.BottomWidth AndAlso Math.Abs(Math.Abs(data.Xrow) - Math.Abs(data.oOriginStart.Offset) - Math.Abs(data.dRowOffset) - Math.Abs(datal.CrownWidth)) < Math.Abs(BenchWiseHmax) Then
@@ -474,7 +474,7 @@ ErrorHandler:
             dXcoordPrev = BenchWiseHmax
             dYcoordPrev = BenchWiseWidth
             BenchWiseHmax = BenchWiseHmax + data.cCutBenchWidth(BenchCountLoop + 1).dvalue * datal.dFlip
-            BenchWiseWidth = BenchWiseWidth - Math.Abs(data.cCutBenchWidth(BenchCountLoop + 1).dvalue) * data.cCutBenchSlope(BenchCountLoop + 1).dvalue * datal.dFlip
+            BenchWiseWidth = BenchWiseWidth - Math.Abs(data.cCutBenchWidth(BenchCountLoop + 1).dvalue) * data.cCutBenchSlope(BenchCountLoop + 1).dvalue
             If Math.Abs(data.Yrow) - Math.Abs(BenchWiseWidth) <= datal.Hmax - datal.Embedment - datal.BottomWidth AndAlso Math.Abs(Math.Abs(data.Xrow) - Math.Abs(data.oOriginStart.Offset) - Math.Abs(data.dRowOffset) - Math.Abs(datal.CrownWidth)) < Math.Abs(BenchWiseHmax) Then
                 bStopBench = True
                 Exit For
