@@ -48,7 +48,7 @@ Public Class ACADVBDotNetCls
         doc = Application.DocumentManager.MdiActiveDocument
 
         '２Ｄポリラインの作成　ブロック内環境だが
-        doc.SendStringToExecute("._AeccConvertPlines", True, False, False)
+        doc.SendStringToExecute("._AeccConvertPlines ", True, False, False)
         doc.SendStringToExecute("._zoom _all ", True, False, False)
 
     End Sub
