@@ -8,6 +8,10 @@ Public Class SubassemblyTests
 
     ''' <summary>Runs SUBASSEMBLY for each (class, elevation, parameters) and returns the last corridor state.</summary>
     Private Shared Function Draw(ByVal ParamArray runs()() As String) As CorridorState
+        Return DrawOn(Drawing, runs)
+    End Function
+
+    Private Shared Function DrawOn(ByVal file As String, ByVal ParamArray runs()() As String) As CorridorState
         Dim lines As New List(Of String)
         For Each r As String() In runs
             lines.AddRange({"SUBASSEMBLY", Dll, r(0), "100,0," & r(1)})
@@ -15,7 +19,7 @@ Public Class SubassemblyTests
             lines.Add("")
         Next
         Dim host As New Host(New PeekableReader(lines), New StringWriter())
-        host.Open(Drawing)
+        host.Open(file)
         host.Run()
         Return SubassemblyCommands.LastState
     End Function
@@ -72,6 +76,31 @@ Public Class SubassemblyTests
         ' BenchJP itself left that slope to the wall.
         Dim bench As CorridorState = Draw({"BenchJP", "96", "TargetDTM=現況地盤", "TargetHA=用地境界", "UseRetainWall=1"})
         Assert.Equal(0, bench.Points.Count)
+    End Sub
+
+    <Theory>
+    <InlineData("LType")>
+    <InlineData("ReversTtype")>
+    Public Sub WallOnASlopedBenchStandsOnTheBench(ByVal wall As String)
+        ' Benches 4 wide rising 4 %: the one at 5 below the origin runs from 9 past the wall at 11.5.
+        Dim s As CorridorState = Draw({"BenchJP", "95", "TargetDTM=現況地盤", "TargetHA=用地境界", "UseRetainWall=1", "FillBenchWidth=A:4", "FillBenchSlope=A:4"},
+                                      {wall, "95"})
+        AssertPoint(s.Points.Single(Function(p) p.Codes.Contains("RW_Out")), 11.5, -5 + 2.1 * 0.04)
+        Assert.Empty(s.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub WallOnTheLeftMirrorsTheWallOnTheRight()
+        ' The example mirrored: the right-of-way 12 to the left and the ground falling to the left.
+        Dim mirrored As String = Path.Combine(Path.GetTempPath(), "section-left.json")
+        File.WriteAllText(mirrored, File.ReadAllText(Drawing).Replace("-12.0", "12.0").Replace("84.0", "#").Replace("96.0", "84.0").Replace("#", "96.0"))
+        Dim bench As String() = {"BenchJP", "96", "TargetDTM=現況地盤", "TargetHA=用地境界", "UseRetainWall=1", "FillBenchSlope=A:4"}
+        Dim right As CorridorState = Draw(bench, {"GravityType", "96"})
+        Dim left As CorridorState = DrawOn(mirrored, bench.Concat({"Side=1"}).ToArray(), {"GravityType", "96", "Side=1"})
+        Assert.Equal(16, left.Points.Count)
+        For i As Integer = 0 To right.Points.Count - 1
+            AssertPoint(left.Points(i), -right.Points(i).Offset, right.Points(i).Elevation)
+        Next
     End Sub
 
     <Fact>
