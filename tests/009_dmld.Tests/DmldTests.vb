@@ -106,6 +106,24 @@ Public Class DmldTests
     End Sub
 
     <Fact>
+    Public Sub LayerEditsIn画層オプションOutlastTheFormsNextActivation()
+        Dim host As New Host(New PeekableReader({"@file " & Sample}), New StringWriter())
+        Dim frm As frmDmTree = OpenSample(host, Sub(o) o.MapSym = COptionDm.eMapSymbole.NoSymbol)
+        Dim options As New frmListView
+        options.objInfo = CType(Member(frm, "oDmInfo"), CdmInfo)
+        Handler(options, "frmListView_Activated")
+        Dim rows As ListView = CType(Member(options, "ListView1"), ListView)
+        Dim layers As ComboBox = CType(Member(options, "cmbLayList"), ComboBox)
+        Assert.Equal(rows.Items(0).SubItems(2).Text, layers.Text)
+        Dim count As Integer = layers.Items.Count
+        rows.Items(1).SubItems(2).Text = "0"
+        Handler(options, "frmListView_Activated")
+        Assert.Equal("0", rows.Items(1).SubItems(2).Text)
+        Assert.Equal(count, layers.Items.Count)
+        frm.Close()
+    End Sub
+
+    <Fact>
     Public Sub ThreePointArcsThroughTheMinusXDirectionKeepTheirHalfTurn()
         Dim host As New Host(New PeekableReader(New String() {}), New StringWriter())
         host.NewDocument()
