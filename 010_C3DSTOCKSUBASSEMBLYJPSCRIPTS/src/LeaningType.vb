@@ -923,7 +923,6 @@ errorHandler:
                 dBuhen2 = 0.45 + (0.5 * (Math.Sqrt(1.0 + (H_.N2 * H_.N2)))) _
                           - (0.15 * H_.N2)
 
-                dCutSlope = data.cCutBenchSlope(iBench + 1).dvalue
                 dBuhen3 = dBuhen2 + ((Math.Abs(data.Yrow) - Math.Abs(dLastTotalDepth)) * dCutSlope)
                 m_B = (dBuhen1 - dBuhen3) / (H_.N1 - dCutSlope) '(DH_bucL1 + DH_bucL2 - DH_bucL3) / DH_bucL4
                 m_B = Math.Abs(m_B)
