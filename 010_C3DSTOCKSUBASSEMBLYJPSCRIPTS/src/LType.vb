@@ -330,20 +330,20 @@ ErrorHandler:
             End If
 
             Dim BenchCount As Integer = 1
-            Dim BenchWiseHmax As Double = 0.0#
-            Dim BenchWiseWidth As Double = 0.0#
+            Dim BenchWiseOffset As Double = 0.0#
+            Dim BenchWiseHeight As Double = 0.0#
 
             ' The totals are rebuilt from bench 1 on every pass. Each bench adds Hmax*Slope across
             ' and drops Hmax, and every earlier bench also adds its width. The Prev pair ends at
             ' the top of the slope being tested.
             Do Until BenchCount > BenchCountLoop
-                BenchWiseHmax = BenchWiseHmax + data.cFillHmax(BenchCount).dvalue * data.cFillSlope(BenchCount).dvalue * datal.dFlip
-                BenchWiseWidth = BenchWiseWidth - data.cFillHmax(BenchCount).dvalue
+                BenchWiseOffset = BenchWiseOffset + data.cFillHmax(BenchCount).dvalue * data.cFillSlope(BenchCount).dvalue * datal.dFlip
+                BenchWiseHeight = BenchWiseHeight - data.cFillHmax(BenchCount).dvalue
                 If BenchCount < BenchCountLoop Then
-                    BenchWiseHmax = BenchWiseHmax + data.cFillBenchWidth(BenchCount).dvalue * datal.dFlip
-                    BenchWiseWidth = BenchWiseWidth + Math.Abs(data.cFillBenchWidth(BenchCount).dvalue) * data.cFillBenchSlope(BenchCount).dvalue
-                    dXcoordPrev = BenchWiseHmax
-                    dYcoordPrev = BenchWiseWidth
+                    BenchWiseOffset = BenchWiseOffset + data.cFillBenchWidth(BenchCount).dvalue * datal.dFlip
+                    BenchWiseHeight = BenchWiseHeight + Math.Abs(data.cFillBenchWidth(BenchCount).dvalue) * data.cFillBenchSlope(BenchCount).dvalue
+                    dXcoordPrev = BenchWiseOffset
+                    dYcoordPrev = BenchWiseHeight
                 End If
                 BenchCount = BenchCount + 1
             Loop
@@ -352,23 +352,23 @@ ErrorHandler:
             ' the height left between Yrow and the accumulated drop fits the exposed wall. With
             ' defaults that limit is 3.0 - 0.7 - 0.4 = 1.9, so |Yrow| 5 with a drop of 3.5 leaves
             ' 1.5 and passes.
-            If Math.Abs(data.Yrow) - Math.Abs(BenchWiseWidth) <= datal.Hmax - datal.Embedment - datal.BottomWidth AndAlso Math.Abs(Math.Abs(data.Xrow) - Math.Abs(data.oOriginStart.Offset) - Math.Abs(data.dRowOffset) - Math.Abs(datal.CrownWidth)) < Math.Abs(BenchWiseHmax) Then
+            If Math.Abs(data.Yrow) - Math.Abs(BenchWiseHeight) <= datal.Hmax - datal.Embedment - datal.BottomWidth AndAlso Math.Abs(Math.Abs(data.Xrow) - Math.Abs(data.oOriginStart.Offset) - Math.Abs(data.dRowOffset) - Math.Abs(datal.CrownWidth)) < Math.Abs(BenchWiseOffset) Then
                 bStopSlope0_99 = True
                 Exit For
             End If
             ' Prev now marks the end of this slope, which is the start of the bench tested next.
-            dXcoordPrev = BenchWiseHmax
-            dYcoordPrev = BenchWiseWidth
-            BenchWiseHmax = BenchWiseHmax + data.cFillBenchWidth(BenchCountLoop).dvalue * datal.dFlip
-            BenchWiseWidth = BenchWiseWidth + Math.Abs(data.cFillBenchWidth(BenchCountLoop).dvalue) * data.cFillBenchSlope(BenchCountLoop).dvalue
+            dXcoordPrev = BenchWiseOffset
+            dYcoordPrev = BenchWiseHeight
+            BenchWiseOffset = BenchWiseOffset + data.cFillBenchWidth(BenchCountLoop).dvalue * datal.dFlip
+            BenchWiseHeight = BenchWiseHeight + Math.Abs(data.cFillBenchWidth(BenchCountLoop).dvalue) * data.cFillBenchSlope(BenchCountLoop).dvalue
             ' The same test runs again after this bench is added, so a stop here puts the wall on
             ' the bench rather than on the slope.
-            If Math.Abs(data.Yrow) - Math.Abs(BenchWiseWidth) <= datal.Hmax - datal.Embedment - datal.BottomWidth AndAlso Math.Abs(Math.Abs(data.Xrow) - Math.Abs(data.oOriginStart.Offset) - Math.Abs(data.dRowOffset) - Math.Abs(datal.CrownWidth)) < Math.Abs(BenchWiseHmax) Then
+            If Math.Abs(data.Yrow) - Math.Abs(BenchWiseHeight) <= datal.Hmax - datal.Embedment - datal.BottomWidth AndAlso Math.Abs(Math.Abs(data.Xrow) - Math.Abs(data.oOriginStart.Offset) - Math.Abs(data.dRowOffset) - Math.Abs(datal.CrownWidth)) < Math.Abs(BenchWiseOffset) Then
                 bStopBench = True
                 Exit For
             End If
-            dXcoordPrev = BenchWiseHmax
-            dYcoordPrev = BenchWiseWidth
+            dXcoordPrev = BenchWiseOffset
+            dYcoordPrev = BenchWiseHeight
         Next
         '
         If Math.Abs(dXcoordPrev) + Math.Abs(data.oOriginStart.Offset) + Math.Abs(data.dRowOffset) + Math.Abs(datal.CrownWidth) >= Math.Abs(data.Xrow) Then
@@ -449,38 +449,38 @@ ErrorHandler:
             End If
 
             Dim BenchCount As Integer = 1
-            Dim BenchWiseHmax As Double = 0.0#
-            Dim BenchWiseWidth As Double = 0.0#
+            Dim BenchWiseOffset As Double = 0.0#
+            Dim BenchWiseHeight As Double = 0.0#
 
             Do Until BenchCount > BenchCountLoop
                 ' Cut tables are read from index 2 (BenchCount + 1). Height is added because the
                 ' cut slope climbs, and each bench lowers it by width times bench slope.
-                BenchWiseHmax = BenchWiseHmax + data.cCutHmax(BenchCount + 1).dvalue * data.cCutSlope(BenchCount + 1).dvalue * datal.dFlip
-                BenchWiseWidth = BenchWiseWidth + data.cCutHmax(BenchCount + 1).dvalue
+                BenchWiseOffset = BenchWiseOffset + data.cCutHmax(BenchCount + 1).dvalue * data.cCutSlope(BenchCount + 1).dvalue * datal.dFlip
+                BenchWiseHeight = BenchWiseHeight + data.cCutHmax(BenchCount + 1).dvalue
                 If BenchCount < BenchCountLoop Then
-                    BenchWiseHmax = BenchWiseHmax + data.cCutBenchWidth(BenchCount + 1).dvalue * datal.dFlip
-                    BenchWiseWidth = BenchWiseWidth - Math.Abs(data.cCutBenchWidth(BenchCount + 1).dvalue) * data.cCutBenchSlope(BenchCount + 1).dvalue
-                    dXcoordPrev = BenchWiseHmax
-                    dYcoordPrev = BenchWiseWidth
+                    BenchWiseOffset = BenchWiseOffset + data.cCutBenchWidth(BenchCount + 1).dvalue * datal.dFlip
+                    BenchWiseHeight = BenchWiseHeight - Math.Abs(data.cCutBenchWidth(BenchCount + 1).dvalue) * data.cCutBenchSlope(BenchCount + 1).dvalue
+                    dXcoordPrev = BenchWiseOffset
+                    dYcoordPrev = BenchWiseHeight
                 End If
                 BenchCount = BenchCount + 1
             Loop
 
             ' This is the same stop test as in fill, measured against the cut totals.
-            If Math.Abs(data.Yrow) - Math.Abs(BenchWiseWidth) <= datal.Hmax - datal.Embedment - datal.BottomWidth AndAlso Math.Abs(Math.Abs(data.Xrow) - Math.Abs(data.oOriginStart.Offset) - Math.Abs(data.dRowOffset) - Math.Abs(datal.CrownWidth)) < Math.Abs(BenchWiseHmax) Then
+            If Math.Abs(data.Yrow) - Math.Abs(BenchWiseHeight) <= datal.Hmax - datal.Embedment - datal.BottomWidth AndAlso Math.Abs(Math.Abs(data.Xrow) - Math.Abs(data.oOriginStart.Offset) - Math.Abs(data.dRowOffset) - Math.Abs(datal.CrownWidth)) < Math.Abs(BenchWiseOffset) Then
                 bStopSlope0_99 = True
                 Exit For
             End If
-            dXcoordPrev = BenchWiseHmax
-            dYcoordPrev = BenchWiseWidth
-            BenchWiseHmax = BenchWiseHmax + data.cCutBenchWidth(BenchCountLoop + 1).dvalue * datal.dFlip
-            BenchWiseWidth = BenchWiseWidth - Math.Abs(data.cCutBenchWidth(BenchCountLoop + 1).dvalue) * data.cCutBenchSlope(BenchCountLoop + 1).dvalue
-            If Math.Abs(data.Yrow) - Math.Abs(BenchWiseWidth) <= datal.Hmax - datal.Embedment - datal.BottomWidth AndAlso Math.Abs(Math.Abs(data.Xrow) - Math.Abs(data.oOriginStart.Offset) - Math.Abs(data.dRowOffset) - Math.Abs(datal.CrownWidth)) < Math.Abs(BenchWiseHmax) Then
+            dXcoordPrev = BenchWiseOffset
+            dYcoordPrev = BenchWiseHeight
+            BenchWiseOffset = BenchWiseOffset + data.cCutBenchWidth(BenchCountLoop + 1).dvalue * datal.dFlip
+            BenchWiseHeight = BenchWiseHeight - Math.Abs(data.cCutBenchWidth(BenchCountLoop + 1).dvalue) * data.cCutBenchSlope(BenchCountLoop + 1).dvalue
+            If Math.Abs(data.Yrow) - Math.Abs(BenchWiseHeight) <= datal.Hmax - datal.Embedment - datal.BottomWidth AndAlso Math.Abs(Math.Abs(data.Xrow) - Math.Abs(data.oOriginStart.Offset) - Math.Abs(data.dRowOffset) - Math.Abs(datal.CrownWidth)) < Math.Abs(BenchWiseOffset) Then
                 bStopBench = True
                 Exit For
             End If
-            dXcoordPrev = BenchWiseHmax
-            dYcoordPrev = BenchWiseWidth
+            dXcoordPrev = BenchWiseOffset
+            dYcoordPrev = BenchWiseHeight
         Next
         '
         If Math.Abs(dXcoordPrev) + Math.Abs(data.oOriginStart.Offset) + Math.Abs(data.dRowOffset) + Math.Abs(datal.CrownWidth) >= Math.Abs(data.Xrow) Then

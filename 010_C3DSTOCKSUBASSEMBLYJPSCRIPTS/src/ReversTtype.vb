@@ -432,8 +432,8 @@ ErrorHandler:
         data.oOrigin.Elevation = data.oRwyState.CurrentElevation
 
         '法長
-        Dim Vertical As Double
-        Vertical = 0.0#
+        Dim TotalOffset As Double
+        TotalOffset = 0.0#
 
         Dim isFind1 As Boolean = False
         Dim isFind2 As Boolean = False
@@ -449,21 +449,21 @@ ErrorHandler:
                 RecordWarning(data.oRwyState, -2147221499, "Maximum number of benches reached", True)
                 Exit Sub
             End If
-            Vertical = 0.0#
+            TotalOffset = 0.0#
             dPreTotalSlopeByTotalZhigth = 0.0#
             For nLayer = 1 To nBench
                 ' Run and fall of one slope layer. For example, Hmax 5.0 with slope 1.5 adds 7.5
                 ' horizontally and -5.0 vertically. With two such layers and a flat 1.5 bench
                 ' between, nBench 2 gives a run of 16.5 and a fall of -10.0.
-                Vertical = Vertical + (data.cFillHmax(nLayer).dvalue * data.cFillSlope(nLayer).dvalue) * datarev.dFlip
+                TotalOffset = TotalOffset + (data.cFillHmax(nLayer).dvalue * data.cFillSlope(nLayer).dvalue) * datarev.dFlip
                 dPreTotalSlopeByTotalZhigth = dPreTotalSlopeByTotalZhigth - data.cFillHmax(nLayer).dvalue
                 If nLayer < nBench Then
-                    Vertical = Vertical + data.cFillBenchWidth(nLayer).dvalue * datarev.dFlip
+                    TotalOffset = TotalOffset + data.cFillBenchWidth(nLayer).dvalue * datarev.dFlip
                     dPreTotalSlopeByTotalZhigth = dPreTotalSlopeByTotalZhigth + System.Math.Abs(data.cFillBenchWidth(nLayer).dvalue) * data.cFillBenchSlope(nLayer).dvalue
                     ' Kept only for layers before the current one. When isFind1 exits the loop,
                     ' dPreTotalSlope and dPreTotalZHight hold the run and height at the top of the
                     ' layer the wall stops in.
-                    dPreTotalSlope = Vertical
+                    dPreTotalSlope = TotalOffset
                     dPreTotalZHight = dPreTotalSlopeByTotalZhigth
                 End If
             Next
@@ -478,7 +478,7 @@ ErrorHandler:
                 ' offset and the crown width. isFind1 is set when that room ends inside the
                 ' current slope run, so the wall stops on a slope face.
                 Xc = System.Math.Abs(data.Xrow) - System.Math.Abs(data.oOriginStart.Offset) - System.Math.Abs(data.dRowOffset) - System.Math.Abs(Xc)
-                If System.Math.Abs(Xc) < System.Math.Abs(Vertical) Then
+                If System.Math.Abs(Xc) < System.Math.Abs(TotalOffset) Then
                     isFind1 = True
                     Exit For
                 End If
@@ -486,12 +486,12 @@ ErrorHandler:
             End If
             ' Overwritten with the totals after the current layer. When isFind2 exits the loop,
             ' they hold the start of the bench.
-            dPreTotalSlope = Vertical
+            dPreTotalSlope = TotalOffset
             dPreTotalZHight = dPreTotalSlopeByTotalZhigth
 
             ' Adds the bench after the current layer. A match found after this step sets isFind2,
             ' so the wall stops on the bench, not on the slope face.
-            Vertical = Vertical + data.cFillBenchWidth(nBench).dvalue * datarev.dFlip
+            TotalOffset = TotalOffset + data.cFillBenchWidth(nBench).dvalue * datarev.dFlip
             dPreTotalSlopeByTotalZhigth = dPreTotalSlopeByTotalZhigth + System.Math.Abs(data.cFillBenchWidth(nBench).dvalue) * data.cFillBenchSlope(nBench).dvalue
 
 
@@ -501,13 +501,13 @@ ErrorHandler:
                 Dim Xc As Double
                 Xc = datarev.CrownWidth
                 Xc = System.Math.Abs(data.Xrow) - System.Math.Abs(data.oOriginStart.Offset) - System.Math.Abs(data.dRowOffset) - System.Math.Abs(Xc)
-                If System.Math.Abs(Xc) < System.Math.Abs(Vertical) Then
+                If System.Math.Abs(Xc) < System.Math.Abs(TotalOffset) Then
                     isFind2 = True
                     Exit For
                 End If
 
             End If
-            dPreTotalSlope = Vertical
+            dPreTotalSlope = TotalOffset
             dPreTotalZHight = dPreTotalSlopeByTotalZhigth
         Next
 
@@ -578,8 +578,8 @@ ErrorHandler:
         data.oOrigin.Elevation = data.oRwyState.CurrentElevation
 
         '法長
-        Dim Vertical As Double
-        Vertical = 0.0#
+        Dim TotalOffset As Double
+        TotalOffset = 0.0#
 
         Dim isFind1 As Boolean = False
         Dim isFind2 As Boolean = False
@@ -593,18 +593,18 @@ ErrorHandler:
                 RecordWarning(data.oRwyState, -2147221499, "Maximum number of benches reached", True)
                 Exit Sub
             End If
-            Vertical = 0.0#
+            TotalOffset = 0.0#
             dPreTotalSlopeByTotalZhigth = 0.0#
             For nLayer = 1 To nBench
                 ' Cut tables are read from index nLayer + 1, one above the fill tables. DoDrawCut
                 ' keeps the same shift (nBenchCount + 2, BenchNum + 1). Cut heights add upward,
                 ' where fill heights subtract.
-                Vertical = Vertical + (data.cCutHmax(nLayer + 1).dvalue * data.cCutSlope(nLayer + 1).dvalue) * datarev.dFlip
+                TotalOffset = TotalOffset + (data.cCutHmax(nLayer + 1).dvalue * data.cCutSlope(nLayer + 1).dvalue) * datarev.dFlip
                 dPreTotalSlopeByTotalZhigth = dPreTotalSlopeByTotalZhigth + data.cCutHmax(nLayer + 1).dvalue
                 If nLayer < nBench Then
-                    Vertical = Vertical + data.cCutBenchWidth(nLayer + 1).dvalue * datarev.dFlip
+                    TotalOffset = TotalOffset + data.cCutBenchWidth(nLayer + 1).dvalue * datarev.dFlip
                     dPreTotalSlopeByTotalZhigth = dPreTotalSlopeByTotalZhigth - System.Math.Abs(data.cCutBenchWidth(nLayer + 1).dvalue) * data.cCutBenchSlope(nLayer + 1).dvalue
-                    dPreTotalSlope = Vertical
+                    dPreTotalSlope = TotalOffset
                     dPreTotalZHight = dPreTotalSlopeByTotalZhigth
                 End If
             Next
@@ -613,16 +613,16 @@ ErrorHandler:
                 '   法小段幅を検索する
 
                 Xc = System.Math.Abs(data.Xrow) - System.Math.Abs(data.oOriginStart.Offset) - System.Math.Abs(data.dRowOffset) - System.Math.Abs(datarev.CrownWidth)
-                If System.Math.Abs(Xc) < System.Math.Abs(Vertical) Then
+                If System.Math.Abs(Xc) < System.Math.Abs(TotalOffset) Then
                     isFind1 = True
                     Exit For
                 End If
 
             End If
-            dPreTotalSlope = Vertical
+            dPreTotalSlope = TotalOffset
             dPreTotalZHight = dPreTotalSlopeByTotalZhigth
 
-            Vertical = Vertical + data.cCutBenchWidth(nBench + 1).dvalue * datarev.dFlip
+            TotalOffset = TotalOffset + data.cCutBenchWidth(nBench + 1).dvalue * datarev.dFlip
             dPreTotalSlopeByTotalZhigth = dPreTotalSlopeByTotalZhigth - System.Math.Abs(data.cCutBenchWidth(nBench + 1).dvalue) * data.cCutBenchSlope(nBench + 1).dvalue
 
 
@@ -630,13 +630,13 @@ ErrorHandler:
             If (System.Math.Abs(data.Yrow) - System.Math.Abs(dPreTotalSlopeByTotalZhigth)) <= (datarev.Hmax - datarev.Embedment - datarev.BottomWidth) Then
 
                 Xc = System.Math.Abs(data.Xrow) - System.Math.Abs(data.oOriginStart.Offset) - System.Math.Abs(data.dRowOffset) - System.Math.Abs(datarev.CrownWidth)
-                If System.Math.Abs(Xc) < System.Math.Abs(Vertical) Then
+                If System.Math.Abs(Xc) < System.Math.Abs(TotalOffset) Then
                     isFind2 = True
                     Exit For
                 End If
 
             End If
-            dPreTotalSlope = Vertical
+            dPreTotalSlope = TotalOffset
             dPreTotalZHight = dPreTotalSlopeByTotalZhigth
         Next
 
