@@ -75,7 +75,7 @@ Public Class frmListView
 
             objs = ListView1.Items
             ' Activated fires on every refocus, but the list is built from objInfo on the first
-            ' activation only; clearing first stops rows from doubling.
+            ' activation only, so edits made since are kept.
             objs.Clear()
 
             For Each o_Stinfo In objInfo.ElmCode
