@@ -1,4 +1,4 @@
-Imports System
+﻿Imports System
 Imports Autodesk
 Imports Autodesk.Civil
 Imports Autodesk.Civil.ApplicationServices
@@ -166,8 +166,8 @@ epa:
                     b1stPassForInitialOffset = True
                     Try
                         oOriginalWidth = oParamsOffsetTarget.Value("Width")
-                    Catch ex As Exception
                         If oOriginalWidth IsNot Nothing Then b1stPassForInitialOffset = False
+                    Catch ex As Exception
                     End Try
                 End If
 

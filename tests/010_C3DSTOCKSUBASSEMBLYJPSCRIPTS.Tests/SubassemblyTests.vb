@@ -124,6 +124,13 @@ Public Class SubassemblyTests
     End Sub
 
     <Fact>
+    Public Sub LaneWidthFollowsItsWidthTarget()
+        ' The right-of-way line 12 to the right as the Width target: the lane's edge follows it.
+        Dim s As CorridorState = Draw({"LaneOutsideSuperJP", "100", "Width=用地境界"})
+        AssertPoint(s.Points(1), 12, -0.48, "ETW")
+    End Sub
+
+    <Fact>
     Public Sub ShoulderDrainType2()
         Dim s As CorridorState = Draw({"ShoulderDrain", "100", "Type=2"})
         AssertPoint(s.Points(1), 0.1, -0.005, "Eod_S2")
