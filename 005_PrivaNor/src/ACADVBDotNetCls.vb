@@ -1,4 +1,4 @@
-Imports Autodesk.AutoCAD.Runtime
+﻿Imports Autodesk.AutoCAD.Runtime
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.EditorInput
@@ -905,7 +905,7 @@ RRR:
         End If
     End Function
     ''' <summary>
-    ''' Returns the middle of the bounding box of vertices taken from the first four. The polyline
+    ''' Returns the middle of the bounding box of the first four vertices. The polyline
     ''' needs at least four vertices.
     ''' </summary>
     Public Shared Function CenterPointasPline(poly As Polyline) As Point2d
@@ -923,7 +923,6 @@ RRR:
             If dPosX(iMycnt) < dMinPosX Then dMinPosX = dPosX(iMycnt)
             If dPosY(iMycnt) > dMaxPosY Then dMaxPosY = dPosY(iMycnt)
             If dPosY(iMycnt) < dMinPosY Then dMinPosY = dPosY(iMycnt)
-            iMycnt += 1
         Next
         Dim RetPoint As Point2d
         ' For X from 2 to 6 and Y from 2 to 4 this gives (4, 3).

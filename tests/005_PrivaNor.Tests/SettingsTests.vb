@@ -137,4 +137,13 @@ Public Class SettingsTests
         Assert.Equal(2 * Math.Sqrt(8), pl.Length, 9)
     End Sub
 
+    <Fact>
+    Public Sub CenterPointasPlineTakesEachOfTheFourVertices()
+        Dim pl As New Polyline()
+        For Each p As Point2d In {New Point2d(2, 2), New Point2d(6, 3), New Point2d(5, 4), New Point2d(3, 2.5)}
+            pl.AddVertexAt(pl.NumberOfVertices, p, 0, 0, 0)
+        Next
+        Assert.Equal(New Point2d(4, 3), ACADVBDotNetCls.CenterPointasPline(pl))
+    End Sub
+
 End Class
