@@ -516,6 +516,34 @@ namespace AeccCustomDraw {
                         wd.Geometry.Draw(line20);
                     }
                 }
+                else
+                {
+                    // A curve end and the next curve's begin are in view: the grade label covers
+                    // the straight between their markers, and plain lines reach the view ends.
+                    double grade1 = (pPF2f.ElevationAt(k1bj) - pPF2f.ElevationAt(k2bj)) / (k1bj - k2bj);
+                    AeccCustomDraw.Logic.CGPObjXChild cgpjhg2 = new AeccCustomDraw.Logic.CGPObjXChild();
+                    cgpjhg2.LayerName = keyL;
+                    cgpjhg2.IneColor = (ushort)keyColor;
+                    cgpjhg2.IsLiftUp = grade1 > 0;
+                    double ceshishu1 = k1bj - k2bj;
+                    cgpjhg2.TextHeight = acrxEntryPoint.bandtxtheight;
+                    cgpjhg2.Radius = g_varTextHeight;
+                    cgpjhg2.Length = ceshishu1 - 2 * g_varTextHeight * (1.5 / 20.0);
+                    cgpjhg2.Position = new Autodesk.AutoCAD.Geometry.Point3d((k2bj - Staa1 + g_varTextHeight * (1.5 / 20.0) + varOriginBandf.X), (g_varTextHeight / 2) + varOriginBandf.Y, 0);
+                    cgpjhg2.ShowString[0] = string.Format("i={0:P3}", grade1);
+                    cgpjhg2.ShowString[1] = string.Format("L={0:F3}M", ceshishu1);
+                    cgpjhg2.Create(wd);
+                    foreach (var (lineFrom, lineTo) in new[] { (Staa, k2bj - g_varTextHeight * (1.5 / 20.0)), (k1bj + g_varTextHeight * (1.5 / 20.0), Stab) })
+                    {
+                        if (lineFrom < lineTo)
+                        {
+                            Autodesk.AutoCAD.DatabaseServices.Line line20 = new Autodesk.AutoCAD.DatabaseServices.Line(new Autodesk.AutoCAD.Geometry.Point3d((lineFrom - Staa1 + varOriginBandf.X), (g_varTextHeight / 2) + varOriginBandf.Y, 0), new Autodesk.AutoCAD.Geometry.Point3d((lineTo - Staa1 + varOriginBandf.X), (g_varTextHeight / 2) + varOriginBandf.Y, 0));
+                            line20.Layer = keyL;
+                            line20.ColorIndex = (ushort)keyColor;
+                            wd.Geometry.Draw(line20);
+                        }
+                    }
+                }
             }
             else
             {

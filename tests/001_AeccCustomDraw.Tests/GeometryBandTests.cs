@@ -86,6 +86,19 @@ namespace AeccCustomDraw.Tests
         }
 
         [Fact]
+        public void JhViewBetweenTwoCurvesLabelsTheStraightBetweenThem()
+        {
+            var db = Open();
+            View(db, "D2").StationStart = 180;                                          // the parabola's end 190 and the circle's begin, no PVI
+            View(db, "D2").StationEnd = 280;
+            var ps = Draw(View(db, "D2"));
+            Assert.Contains(ps, p => p.Text == "i=-2.000 %");
+            Assert.Contains(ps, p => p.Text == "L=80.007M");                              // 190 to the circle's begin 270.007
+            Assert.True(HasLine(ps, 0, -1115, 7.75, -1115));                               // view start to the end marker at 190
+            Assert.True(HasLine(ps, 92.257, -1115, 100, -1115));                           // the begin marker to the view end
+        }
+
+        [Fact]
         public void ViewBetweenTwoCurvesShowsTheGradeLeavingTheCurveBeforeIt()
         {
             var db = Open();
