@@ -321,7 +321,7 @@ namespace LandXmlInEx
                     ObjectId styleId = civilDoc.Styles.SectionViewStyles.Add(item.Key);
                     using (var submodel = trans.GetObject(styleId, OpenMode.ForWrite) as SectionViewStyle)
                     {
-                        using (DBObject srcStyle = trans.GetObject(civilDoc.Styles.SectionViewStyles[item.Key], OpenMode.ForRead))
+                        using (DBObject srcStyle = trans.GetObject(dbTempDoc.Styles.SectionViewStyles[item.Key], OpenMode.ForRead))
                         {
                             submodel.CopyFrom(srcStyle);
                         }
@@ -488,6 +488,7 @@ namespace LandXmlInEx
 
                 if (ofd.ShowDialog() == DialogResult.OK)
                 {
+                    string inputFileName = ofd.FileName;
                     // FileName now points at the edited copy whenever duplicate points or the
                     // profile name were changed.
                     ofd.FileName = DeleteDuplicatePoint(ofd);
@@ -1378,7 +1379,7 @@ namespace LandXmlInEx
                     }
 
                     // The edited copy made before import is deleted after the commit.
-                    if (ofd.FileName.Contains("edited"))
+                    if (ofd.FileName != inputFileName)
                     {
                         File.Delete(ofd.FileName);
                     }

@@ -142,7 +142,7 @@ namespace LandXmlInEx
                             XElement xSurfaces = new XElement(ns + "Surfaces");
                             // 特定の名前の線形を使用してxlm配列を再作成
                             xAlignments = new XElement(ns + "Alignments",
-                                new XAttribute("name", alignmentBox.Attribute("name").Value),
+                                alignmentBox.Attribute("name"),
                                 alignmentBox.Elements().Where(item => item.Name.LocalName != "Alignment" || item == alignment)
                             );
 

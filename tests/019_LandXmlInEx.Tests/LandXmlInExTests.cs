@@ -8,6 +8,7 @@ using Autodesk.AutoCAD.Geometry;
 using Autodesk.Civil;
 using Autodesk.Civil.ApplicationServices;
 using Autodesk.Civil.DatabaseServices;
+using Autodesk.Civil.DatabaseServices.Styles;
 using Autodesk.Gis.Map;
 
 namespace LandXmlInEx.Tests
@@ -121,6 +122,35 @@ namespace LandXmlInEx.Tests
         }
 
         [Fact]
+        public void InputNamedEditedThatNeedsNoChangeIsKeptAfterTheImport()
+        {
+            var doc = XDocument.Load(Sample);
+            doc.Descendants(doc.Root.Name.Namespace + "P").Last().Value = "2010 1060 49.5";
+            var copy = Copy(doc);
+            var input = Path.Combine(Path.GetDirectoryName(copy), "roadedited.xml");
+            File.Move(copy, input);
+            var (db, _) = Run("AeccLandXMLInEx", "@file " + input);
+
+            Assert.Single(All<Alignment>(db));
+            Assert.True(File.Exists(input));
+        }
+
+        [Fact]
+        public void FileWithTwoAlignmentsInAnUnnamedContainerImportsThePickedOne()
+        {
+            var doc = XDocument.Load(Sample);
+            var a1 = doc.Descendants().Single(e => e.Name.LocalName == "Alignment");
+            var a2 = new XElement(a1);
+            a2.SetAttributeValue("name", "A2");
+            a1.AddAfterSelf(a2);
+            a1.Parent.SetAttributeValue("name", null);
+            var (db, output) = Run("AeccLandXMLInEx", "@file " + Copy(doc), "@select cbAlignment=0", "@click btnSelect");
+
+            Assert.Equal("A1", Assert.Single(All<Alignment>(db)).Name);
+            Assert.DoesNotContain("[MessageBox] Error", output);
+        }
+
+        [Fact]
         public void OkWithNoAlignmentSelectedInTheSelectionFormImportsNothing()
         {
             var doc = XDocument.Load(Sample);
@@ -210,6 +240,21 @@ namespace LandXmlInEx.Tests
             Assert.Equal(130, end.Station, 6);
             Assert.Equal(-0.02, end.GetSlope(SuperelevationCrossSegmentType.LeftOutLaneCrossSlope), 9);
             Assert.Equal(-0.02, end.GetSlope(SuperelevationCrossSegmentType.RightOutLaneCrossSlope), 9);
+        }
+
+        [Fact]
+        public void SectionViewCommandGivesBackTheRemovedStylesWithTheirSettings()
+        {
+            var host = new Host(new PeekableReader(new[] { "AeccLandXMLInEx", "@file " + Copy(XDocument.Load(Sample)), "AeccLandSectionView", "1000,1900" }), new StringWriter());
+            var db = host.NewDocument().Database;
+            var styles = CivilDocument.GetCivilDocument(db).Styles.SectionViewStyles;
+            styles.Add("MLIT_20-横断ビュー スタイル");
+            ((SectionViewStyle)styles.Add("自作").GetObject(OpenMode.ForWrite)).Description = "1:200";
+            host.Load(typeof(LandXmlInEx).Assembly);
+            host.Run();
+
+            Assert.Equal(2, All<SectionView>(db).Length);
+            Assert.Equal("1:200", ((SectionViewStyle)styles["自作"].GetObject(OpenMode.ForRead)).Description);
         }
 
         [Fact]
