@@ -171,5 +171,20 @@ namespace AeccCustomDraw.Tests
             Assert.Contains(lines, p => p.Points[0].X == 1 && p.Points[1].X == 1 && p.Points[1].Y < p.Points[0].Y); // slip 8: the step
             Assert.DoesNotContain(lines, p => p.Points[0].X == 0 && p.Points[1].X == 1 && p.Points[1].Y < p.Points[0].Y);
         }
+
+        [Fact]
+        public void InlineGradeLabelStepsBackStraightAndEndsAtItsLength()
+        {
+            Open();
+            var g = new CGPObjEx { DrawType = 2, IsLiftUp = true, Length = 40, Radius = 2, TextHeight = 2.5, Position = new Point3d(0, 0, 0) };
+            g.ShowString[0] = "i=2.000 %";
+            g.ShowString[1] = "L=40.000m";
+            var wd = new RecordingWorldDraw();
+            g.Create(wd);
+            var lines = wd.Primitives.Where(p => p.Kind == "line").ToList();
+            Assert.Equal(40, lines.Max(p => p.Points[1].X), 9);
+            Assert.Equal(2, lines.Count(p => p.Points[0].X == p.Points[1].X));                 // the step up and the step back
+            Assert.True(Text(wd.Primitives, "L=").Points[0].Y < Text(wd.Primitives, "i=").Points[0].Y); // the length below the slope
+        }
     }
 }

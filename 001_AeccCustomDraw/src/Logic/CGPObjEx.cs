@@ -252,8 +252,8 @@ namespace AeccCustomDraw.Logic
                     mtext.Rotation = 6.021385919380437;
                 }
                 // BottomCenter places the first label's text above its anchor; TopCenter on the
-                // second label places that text below its anchor. The two anchors differ only in
-                // the sign of the X offset.
+                // second label places that text below its anchor. The second anchor sits on the
+                // other side of the slope, so both offsets change sign.
                 mtext.Attachment = AttachmentPoint.BottomCenter;
 
 
@@ -268,7 +268,7 @@ namespace AeccCustomDraw.Logic
                 {
                     num7 = point3d.X + num10 / 2.0 - (num11 / 3.0) * Math.Tan(0.2617993877991494) / Math.Sqrt(1 + Math.Tan(0.2617993877991494) * Math.Tan(0.2617993877991494));
                 }
-                num8 = (point3d.Y + num13) / 2.0 + (num11 / 3.0) / Math.Sqrt(1 + Math.Tan(0.2617993877991494) * Math.Tan(0.2617993877991494));
+                num8 = (point3d.Y + num13) / 2.0 - (num11 / 3.0) / Math.Sqrt(1 + Math.Tan(0.2617993877991494) * Math.Tan(0.2617993877991494));
                 num9 = point3d.Z;
                 mtext2.Location = new Point3d(num7, num8, num9);
                 if (IsLiftUp)
@@ -283,7 +283,7 @@ namespace AeccCustomDraw.Logic
 
 
                 point3d = new Point3d(num12, num13, z);
-                num12 = point3d.X + num3;
+                num12 = point3d.X;
                 num13 = Position.Y;
                 array[3] = new Line(point3d, new Point3d(num12, num13, z));
 
