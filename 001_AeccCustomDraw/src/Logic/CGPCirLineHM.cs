@@ -106,7 +106,8 @@ namespace AeccCustomDraw.Logic
                 wd.Geometry.Draw(ac);
                 Database db = HostApplicationServices.WorkingDatabase;
                 // The hatch boundary needs database ObjectIds, so the line and arc are added to
-                // the database before the loop is appended.
+                // the database before the loop is appended. The transaction is never committed,
+                // so they and the circle are drawn, not kept.
                 using (Transaction trans = db.TransactionManager.StartTransaction())
                 {
                     BlockTable bt = trans.GetObject(db.BlockTableId, OpenMode.ForRead) as BlockTable;
@@ -137,6 +138,7 @@ namespace AeccCustomDraw.Logic
                     _hchObject.ColorIndex = Color;
                     circle.ColorIndex = Color;
                     BlockTableRecord.AppendEntity(circle);
+                    trans.AddNewlyCreatedDBObject(circle, true);
                     wd.Geometry.Draw(_hchObject);
                     wd.Geometry.Draw(circle);
                 }
