@@ -591,11 +591,13 @@ Public Module Connection
         lineRule.Items = New LayerDefinition.StrokeType() {stroke}
         lineRule.Filter = ""
         Dim scaleRange As New LayerDefinition.VectorScaleRangeType()
+        scaleRange.Items = New Object(1) {}
         scaleRange.Items(0) = New LayerDefinition.LineRuleType()
-        scaleRange.Items.SetValue(New LayerDefinition.LineRuleType() {lineRule}, 0)
+        scaleRange.Items.SetValue(New LayerDefinition.LineTypeStyleType() With {.LineRule = New LayerDefinition.LineRuleType() {lineRule}}, 0)
         scaleRange.MinScale = 0.0
         scaleRange.MaxScale = Double.MaxValue
         Dim vectorLayer As New LayerDefinition.VectorLayerDefinitionType()
+        vectorLayer.VectorScaleRange = New LayerDefinition.VectorScaleRangeType(1) {}
         vectorLayer.VectorScaleRange(0) = New LayerDefinition.VectorScaleRangeType()
         vectorLayer.VectorScaleRange.SetValue(scaleRange, 0)
 
@@ -624,8 +626,10 @@ Public Module Connection
         areaRule.Item = areaSymbol
         areaRule.LegendLabel = ""
         Dim scaleRange As New LayerDefinition.VectorScaleRangeType()
-        scaleRange.Items.SetValue(New LayerDefinition.AreaRuleType() {areaRule}, 0)
+        scaleRange.Items = New Object(1) {}
+        scaleRange.Items.SetValue(New LayerDefinition.AreaTypeStyleType1() With {.AreaRule = New LayerDefinition.AreaRuleType() {areaRule}}, 0)
         Dim vectorLayer As New LayerDefinition.VectorLayerDefinitionType()
+        vectorLayer.VectorScaleRange = New LayerDefinition.VectorScaleRangeType(1) {}
         vectorLayer.VectorScaleRange.SetValue(scaleRange, 0)
 
         Return vectorLayer
@@ -689,12 +693,12 @@ Public Module Connection
         pointTypeStyle.AllowOverpost = False
         pointTypeStyle.PointRule = New LayerDefinition.PointRuleType() {pointRule}
         Dim scaleRange As New LayerDefinition.VectorScaleRangeType()
-        ' The slots hold line rules, then area rules, then the point style; the fourth slot stays
-        ' Nothing.
+        ' The slots hold the line style, then the area style, then the point style; the fourth slot
+        ' stays Nothing.
         scaleRange.Items = New Object() {New Object, New Object,
             New Object, Nothing}
-        scaleRange.Items(0) = New LayerDefinition.LineRuleType() {lineRule}
-        scaleRange.Items(1) = New LayerDefinition.AreaRuleType() {areaRule}
+        scaleRange.Items(0) = New LayerDefinition.LineTypeStyleType() With {.LineRule = New LayerDefinition.LineRuleType() {lineRule}}
+        scaleRange.Items(1) = New LayerDefinition.AreaTypeStyleType1() With {.AreaRule = New LayerDefinition.AreaRuleType() {areaRule}}
         scaleRange.Items(2) = pointTypeStyle
         scaleRange.MinScale = 0.0
         scaleRange.MaxScale = Double.MaxValue

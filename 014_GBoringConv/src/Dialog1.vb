@@ -143,8 +143,8 @@ Public Class Dialog1
                 DataGridView1.Rows(irow).Cells(0).Value = SdfFileName(irow)
                 DataGridView1.Rows(irow).Cells(0).ToolTipText = mString
                 DataGridView1.Rows(irow).Cells(0).Selected = True
-                ' The last file's row ends selected and current here. The constructor then sets it
-                ' back to 0.
+                ' The last file's row ends selected here, but Selected does not move the current
+                ' row. The constructor then selects row 0 again.
                 iCurrentRow = irow
                 irow += 1
             Next
@@ -1099,11 +1099,12 @@ Public Class Dialog1
             End If
 
             ' SDFList gets the new file at the end, so its index matches the last filled row
-            ' SetForm builds. The current grid rows are saved under the old iCurrentRow before
-            ' SetForm and ClearCell wipe the grids.
+            ' SetForm builds, which is made the current row. The current grid rows are saved under
+            ' the old iCurrentRow before SetForm and ClearCell wipe the grids.
             SDFList.Add(FileName)   '行追加
             Call SaveImpData(iCurrentRow)
             Call SetForm()
+            DataGridView1.CurrentCell = DataGridView1.Rows(SDFList.Count - 1).Cells(0)
             iCurrentRow = DataGridView1.CurrentRow.Index
             Call ClearCell(DataGridView2)
 
@@ -1243,6 +1244,9 @@ Public Class Dialog1
     End Sub
 
     Private Sub DataGridView1_CellClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellClick
+        If e.RowIndex < 0 Then
+            Exit Sub
+        End If
         Try
             ' Saves the grid rows under the previous iCurrentRow before that index changes and the
             ' grid is cleared. Otherwise they would be lost or filed under the wrong database.

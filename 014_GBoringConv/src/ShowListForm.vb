@@ -43,8 +43,9 @@ Public Class ShowListForm
                 Case "報告書"
                     ReDim sXmlProp(0)
                     sXmlProp(0) = "報告書フォルダ名"
-                    If XnlCreate() = False Then
+                    If XnlCreate() = False OrElse sXml.Count = 0 Then
                         Me.Close()
+                        Exit Sub
                     End If
                     ' The first record's first field is the report folder name. Each path is
                     ' rebuilt as its own directory plus that folder plus REPORT.XML, e.g.

@@ -124,6 +124,69 @@ Public Class GBoringConvTests
     End Sub
 
     <Fact>
+    Public Sub ConnectAddsLayersOfCurvePolygonAndMixedClasses()
+        Dim sdf As String = Convert(NewSdf(), {Delivery})
+        Dim frm As GBoringConv.Dialog1 = Application.OpenForms.OfType(Of GBoringConv.Dialog1)().Last()
+        Dim layers As MgLayerCollection = AcMapMap.GetCurrentMap().GetLayers()
+        ' Curve and polygon, then point, curve and polygon together (the multi-geometry style).
+        For Each types As Integer() In {New Integer() {2, 4}, New Integer() {7, 7}}
+            Dim store As OSGeo.FDO.Sdf.SdfStore = OSGeo.FDO.Sdf.SdfStore.Load(sdf)
+            store.Find("ボーリング情報_FDO_1").Properties.Single(Function(p) p.Kind = "geometry").GeometryTypes = types(0)
+            store.Find("電子納品情報_FDO_1").Properties.Single(Function(p) p.Kind = "geometry").GeometryTypes = types(1)
+            store.Save(sdf)
+            For Each l As MgLayerBase In layers
+                layers.Remove(l)
+            Next
+            Assert.True(CBool(Invoke(frm, "SdfFileConnect", sdf)))
+            Assert.Equal(2, layers.Count)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ReportListClosesWhenThereIsNoReportFolder()
+        ' 報告書 on a delivery whose INDEX_D.XML is missing or names no report folder.
+        Dim empty As String = Path.Combine(Path.GetTempPath(), "gboring-noreport-" & Guid.NewGuid().ToString("N") & ".XML")
+        File.WriteAllText(empty, "<?xml version=""1.0""?><業務管理ファイル><報告書フォルダ情報/></業務管理ファイル>")
+        For Each index As String In {empty & ".missing", empty}
+            GBoringConv.ShowListForm.CurrentCom = GBoringConv.BoringContextMenu.REPT
+            GBoringConv.ShowListForm.CurrentFile = index
+            Dim list As New GBoringConv.ShowListForm()
+            Invoke(list, "ShowListForm_Load", list, EventArgs.Empty)
+            Assert.True(list.IsDisposed)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub HeaderClickKeepsTheDeliveriesOfTheCurrentDatabase()
+        Dim sdf As String = Convert(NewSdf(), {Delivery})
+        Dim frm As GBoringConv.Dialog1 = Application.OpenForms.OfType(Of GBoringConv.Dialog1)().Last()
+        Invoke(frm, "DataGridView1_CellClick", frm, New DataGridViewCellEventArgs(0, -1))
+        Invoke(frm, "Button_Update_Click", frm, EventArgs.Empty)
+        Assert.Equal(2, Rows(sdf, "ボーリング情報_FDO_1").Count)
+    End Sub
+
+    <Fact>
+    Public Sub NewDatabaseBecomesCurrentAndUpdateLeavesTheOtherOne()
+        Dim sdf As String = NewSdf()
+        Dim h As New Host(New PeekableReader(New List(Of String) From {"@file " & sdf, "@file " & Path.Combine(Delivery, "INDEX_D.XML"), "@file " & Path.Combine(Path.GetDirectoryName(sdf), "FDO_2.sdf")}), New StringWriter())
+        h.NewDocument()
+        h.Load(GetType(GBoringConv.Com).Assembly)
+        Autodesk.Gis.Map.HostMapApplicationServices.Application.ActiveProject.Projection = "JGD2K-02-7P"
+        h.RunLine("GBoringConv")
+        Dim frm As GBoringConv.Dialog1 = Application.OpenForms.OfType(Of GBoringConv.Dialog1)().Last()
+        Invoke(frm, "Button_Create_Click", frm, EventArgs.Empty)
+        Invoke(frm, "Button_Add_Click", frm, EventArgs.Empty)
+        Invoke(frm, "Button_Update_Click", frm, EventArgs.Empty)
+        h.RunLine(h.NextLine()) ' the Esc that SDF更新 sent to the command line
+        ' SDF作成 of FDO_2, then SDF更新 of the current row: the new, empty database.
+        Invoke(frm, "Button_Create_Click", frm, EventArgs.Empty)
+        Invoke(frm, "Button_Update_Click", frm, EventArgs.Empty)
+        frm.Hide()
+        Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(sdf), "FDO_2.sdf")))
+        Assert.Equal(2, Rows(sdf, "ボーリング情報_FDO_1").Count)
+    End Sub
+
+    <Fact>
     Public Sub AutoSettingTakesTheZoneOfThePrefectureOfTheAreasCentre()
         ' ベースマップ設定 → 自動設定 on a delivery in Hiroshima city and one in Yamaguchi city: both
         ' prefectures are zone III (the nearest central meridians are IV's and II's).
