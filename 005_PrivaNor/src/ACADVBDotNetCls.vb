@@ -1,4 +1,4 @@
-﻿Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.Runtime
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.EditorInput

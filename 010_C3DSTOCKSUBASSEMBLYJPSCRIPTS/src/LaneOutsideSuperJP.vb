@@ -1,4 +1,4 @@
-﻿Imports System
+Imports System
 Imports Autodesk
 Imports Autodesk.Civil
 Imports Autodesk.Civil.ApplicationServices
