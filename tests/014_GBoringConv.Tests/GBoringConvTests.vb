@@ -7,6 +7,15 @@ Public Class GBoringConvTests
         Return o.GetType().GetMethod(name, Flags).Invoke(o, args)
     End Function
 
+    ''' <summary>Runs GBoringConv in a new drawing set to zone II on the host; the converter dialog it opened.</summary>
+    Private Shared Function StartConverter(ByVal h As Host) As GBoringConv.Dialog1
+        h.NewDocument()
+        h.Load(GetType(GBoringConv.Com).Assembly)
+        Autodesk.Gis.Map.HostMapApplicationServices.Application.ActiveProject.Projection = "JGD2K-02-7P"
+        h.RunLine("GBoringConv")
+        Return Application.OpenForms.OfType(Of GBoringConv.Dialog1)().Last()
+    End Function
+
     ''' <summary>
     ''' In the host, with the drawing on zone II: GBoringConv, then the dialog's SDF作成, one
     ''' 電子納品データ追加 per delivery and SDF更新 (its question to connect answered with the first
@@ -17,12 +26,7 @@ Public Class GBoringConvTests
         For Each d As String In deliveries
             lines.Add("@file " & Path.Combine(d, "INDEX_D.XML"))
         Next
-        Dim h As New Host(New PeekableReader(lines), New StringWriter())
-        h.NewDocument()
-        h.Load(GetType(GBoringConv.Com).Assembly)
-        Autodesk.Gis.Map.HostMapApplicationServices.Application.ActiveProject.Projection = "JGD2K-02-7P"
-        h.RunLine("GBoringConv")
-        Dim frm As GBoringConv.Dialog1 = Application.OpenForms.OfType(Of GBoringConv.Dialog1)().Last()
+        Dim frm As GBoringConv.Dialog1 = StartConverter(New Host(New PeekableReader(lines), New StringWriter()))
         Invoke(frm, "Button_Create_Click", frm, EventArgs.Empty)
         For Each d As String In deliveries
             Invoke(frm, "Button_Add_Click", frm, EventArgs.Empty)
@@ -169,11 +173,7 @@ Public Class GBoringConvTests
     Public Sub NewDatabaseBecomesCurrentAndUpdateLeavesTheOtherOne()
         Dim sdf As String = NewSdf()
         Dim h As New Host(New PeekableReader(New List(Of String) From {"@file " & sdf, "@file " & Path.Combine(Delivery, "INDEX_D.XML"), "@file " & Path.Combine(Path.GetDirectoryName(sdf), "FDO_2.sdf")}), New StringWriter())
-        h.NewDocument()
-        h.Load(GetType(GBoringConv.Com).Assembly)
-        Autodesk.Gis.Map.HostMapApplicationServices.Application.ActiveProject.Projection = "JGD2K-02-7P"
-        h.RunLine("GBoringConv")
-        Dim frm As GBoringConv.Dialog1 = Application.OpenForms.OfType(Of GBoringConv.Dialog1)().Last()
+        Dim frm As GBoringConv.Dialog1 = StartConverter(h)
         Invoke(frm, "Button_Create_Click", frm, EventArgs.Empty)
         Invoke(frm, "Button_Add_Click", frm, EventArgs.Empty)
         Invoke(frm, "Button_Update_Click", frm, EventArgs.Empty)

@@ -29,6 +29,16 @@ namespace LandXmlInEx.Tests
         }
 
         /// <summary>A copy of a LandXML document in a folder of its own (the import writes its edited copy beside it).</summary>
+        /// <summary>Adds A2, a copy of the sample's alignment A1, after it; returns A1.</summary>
+        static XElement AddSecondAlignment(XDocument doc)
+        {
+            var a1 = doc.Descendants().Single(e => e.Name.LocalName == "Alignment");
+            var a2 = new XElement(a1);
+            a2.SetAttributeValue("name", "A2");
+            a1.AddAfterSelf(a2);
+            return a1;
+        }
+
         static string Copy(XDocument doc)
         {
             var dir = Path.Combine(Path.GetTempPath(), "h5-019-" + Guid.NewGuid().ToString("N"));
@@ -103,10 +113,7 @@ namespace LandXmlInEx.Tests
         public void FileWithTwoAlignmentsImportsTheOnePickedInTheSelectionForm()
         {
             var doc = XDocument.Load(Sample);
-            var a1 = doc.Descendants().Single(e => e.Name.LocalName == "Alignment");
-            var a2 = new XElement(a1);
-            a2.SetAttributeValue("name", "A2");
-            a1.AddAfterSelf(a2);
+            AddSecondAlignment(doc);
             var road = doc.Descendants().Single(e => e.Name.LocalName == "Roadway");
             var road2 = new XElement(road);
             road2.SetAttributeValue("alignmentRefs", "A2");
@@ -139,10 +146,7 @@ namespace LandXmlInEx.Tests
         public void FileWithTwoAlignmentsInAnUnnamedContainerImportsThePickedOne()
         {
             var doc = XDocument.Load(Sample);
-            var a1 = doc.Descendants().Single(e => e.Name.LocalName == "Alignment");
-            var a2 = new XElement(a1);
-            a2.SetAttributeValue("name", "A2");
-            a1.AddAfterSelf(a2);
+            var a1 = AddSecondAlignment(doc);
             a1.Parent.SetAttributeValue("name", null);
             var (db, output) = Run("AeccLandXMLInEx", "@file " + Copy(doc), "@select cbAlignment=0", "@click btnSelect");
 
@@ -154,10 +158,7 @@ namespace LandXmlInEx.Tests
         public void OkWithNoAlignmentSelectedInTheSelectionFormImportsNothing()
         {
             var doc = XDocument.Load(Sample);
-            var a1 = doc.Descendants().Single(e => e.Name.LocalName == "Alignment");
-            var a2 = new XElement(a1);
-            a2.SetAttributeValue("name", "A2");
-            a1.AddAfterSelf(a2);
+            AddSecondAlignment(doc);
             var (db, output) = Run("AeccLandXMLInEx", "@file " + Copy(doc), "@select cbAlignment=-1", "@click btnSelect");
 
             Assert.Empty(All<Alignment>(db));
