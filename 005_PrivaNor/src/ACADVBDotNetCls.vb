@@ -526,7 +526,7 @@ Public Class ACADVBDotNetCls
             For Each obj As SelectedObject In obSet
                 ' We open each object for write
                 If Not IsDBNull(obj) Then
-                    Dim qPolyline As Autodesk.Aec.DatabaseServices.Entity
+                    Dim qPolyline As Autodesk.AutoCAD.DatabaseServices.Entity
                     qPolyline =
                         pTrans.GetObject(obj.ObjectId, OpenMode.ForWrite)
                     ' Change its color

@@ -448,19 +448,21 @@ Public Class Dekigatakanri
     Public Function SelectFlineNameCommand(ByVal fname As String) As FeatureLine
 
         Dim fline As FeatureLine = Nothing
-        '地形線選択
-        fline = SelectFautureLine(fname)
+        Using tr As Transaction = Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction()
+            '地形線選択
+            fline = SelectFautureLine(fname)
 
-        If (fline = Nothing) = False Then
-            Dim strPrint As String = ""
+            If (fline = Nothing) = False Then
+                Dim strPrint As String = ""
 
-            SelectFlineNameCommand = fline
-            strPrint += vbLf & "Feauture Line(Name) : " & fline.Name & ", (Area) : " & Convert.ToString(fline.Area)
+                SelectFlineNameCommand = fline
+                strPrint += vbLf & "Feauture Line(Name) : " & fline.Name & ", (Area) : " & Convert.ToString(fline.Area)
 
-            Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage(strPrint)
-        Else
-            SelectFlineNameCommand = Nothing
-        End If
+                Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage(strPrint)
+            Else
+                SelectFlineNameCommand = Nothing
+            End If
+        End Using
     End Function
 
     Public Function GetFeautureLineArea(ByVal FlineName As String) As Double
@@ -1310,6 +1312,7 @@ Public Class Dekigatakanri
             Dim currentDb As Database = Application.DocumentManager.MdiActiveDocument.Database
             Using trans As Transaction = currentDb.TransactionManager.StartTransaction()
                 Dim objPline As FeatureLine = DirectCast(idPolyline.GetObject(OpenMode.ForWrite), FeatureLine)
+                trans.Commit()
                 Return objPline
             End Using
         End If

@@ -138,6 +138,15 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub SelectObjectsOnscreenColoursAPlainPolylineGreen()
+        Dim host As New Host(New PeekableReader({"A1"}), New StringWriter())
+        host.Open(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "example", "areas.json"))
+        host.Load(GetType(ACADVBDotNetCls).Assembly)
+        host.RunLine("SelectObjectsOnscreen")
+        Assert.Equal(3, host.Document.Database.AllObjects.OfType(Of Polyline)().First().ColorIndex)
+    End Sub
+
+    <Fact>
     Public Sub CenterPointasPlineTakesEachOfTheFourVertices()
         Dim pl As New Polyline()
         For Each p As Point2d In {New Point2d(2, 2), New Point2d(6, 3), New Point2d(5, 4), New Point2d(3, 2.5)}
