@@ -281,8 +281,8 @@ Public Class BenchJpUtilities
     End Function
     ''' <summary>
     ''' Walks the benches outward from the current point. Returns True when the final ground hit
-    ''' lies farther out than |Xrow - dRowOffset|. Leaves dSlope, bBenchNeeded and bSlopeNeeded in
-    ''' data as set for the last bench examined.
+    ''' lies farther out than |Xrow - dRowOffset * dFlip|. Leaves dSlope, bBenchNeeded and
+    ''' bSlopeNeeded in data as set for the last bench examined.
     ''' </summary>
     Public Shared Function GetSkipFlag(ByRef data As BenchJPData) As Boolean
         Dim iBenchNo As Integer
@@ -403,9 +403,10 @@ Public Class BenchJpUtilities
             If data.bBenchNeeded = True And data.bSlopeNeeded = True Then
                 iBenchNo = iBenchNo + 1
             Else
-                ' Offsets are compared as absolute values, so either side works the same. A hit at
-                ' -12 against |Xrow - dRowOffset| = 10 returns True.
-                If System.Math.Abs(oPoint2Mem.Offset) > System.Math.Abs(data.Xrow - data.dRowOffset) Then
+                ' Offsets are compared as absolute values against the boundary dRowOffset inside
+                ' Xrow on either side. On the left, a hit at -12 against |-10.5 + 0.5| = 10
+                ' returns True.
+                If System.Math.Abs(oPoint2Mem.Offset) > System.Math.Abs(data.Xrow - data.dRowOffset * data.dFlip) Then
                     GetSkipFlag = True
                 Else
                     GetSkipFlag = False
@@ -503,18 +504,18 @@ Public Class BenchJpUtilities
                                         - System.Math.Abs(data.cCutBenchWidth(iBenchNo).dvalue * data.cCutBenchSlope(iBenchNo).dvalue)
                             End If
                         Else
-                            ' In cut type 4, a negative previous grade with a current grade of
-                            ' zero or more subtracts the current drop. A previous grade of zero or
-                            ' more with a negative current grade subtracts the previous drop. Both
-                            ' negative, or previous positive with current zero, subtracts nothing.
+                            ' Cut type 4 mirrors fill with the signs turned: a positive previous
+                            ' grade with a current grade of zero or less subtracts the previous
+                            ' rise, and a previous grade of zero or less with a positive current
+                            ' grade subtracts the current rise.
                             If data.cCutBenchSlope(iBenchNo - 1).dvalue > 0.0 And data.cCutBenchSlope(iBenchNo).dvalue > 0.0 Then
                                 data.cCutHmax(iBenchNo).dvalue = data.cCutHmax(iBenchNo).dvalue _
                                         - System.Math.Abs(data.cCutBenchWidth(iBenchNo - 1).dvalue * data.cCutBenchSlope(iBenchNo - 1).dvalue) _
                                         - System.Math.Abs(data.cCutBenchWidth(iBenchNo).dvalue * data.cCutBenchSlope(iBenchNo).dvalue)
-                            ElseIf data.cCutBenchSlope(iBenchNo - 1).dvalue >= 0.0 And data.cCutBenchSlope(iBenchNo).dvalue < 0.0 Then
+                            ElseIf data.cCutBenchSlope(iBenchNo - 1).dvalue > 0.0 And data.cCutBenchSlope(iBenchNo).dvalue <= 0.0 Then
                                 data.cCutHmax(iBenchNo).dvalue = data.cCutHmax(iBenchNo).dvalue _
                                         - System.Math.Abs(data.cCutBenchWidth(iBenchNo - 1).dvalue * data.cCutBenchSlope(iBenchNo - 1).dvalue)
-                            ElseIf data.cCutBenchSlope(iBenchNo - 1).dvalue < 0.0 And data.cCutBenchSlope(iBenchNo).dvalue >= 0.0 Then
+                            ElseIf data.cCutBenchSlope(iBenchNo - 1).dvalue <= 0.0 And data.cCutBenchSlope(iBenchNo).dvalue > 0.0 Then
                                 data.cCutHmax(iBenchNo).dvalue = data.cCutHmax(iBenchNo).dvalue _
                                         - System.Math.Abs(data.cCutBenchWidth(iBenchNo).dvalue * data.cCutBenchSlope(iBenchNo).dvalue)
                             End If

@@ -136,11 +136,11 @@ epa:
                     For i = 1 To n
                         dWidth += aLaneWidthSolo(i)
                     Next
-                    ' The shoulder width plus all listed lane widths must equal Width, compared
-                    ' with no tolerance. The defaults pass: 0.5 + 3.0 = 3.5. On a mismatch n is
+                    ' The shoulder width plus all listed lane widths must equal Width, within
+                    ' 0.000001. The defaults pass: 0.5 + 3.0 = 3.5. On a mismatch n is
                     ' set to 0, so no lane break points are drawn. The error is reported only
                     ' outside Layout mode.
-                    If dWidth <> v1 Then
+                    If Math.Abs(dWidth - v1) > 0.000001 Then
                         If .Mode <> CorridorMode.Layout Then Utilities.RecordError(corridorState, CType(-2147221480, CorridorError), "LaneWidthSoloパラメーター設定エラー", "LaneOutsideSuperJP")
                         n = 0
                     End If
@@ -361,7 +361,7 @@ epa:
                 ' Add Points
                 aPoints(1) = oPoints.Add(dXCRDn(1), dYCRD(1), aCodes(1, 0))
                 aPoints(2) = oPoints.Add(dXCRDn(2), dYCRD(2), aCodes(2, 0))
-                If v5 > 0.0 Then
+                If v5 >= 0.0 Then
                     aPoints(3) = oPoints.Add(dXCRDn(3), dYCRD(3), aCodes(3, 0))
                     aPoints(4) = oPoints.Add(dXCRDn(4), dYCRD(4), aCodes(4, 0))
                 End If

@@ -64,6 +64,16 @@ Public Class SubassemblyTests
         Assert.Equal(19, s.Points.Count)
     End Sub
 
+    <Theory>
+    <InlineData("1:-4")>
+    <InlineData("2:-4")>
+    Public Sub BenchJPCutHmaxType4TakesARiseNextToAFlatBenchOutOfHmax(ByVal slope As String)
+        ' One bench rises 0.06 over its 1.5 and the other is flat: the second slope stands 7 - 0.06.
+        Dim s As CorridorState = Draw({"BenchJP", "70", "TargetDTM=現況地盤", "TargetHA=用地境界", "CutHmaxType=4", "CutBenchSlope=" & slope})
+        Assert.Contains("Bench_In_Cut", s.Points(3).Codes)
+        Assert.Equal(13.94, s.Points(3).Elevation, 6)
+    End Sub
+
     <Fact>
     Public Sub WallAfterBenchJPStandsAtItsRightOfWayPoint()
         Dim s As CorridorState = Draw({"BenchJP", "96", "TargetDTM=現況地盤", "TargetHA=用地境界", "UseRetainWall=1"},
@@ -101,6 +111,8 @@ Public Class SubassemblyTests
         For i As Integer = 0 To right.Points.Count - 1
             AssertPoint(left.Points(i), -right.Points(i).Offset, right.Points(i).Elevation)
         Next
+        ' RowOffset 4 sets the wall 8 out on either side, short of the slope's reach to the ground at 15.13.
+        Assert.Equal(0, DrawOn(mirrored, bench.Concat({"RowOffset=4", "Side=1"}).ToArray()).Points.Count)
     End Sub
 
     <Fact>
@@ -121,6 +133,22 @@ Public Class SubassemblyTests
         AssertPoint(s.Points.Single(Function(p) p.Codes.Contains("SH_In")), 0.5, -0.02)
         Dim e As CorridorMessage = s.Messages.Single()
         Assert.Equal({"Error", "-2147221484", "Width", "LaneOutsideSuperJP"}, {e.Level, CStr(e.Number), e.Description, e.Source})
+    End Sub
+
+    <Fact>
+    Public Sub LaneBreaksAtDecimalWidthsThatAddUpToWidth()
+        ' 0.5 + 1.1 + 1.1 + 1.1 is 3.8000000000000003 in binary.
+        Dim s As CorridorState = Draw({"LaneOutsideSuperJP", "100", "Width=3.8", "LaneWidthSolo=1.1,1.1,1.1"})
+        Assert.Empty(s.Messages)
+        AssertPoint(s.Points.Single(Function(p) p.Codes.Contains("Lane2")), 2.7, -0.108)
+    End Sub
+
+    <Fact>
+    Public Sub LaneWithoutPave1LayerDrawsEveryShape()
+        Dim s As CorridorState = Draw({"LaneOutsideSuperJP", "100", "Pave1Depth=0"})
+        Assert.Empty(s.Messages)
+        AssertPoint(s.Points(3), 3.5, -0.14, "ETW_Pave1")
+        Assert.Equal(5, s.Shapes.Count)
     End Sub
 
     <Fact>
