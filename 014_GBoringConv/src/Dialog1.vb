@@ -348,7 +348,7 @@ Public Class Dialog1
                         ' keeps the value from an earlier read.
                         For iMode = 0 To UBound(ElemName2, 1)
                             If reader.Name = ElemName2(iMode, 0) Then
-                                reader.ReadEndElement() '終了要素と対応していない場合は飛ばす。
+                                ElmString = "" '空要素は空文字列とする。
                                 ElemName2(iMode, 2) = ElmString
                                 Exit For
                             End If
@@ -448,9 +448,12 @@ Public Class Dialog1
 
                 For iMode = 0 To UBound(ElemName1, 1)
                     If reader.Name = ElemName1(iMode, 0) Then
-                        reader.Read()
-                        reader.IsStartElement()
-                        ElmString = reader.ReadString()
+                        ElmString = "" '空要素は空文字列とする。
+                        If Not reader.IsEmptyElement Then
+                            reader.Read()
+                            reader.IsStartElement()
+                            ElmString = reader.ReadString()
+                        End If
                         ElemName1(iMode, 2) = ElmString
                         ElementFlag = True
                         Exit For
@@ -735,14 +738,15 @@ Public Class Dialog1
 
                     ' Column 3 holds the delivery's folder (see Button_Add); Set_BaseMap.LocalPath
                     ' joins it with the file's relative path in the file system's own form.
+                    XmlIndexRead(Set_BaseMap.LocalPath(DataGridView2.Rows(SheetNo).Cells(3).Value, XmlIndexFile))
+                    ' XmlIndexRead fills the index values first, also for a delivery without
+                    ' BORING.XML. The ID and 業務略称 are then replaced with IdNo and the grid's
+                    ' editable 略称 cell.
+                    ElemName2(0, 2) = Format(IdNo)
+                    ElemName2(2, 2) = DataGridView2.Rows(SheetNo).Cells(1).Value
                     If System.IO.File.Exists(Set_BaseMap.LocalPath(DataGridView2.Rows(SheetNo).Cells(3).Value, XmlBoringFile)) Then
 
                         reader = XnlCreate(Set_BaseMap.LocalPath(DataGridView2.Rows(SheetNo).Cells(3).Value, XmlBoringFile))
-                        XmlIndexRead(Set_BaseMap.LocalPath(DataGridView2.Rows(SheetNo).Cells(3).Value, XmlIndexFile))
-                        ' XmlIndexRead fills the index values first. The ID and 業務略称 are then
-                        ' replaced with IdNo and the grid's editable 略称 cell.
-                        ElemName2(0, 2) = Format(IdNo)
-                        ElemName2(2, 2) = DataGridView2.Rows(SheetNo).Cells(1).Value
                         ' COREPIC must be reset before each row, since XmlPicRead grows it from
                         ' UBound. For an empty array UBound is -1, so the first photo lands at
                         ' index 0.
@@ -1237,6 +1241,8 @@ Public Class Dialog1
                 End If
                 rtArray.Clear()
                 rtArray = Nothing
+            Else
+                MsgBox("SDFファイルを更新できませんでした。" + vbCrLf + sdfFile, MsgBoxStyle.Exclamation, "SDFファイルの更新")
             End If
         Catch ex As Exception
 
@@ -1361,8 +1367,8 @@ Public Class Dialog1
 
                 ' Takes the File property from the feature source XML. For example,
                 ' "<Name>File</Name><Value>C:\db\FDO_1.sdf</Value>" gives "C:\db\FDO_1.sdf". A
-                ' layer without that tag makes Remove throw, and the whole result becomes an empty
-                ' list.
+                ' layer without that tag is skipped.
+                If value.IndexOf("<Name>File</Name>") < 0 Then Continue For
                 value = value.Remove(0, value.IndexOf("<Name>File</Name>"))
                 value = value.Remove(0, value.IndexOf("<Value>") + 7)
                 value = value.Remove(value.IndexOf("</Value>"))

@@ -103,7 +103,9 @@ Public Class GBoringConvTests
     Public Sub DeliveryWithoutBoringXmlAddsOnlyItsIndexRecord()
         Dim bare As String = Path.Combine(Path.GetTempPath(), "gboring-bare-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(bare)
-        File.Copy(Path.Combine(Delivery, "INDEX_D.XML"), Path.Combine(bare, "INDEX_D.XML"))
+        ' Its own 業務名称 and 受注者名.
+        Dim sjis As System.Text.Encoding = System.Text.Encoding.GetEncoding("shift_jis")
+        File.WriteAllText(Path.Combine(bare, "INDEX_D.XML"), File.ReadAllText(Path.Combine(Delivery, "INDEX_D.XML"), sjis).Replace("博多駅周辺", "天神").Replace("九州地質", "福岡地質"), sjis)
         Dim sdf As String = Convert(NewSdf(), {bare, Delivery})
 
         Dim borings As List(Of Dictionary(Of String, Object)) = Rows(sdf, "ボーリング情報_FDO_1")
@@ -113,6 +115,53 @@ Public Class GBoringConvTests
         Dim index As List(Of Dictionary(Of String, Object)) = Rows(sdf, "電子納品情報_FDO_1")
         Assert.Equal(2, index.Count)
         Assert.StartsWith(bare, CStr(index.Single(Function(r) CInt(r("id")) = 1)("path")))
+        Assert.Equal("天神地質調査業務", index.Single(Function(r) CInt(r("id")) = 1)("業務名称"))
+        Assert.Equal("福岡地質株式会社", index.Single(Function(r) CInt(r("id")) = 1)("受注者名"))
+    End Sub
+
+    <Fact>
+    Public Sub SelfClosingIndexAndBoringFieldsAreReadAsEmpty()
+        ' A second delivery whose index has an empty 受注者名 and whose borings an empty 柱状図区分.
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "gboring-empty-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(dir, "BORING"))
+        Dim sjis As System.Text.Encoding = System.Text.Encoding.GetEncoding("shift_jis")
+        File.WriteAllText(Path.Combine(dir, "INDEX_D.XML"), File.ReadAllText(Path.Combine(Delivery, "INDEX_D.XML"), sjis).Replace("<受注者名>九州地質株式会社</受注者名>", "<受注者名/>"), sjis)
+        File.WriteAllText(Path.Combine(dir, "BORING", "BORING.XML"), File.ReadAllText(Path.Combine(Delivery, "BORING", "BORING.XML"), sjis).Replace("<柱状図区分>土質</柱状図区分>", "<柱状図区分/>"), sjis)
+        Dim sdf As String = Convert(NewSdf(), {Delivery, dir})
+
+        Assert.Equal("", Rows(sdf, "電子納品情報_FDO_1").Single(Function(r) CInt(r("id")) = 2)("受注者名"))
+        Dim b1 As Dictionary(Of String, Object) = Rows(sdf, "ボーリング情報_FDO_1").Single(Function(r) CInt(r("電子納品情報ID")) = 2 AndAlso CStr(r("ボーリング名")) = "B-1")
+        Assert.Equal("", b1("柱状図区分"))
+        Assert.Equal("BED0001.XML", b1("ボーリング交換用データファイル名"))
+    End Sub
+
+    <Fact>
+    Public Sub ConnectedSdfIsFoundBesideALayerWhoseSourceHasNoFile()
+        Dim sdf As String = Convert(NewSdf(), {Delivery})
+        Dim layers As MgLayerCollection = AcMapMap.GetCurrentMap().GetLayers()
+        Dim rs As New MgResourceService()
+        Dim put As Action(Of String, String) = Sub(id, xml) rs.SetResource(New MgResourceIdentifier(id), New MgByteSource(System.Text.Encoding.UTF8.GetBytes(xml), System.Text.Encoding.UTF8.GetByteCount(xml)).GetReader(), Nothing)
+        Dim source As String = layers.GetItem(0).GetFeatureSourceId()
+        ' A layer over a second feature source, which then names a server instead of a file.
+        put("Library://Other.FeatureSource", rs.GetResourceContent(New MgResourceIdentifier(source)).ToString())
+        put("Library://Other.LayerDefinition", rs.GetResourceContent(layers.GetItem(0).GetLayerDefinition()).ToString().Replace(source, "Library://Other.FeatureSource"))
+        layers.Add(AcMapLayer.Create(New MgResourceIdentifier("Library://Other.LayerDefinition"), rs))
+        put("Library://Other.FeatureSource", rs.GetResourceContent(New MgResourceIdentifier(source)).ToString().Replace("<Name>File</Name>", "<Name>FeatureServer</Name>"))
+
+        Assert.Equal({sdf}, GBoringConv.Dialog1.GetConnectSDF().Cast(Of String)().ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub UpdateThatCannotConvertTheBoringsSaysSo()
+        Dim output As New StringWriter()
+        Dim frm As GBoringConv.Dialog1 = StartConverter(New Host(New PeekableReader(New List(Of String) From {"@file " & NewSdf(), "@file " & Path.Combine(Delivery, "INDEX_D.XML")}), output))
+        ' A drawing on UTM: no plane rectangular zone to convert the latitudes and longitudes to.
+        Autodesk.Gis.Map.HostMapApplicationServices.Application.ActiveProject.Projection = "UTM84-52N"
+        Invoke(frm, "Button_Create_Click", frm, EventArgs.Empty)
+        Invoke(frm, "Button_Add_Click", frm, EventArgs.Empty)
+        Invoke(frm, "Button_Update_Click", frm, EventArgs.Empty)
+        frm.Hide()
+        Assert.Contains("[MessageBox] SDFファイルの更新", output.ToString())
     End Sub
 
     <Fact>
