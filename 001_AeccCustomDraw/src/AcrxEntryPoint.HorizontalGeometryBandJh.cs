@@ -1284,12 +1284,12 @@ namespace AeccCustomDraw
 
                                 // The end marker uses a strict comparison on both sides, unlike
                                 // the start test. A group ending exactly at either range limit
-                                // gets no marker. The type read here is that of the entity before
-                                // the out-spiral.
+                                // gets no marker. The type read here is that of the entity after
+                                // the group.
                                 if (dbStationMax2 > dbStationStart && dbStationMax2 < dbStationEnd)
                                 {
                                     int iAfterEntityId = 0;
-                                    iAfterEntityId = pSpiralOut2.EntityBefore;
+                                    iAfterEntityId = pSCS2.EntityAfter;
                                     pPreEntity = null;
                                     if (iAfterEntityId <= nCount2 && iAfterEntityId > 0)
                                     {

@@ -44,5 +44,15 @@ namespace AeccCustomDraw.Tests
             Assert.Equal(182.25, fill.Points.Max(q => q.X), 3);
             Assert.Equal(before, ((BlockTableRecord)db.CurrentSpaceId.GetObject(OpenMode.ForRead)).Cast<ObjectId>().Count()); // nothing left in model space
         }
+
+        [Fact]
+        public void SpiralGroupFollowedByATangentEndsWithALeftHalfFilledMarker()
+        {
+            var db = OpenWithAlignment("[{'Type':'Line','Start':[0.0,0.0],'Direction':0.0,'Length':100.0},{'Type':'SpiralCurveSpiral','Parts':["
+                + "{'Type':'Spiral','RadiusIn':0,'RadiusOut':200.0,'Length':40.0,'Turn':'Left'},{'Type':'Arc','Radius':200.0,'Length':80.0,'Turn':'Left'},"
+                + "{'Type':'Spiral','RadiusIn':200.0,'RadiusOut':0,'Length':40.0,'Turn':'Left'}]},{'Type':'Line','Length':140.0}]");
+            var ps = Draw(View(db, "D2"));                       // group 100–260, then a tangent: HatchType 2 at 260
+            Assert.Contains(ps, p => p.Kind == "polygon" && p.Points.All(q => q.X > 257.74 && q.X < 260.001 && Math.Abs(q.Y + 1145) < 2.26));
+        }
     }
 }
