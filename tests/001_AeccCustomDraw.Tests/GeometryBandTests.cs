@@ -186,5 +186,20 @@ namespace AeccCustomDraw.Tests
             Assert.Equal(2, lines.Count(p => p.Points[0].X == p.Points[1].X));                 // the step up and the step back
             Assert.True(Text(wd.Primitives, "L=").Points[0].Y < Text(wd.Primitives, "i=").Points[0].Y); // the length below the slope
         }
+
+        [Fact]
+        public void SpanSymbolWithoutFullCirclesCutsShortEndsAndKeepsRoomyOnes()
+        {
+            Open();
+            var g = new CGPObjectX { Length = 14, Radius = 4, TextHeight = 2.5 };        // text 10 + gaps 2 + 4 is 2 more than 14
+            var wd = new RecordingWorldDraw();
+            g.Create(wd);                                                               // IsDrawCircle false, centred
+            Assert.Equal(new[] { 0.0, 0, 14, 14 }, wd.Primitives.Where(p => p.Kind == "arc").Select(p => p.Points[0].X).OrderBy(x => x)); // cut at both ends
+            Assert.True(HasLine(wd.Primitives, 12, 0, 13, 0));                          // from the break to the end chord
+            g = new CGPObjectX { Length = 20, Radius = 4, TextHeight = 2.5 };
+            wd = new RecordingWorldDraw();
+            g.Create(wd);
+            Assert.Equal(2, wd.Primitives.Count(p => p.Kind == "circle"));               // room enough: whole circles
+        }
     }
 }

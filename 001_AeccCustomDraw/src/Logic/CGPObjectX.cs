@@ -131,7 +131,10 @@ namespace AeccCustomDraw.Logic
                 flag = true;
             }
 
-            int num7 = 1;
+            // Full circles when IsDrawCircle is set or the span leaves room for them (flag); the
+            // offset layouts take that branch too. Otherwise the centred layout cuts both end
+            // circles by the shortfall num3 into arc and chord pieces.
+            int num7 = IsDrawCircle || flag ? 1 : 0;
             double num8 = 0.0;
             double num9 = 0.0;
             double num10 = 0.0;
@@ -180,7 +183,7 @@ namespace AeccCustomDraw.Logic
             }
 
             int num17 = 0;
-            if (num7 != 0)
+            if (num7 != 0 || IsLeft || IsRight)
             {
                 if (IsDrawFirst)
                 {
@@ -765,7 +768,8 @@ namespace AeccCustomDraw.Logic
 
                 if (IsDrawLast)
                 {
-                    pt = new Point3d(num14, num15, num16);
+                    num14 = pt.X;
+                    num15 = pt.Y;
                     arc3 = new Arc(pt, Radius / 2.0, System.Math.Acos((Radius - num3) / Radius), System.Math.PI - System.Math.Acos((Radius - num3) / Radius));
                     arc4 = new Arc(pt, Radius / 2.0, System.Math.PI + System.Math.Acos((Radius - num3) / Radius), System.Math.PI * 2.0 - System.Math.Acos((Radius - num3) / Radius));
                 }
@@ -840,17 +844,17 @@ namespace AeccCustomDraw.Logic
                 }
 
                 num13 = vector3d.Z;
-                lineBs[2] = new Line(new Point3d(num8, num9, num10), new Point3d(num11, num12, num13));
+                lineBs[2] = new Line(pp, new Point3d(num11, num12, num13));
                 pp = new Point3d(num11, num12, num13);
-                num11 = num8;
+                num11 = pp.X;
                 num12 = Position.Y;
                 num13 = vector3d.Z;
-                lineBs[3] = new Line(new Point3d(num8, num9, num10), new Point3d(num11, num12, num13));
+                lineBs[3] = new Line(pp, new Point3d(num11, num12, num13));
                 pp = new Point3d(num11, num12, num13);
-                num11 = num8 + num2;
+                num11 = pp.X + num2;
                 num12 = Position.Y;
                 num13 = vector3d.Z;
-                lineBs[4] = new Line(new Point3d(num8, num9, num10), new Point3d(num11, num12, num13));
+                lineBs[4] = new Line(pp, new Point3d(num11, num12, num13));
                 if (IneColor != 0)
                 {
                     lineBs[0].ColorIndex = IneColor;
@@ -943,9 +947,9 @@ namespace AeccCustomDraw.Logic
                 mText4.Attachment = AttachmentPoint.MiddleCenter;
             }
 
-            // IsDrawCircle chooses full circles at the ends. Otherwise the arc and chord pieces
-            // are used, and only in the centred layout.
-            if (IsDrawCircle)
+            // num7 chooses full circles at the ends. Otherwise the arc and chord pieces are used,
+            // and only in the centred layout.
+            if (num7 != 0)
             {
                 if (IsDrawFirst)
                 {
@@ -1015,6 +1019,10 @@ namespace AeccCustomDraw.Logic
                     BlockTableRecord.AppendEntity(arc2);
                     BlockTableRecord.AppendEntity(line);
                     BlockTableRecord.AppendEntity(line1);
+                    acTrans.AddNewlyCreatedDBObject(arc, true);
+                    acTrans.AddNewlyCreatedDBObject(arc2, true);
+                    acTrans.AddNewlyCreatedDBObject(line, true);
+                    acTrans.AddNewlyCreatedDBObject(line1, true);
                 }
             }
 
@@ -1112,7 +1120,10 @@ namespace AeccCustomDraw.Logic
                 flag = true;
             }
 
-            int num7 = 1;
+            // Full circles when IsDrawCircle is set or the span leaves room for them (flag); the
+            // offset layouts take that branch too. Otherwise the centred layout cuts both end
+            // circles by the shortfall num3 into arc and chord pieces.
+            int num7 = IsDrawCircle || flag ? 1 : 0;
             double num8 = 0.0;
             double num9 = 0.0;
             double num10 = 0.0;
@@ -1155,7 +1166,7 @@ namespace AeccCustomDraw.Logic
             }
 
             int num17 = 0;
-            if (num7 != 0)
+            if (num7 != 0 || IsLeft || IsRight)
             {
                 if (IsDrawFirst)
                 {
@@ -1704,7 +1715,8 @@ namespace AeccCustomDraw.Logic
 
                 if (IsDrawLast)
                 {
-                    pt = new Point3d(num14, num15, num16);
+                    num14 = pt.X;
+                    num15 = pt.Y;
                     arc3 = new Arc(pt, Radius / 2.0, System.Math.Acos((Radius - num3) / Radius), System.Math.PI - System.Math.Acos((Radius - num3) / Radius));
                     arc4 = new Arc(pt, Radius / 2.0, System.Math.PI + System.Math.Acos((Radius - num3) / Radius), System.Math.PI * 2.0 - System.Math.Acos((Radius - num3) / Radius));
                 }
@@ -1779,17 +1791,17 @@ namespace AeccCustomDraw.Logic
                 }
 
                 num13 = vector3d.Z;
-                lineBs[2] = new Line(new Point3d(num8, num9, num10), new Point3d(num11, num12, num13));
+                lineBs[2] = new Line(pp, new Point3d(num11, num12, num13));
                 pp = new Point3d(num11, num12, num13);
-                num11 = num8;
+                num11 = pp.X;
                 num12 = Position.Y;
                 num13 = vector3d.Z;
-                lineBs[3] = new Line(new Point3d(num8, num9, num10), new Point3d(num11, num12, num13));
+                lineBs[3] = new Line(pp, new Point3d(num11, num12, num13));
                 pp = new Point3d(num11, num12, num13);
-                num11 = num8 + num2;
+                num11 = pp.X + num2;
                 num12 = Position.Y;
                 num13 = vector3d.Z;
-                lineBs[4] = new Line(new Point3d(num8, num9, num10), new Point3d(num11, num12, num13));
+                lineBs[4] = new Line(pp, new Point3d(num11, num12, num13));
                 if (IneColor != 0)
                 {
                     lineBs[0].ColorIndex = IneColor;
@@ -1875,7 +1887,7 @@ namespace AeccCustomDraw.Logic
                 mText4.Attachment = AttachmentPoint.MiddleCenter;
             }
 
-            if (IsDrawCircle)
+            if (num7 != 0)
             {
                 if (IsDrawFirst)
                 {
