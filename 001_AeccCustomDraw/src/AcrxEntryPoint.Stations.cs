@@ -998,8 +998,8 @@ namespace AeccCustomDraw
         {
             string retstr;
             retstr = string.Empty;
-            string tmpp1 = new string("                      ".ToCharArray());
-            CADCommon.AcdbAngToS(val, 1, -1, tmpp1);
+            System.Text.StringBuilder tmpp1 = new System.Text.StringBuilder("                      ");
+            CADCommon.AcdbAngToS(val, 1, -1, tmpp1, (UIntPtr)tmpp1.Capacity);
             retstr = string.Format("{0}", tmpp1).Trim(new char[] { ' ' }).Trim(new char[] { '\0' });
             return retstr;
         }

@@ -17,7 +17,7 @@ namespace AeccCustomDraw.Common
   ExactSpelling = true, CharSet = System.Runtime.InteropServices.CharSet.Unicode,
   EntryPoint = "?acdbAngToS@@YAHNHHPEA_W_K@Z",
   CallingConvention = System.Runtime.InteropServices.CallingConvention.Cdecl)]
-        public static extern PromptStatus AcdbAngToS(double v, int unit, int prec, string str);
+        public static extern PromptStatus AcdbAngToS(double v, int unit, int prec, System.Text.StringBuilder str, UIntPtr nBufLen);
         /// <summary>
         /// style must point to a native AcGiTextStyle, filled from the text style named styleName.
         /// </summary>
