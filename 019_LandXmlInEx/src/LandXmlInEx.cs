@@ -250,11 +250,11 @@ namespace LandXmlInEx
                                     using (SampleLine parentSampleLine = tr.GetObject(sectionView.ParentEntityId, OpenMode.ForWrite) as SampleLine)
                                     {
                                         double staOfSampleline = parentSampleLine.Station;
-                                        double nearestDistance = staOfSampleline;
+                                        double nearestDistance = staOfSampleline - alignment.StartingStation;
 
                                         // The distance is kept inside the alignment by 0.001 at
                                         // both ends, so the point and derivative queries stay in
-                                        // range. For example, station 0 becomes 0.001, and station
+                                        // range. For example, distance 0 becomes 0.001, and distance
                                         // 500 on a 500-long alignment becomes 499.999.
                                         if (nearestDistance == 0)
                                         {
@@ -697,7 +697,10 @@ namespace LandXmlInEx
                                     string title = "警告";
                                     MessageBoxButtons buttons = MessageBoxButtons.OKCancel;
                                     MessageBoxIcon icon = MessageBoxIcon.Warning;
-                                    MessageBox.Show(text, title, buttons, icon);
+                                    if (MessageBox.Show(text, title, buttons, icon) == DialogResult.Cancel)
+                                    {
+                                        return;
+                                    }
                                 }
 
                                 var projectPhase = ((IEnumerable<object>)document.XPathEvaluate(".//prefix:Alignments/prefix:Feature/prefix:Property[@label='designGmType']/@value", namespaceManager)).FirstOrDefault();
@@ -1041,7 +1044,7 @@ namespace LandXmlInEx
                                                     using (Alignment alignment = tr.GetObject(alignmentId, OpenMode.ForRead) as Alignment)
                                                     {
                                                         double staVal = Convert.ToDouble(sta.Value);
-                                                        Point3d pntAtDist = alignment.GetPointAtDist(staVal);
+                                                        Point3d pntAtDist = alignment.GetPointAtDist(staVal - alignment.StartingStation);
                                                         Point2d pointAtDist = pntAtDist.Convert2d(new Plane());
 
                                                         Point2d leftPnt = Point2d.Origin;
@@ -1546,7 +1549,7 @@ namespace LandXmlInEx
                 CivilDocument civilDoc = CivilApplication.ActiveDocument;
 
                 //// 方向角
-                UDPClassification udpClassification = civilDoc.PointUDPClassifications.Add("方向角");
+                UDPClassification udpClassification = civilDoc.PointUDPClassifications.Contains("方向角") ? null : civilDoc.PointUDPClassifications.Add("方向角");
 
                 AttributeTypeInfoDouble doubleType = new AttributeTypeInfoDouble("tangentDirectionAngle")
                 {
@@ -1563,14 +1566,15 @@ namespace LandXmlInEx
                 };
 
                 //// 累距
-                UDPClassification udpClassification2 = civilDoc.PointUDPClassifications.Add("累加距離標");
+                UDPClassification udpClassification2 = civilDoc.PointUDPClassifications.Contains("累加距離標") ? null : civilDoc.PointUDPClassifications.Add("累加距離標");
                 AttributeTypeInfoString strType = new AttributeTypeInfoString("sta")
                 {
                     Description = "累加距離標",
                 };
 
-                _ = udpClassification.CreateUDP(doubleType);
-                _ = udpClassification2.CreateUDP(strType);
+                // A classification kept from an earlier import already holds its UDP.
+                _ = udpClassification?.CreateUDP(doubleType);
+                _ = udpClassification2?.CreateUDP(strType);
 
                 ObjectId id = civilDoc.PointGroups.AllPointsPointGroupId;
                 // The all-points group is set to show the direction angle classification.
@@ -1602,27 +1606,20 @@ namespace LandXmlInEx
             var clOffSetAttribute = ((IEnumerable<object>)landxml.XPathEvaluate(".//prefix:Alignments/prefix:Alignment/prefix:CrossSects/prefix:CrossSect/prefix:Feature/prefix:Property[@label='clOffset']/@value", namespaceManager)).ToList();
             var fhOffSetAttribute = ((IEnumerable<object>)landxml.XPathEvaluate(".//prefix:Alignments/prefix:Alignment/prefix:CrossSects/prefix:CrossSect/prefix:Feature/prefix:Property[@label='fhOffset']/@value", namespaceManager)).ToList();
 
+            // One entry per Feature giving either offset, in file order.
+            var offSetFeatures = ((IEnumerable<object>)landxml.XPathEvaluate(".//prefix:Alignments/prefix:Alignment/prefix:CrossSects/prefix:CrossSect/prefix:Feature[prefix:Property[@label='clOffset' or @label='fhOffset']]", namespaceManager)).ToList();
+            offSetFeatures.ForEach(_ => clOffSet.Add(new double[] { 0, 0 }));
+
             foreach (var item in clOffSetAttribute)
             {
-                // Each entry is [clOffset, fhOffset]. The fh values are matched to cl values by
-                // index; when no cl exists, each fh gets a cl of 0.
-                double[] clOffSet2 = new double[] { double.Parse(((XAttribute)item).Value), 0 };
-                clOffSet.Add(clOffSet2);
+                // Each entry is [clOffset, fhOffset], both from the same Feature; a value the
+                // Feature leaves out is 0.
+                clOffSet[offSetFeatures.IndexOf(((XAttribute)item).Parent.Parent)][0] = double.Parse(((XAttribute)item).Value);
             }
 
-            int count = 0;
             foreach (var item in fhOffSetAttribute)
             {
-                if (clOffSetAttribute.Count == 0)
-                {
-                    double[] clOffSet2 = new double[] { 0, double.Parse(((XAttribute)item).Value) };
-                    clOffSet.Add(clOffSet2);
-                }
-                else
-                {
-                    clOffSet[count][1] = double.Parse(((XAttribute)item).Value);
-                    count++;
-                }
+                clOffSet[offSetFeatures.IndexOf(((XAttribute)item).Parent.Parent)][1] = double.Parse(((XAttribute)item).Value);
             }
 
             if (clOffSet.Count != 0)

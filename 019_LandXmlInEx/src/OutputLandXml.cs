@@ -150,17 +150,17 @@ namespace LandXmlInEx
                             foreach (XElement cgPont in CgPoints)
                             {
                                 // A CgPoints group is kept only when its desc equals the alignment
-                                // name; a group without desc throws here. Each match replaces the
+                                // name; a group without desc is skipped. Each match replaces the
                                 // last, so only the last matching group is written. The Where
                                 // condition is already true inside this branch, so all children
                                 // are kept.
-                                string cgPointDesc = cgPont.Attribute("desc").Value;
+                                string cgPointDesc = (string)cgPont.Attribute("desc");
 
-                                if (cgPointDesc.Equals(lineName))
+                                if (lineName.Equals(cgPointDesc))
                                 {
                                     // CogoPointの要素
                                     xCgPoints = new XElement(ns + "CgPoints",
-                                        new XAttribute("name", cgPont.Attribute("name").Value),
+                                        cgPont.Attribute("name"),
                                         new XAttribute("desc", cgPont.Attribute("desc").Value),
                                         cgPont.Elements().Where(item => cgPointDesc == lineName)
                                     );
@@ -193,9 +193,9 @@ namespace LandXmlInEx
                             {
                                 // Surfaces containers are matched on their own name attribute; the
                                 // last match wins.
-                                string sfName = surface.Attribute("name").Value; ;
+                                string sfName = (string)surface.Attribute("name"); ;
 
-                                if (sfName.Equals(lineName))
+                                if (lineName.Equals(sfName))
                                 {
                                     // Surfacesの要素
                                     xSurfaces = new XElement(ns + "Surfaces",

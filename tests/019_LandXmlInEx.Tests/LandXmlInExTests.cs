@@ -155,6 +155,24 @@ namespace LandXmlInEx.Tests
         }
 
         [Fact]
+        public void FileWithTwoAlignmentsAndOptionalNamesLeftOutImportsThePickedOne()
+        {
+            var doc = XDocument.Load(Sample);
+            XNamespace ns = doc.Root.Name.Namespace;
+            AddSecondAlignment(doc);
+            var cg = doc.Root.Element(ns + "CgPoints");
+            cg.SetAttributeValue("name", null);
+            cg.AddAfterSelf(new XElement(ns + "CgPoints"));
+            doc.Root.Element(ns + "Surfaces").SetAttributeValue("name", null);
+            var (db, output) = Run("AeccLandXMLInEx", "@file " + Copy(doc), "@select cbAlignment=0", "@click btnSelect");
+
+            Assert.Equal("A1", Assert.Single(All<Alignment>(db)).Name);
+            Assert.DoesNotContain("[MessageBox] Error", output);
+            var written = XDocument.Load(Path.Combine(Path.GetTempPath(), "newlandxml.xml"));
+            Assert.Equal(5, written.Root.Element(ns + "CgPoints").Elements(ns + "CgPoint").Count());
+        }
+
+        [Fact]
         public void OkWithNoAlignmentSelectedInTheSelectionFormImportsNothing()
         {
             var doc = XDocument.Load(Sample);
@@ -163,6 +181,47 @@ namespace LandXmlInEx.Tests
 
             Assert.Empty(All<Alignment>(db));
             Assert.DoesNotContain("Exception", output);
+        }
+
+        [Fact]
+        public void SecondImportIntoTheSameDrawingIsCommitted()
+        {
+            var file = Copy(XDocument.Load(Sample));
+            var (db, output) = Run("AeccLandXMLInEx", "@file " + file, "AeccLandXMLInEx", "@file " + file);
+
+            Assert.DoesNotContain("[MessageBox] Error", output);
+            Assert.Equal(4, All<SampleLine>(db).Length);
+        }
+
+        [Fact]
+        public void CrossSectionsOfAnAlignmentStartingAt1000GetPointsSampleLinesAndSolidsAtTheirStations()
+        {
+            var doc = XDocument.Load(Sample);
+            XNamespace ns = doc.Root.Name.Namespace;
+            doc.Descendants(ns + "Alignment").Single().SetAttributeValue("staStart", "1000");
+            foreach (var c in doc.Descendants(ns + "CrossSect")) c.SetAttributeValue("sta", (double)c.Attribute("sta") + 1000);
+            doc.Descendants(ns + "CrossSectSurf").Remove();
+            var (db, _) = Run("AeccLandXMLInEx", "@file " + Copy(doc), "AeccLandSectionView", "1000,1900", "AeccAddObjectToSectionView", "ALL");
+
+            Assert.Equal(new[] { "No.1:1020", "No.3:1060" }, All<SampleLine>(db).Select(s => s.Name + ":" + s.Station));
+            var cl = All<CogoPoint>(db).Single(p => p.PointName.StartsWith("sta1020"));
+            Assert.Equal(1020, cl.Easting, 6);
+            // On the first tangent (due east) each solid is 0.2 long in X.
+            Assert.All(All<Solid3d>(db).Where(s => s.GeometricExtents.MaxPoint.X < 1030), s => Assert.Equal(0.2, s.GeometricExtents.MaxPoint.X - s.GeometricExtents.MinPoint.X, 6));
+        }
+
+        [Fact]
+        public void CrossSectionsGivingOnlyOneOfTheOffsetsDrawEachOwnPair()
+        {
+            var doc = XDocument.Load(Sample);
+            XNamespace ns = doc.Root.Name.Namespace;
+            doc.Descendants(ns + "CrossSect").Last().AddFirst(new XElement(ns + "Feature",
+                new XElement(ns + "Property", new XAttribute("label", "fhOffset"), new XAttribute("value", "0.3"))));
+            var (db, output) = Run("AeccLandXMLInEx", "@file " + Copy(doc));
+
+            Assert.DoesNotContain("[MessageBox] Error", output);
+            var rises = All<Polyline3d>(db).Where(p => p.Layer == "Formation").Select(p => Math.Round(p.GeometricExtents.MaxPoint.Z - p.GeometricExtents.MinPoint.Z, 6));
+            Assert.Equal(new[] { 0, 0.5, 0, 0.3 }, rises);
         }
 
         [Fact]

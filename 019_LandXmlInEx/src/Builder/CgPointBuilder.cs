@@ -75,8 +75,8 @@ namespace LandXmlInEx.Builder
                                 try
                                 {                                    
                                     var p = Point3d.Origin;
-                                    var stationValue = sta.Value;
-                                    // Stations at or beyond the alignment length snap to its end
+                                    var stationValue = sta.Value - line.StartingStation;
+                                    // Stations at or beyond the alignment's end snap to its end
                                     // point.
                                     if (stationValue > line.Length - 0.00001)
                                     {
