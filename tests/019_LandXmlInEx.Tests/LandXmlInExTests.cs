@@ -143,23 +143,11 @@ namespace LandXmlInEx.Tests
         }
 
         [Fact]
-        public void FileWithTwoAlignmentsInAnUnnamedContainerImportsThePickedOne()
-        {
-            var doc = XDocument.Load(Sample);
-            var a1 = AddSecondAlignment(doc);
-            a1.Parent.SetAttributeValue("name", null);
-            var (db, output) = Run("AeccLandXMLInEx", "@file " + Copy(doc), "@select cbAlignment=0", "@click btnSelect");
-
-            Assert.Equal("A1", Assert.Single(All<Alignment>(db)).Name);
-            Assert.DoesNotContain("[MessageBox] Error", output);
-        }
-
-        [Fact]
         public void FileWithTwoAlignmentsAndOptionalNamesLeftOutImportsThePickedOne()
         {
             var doc = XDocument.Load(Sample);
             XNamespace ns = doc.Root.Name.Namespace;
-            AddSecondAlignment(doc);
+            AddSecondAlignment(doc).Parent.SetAttributeValue("name", null);
             var cg = doc.Root.Element(ns + "CgPoints");
             cg.SetAttributeValue("name", null);
             cg.AddAfterSelf(new XElement(ns + "CgPoints"));
